@@ -1,0 +1,39 @@
+using System;
+using System.Xml.Serialization;
+
+namespace MilaDor.Camt054_001_05
+{
+    [Serializable]
+    [System.CodeDom.Compiler.GeneratedCode("xsd", "2.0.50727.3038")]
+    [System.Diagnostics.DebuggerStepThrough]
+    [System.ComponentModel.DesignerCategory("code")]
+    [System.Xml.Serialization.XmlType(Namespace = "urn:iso:std:iso:20022:tech:xsd:camt.054.001.05")]
+    public class NumberAndSumOfTransactions1
+    {
+        private string nbOfNtriesField;
+
+        private decimal sumField;
+
+        private bool sumFieldSpecified;
+
+        public string NbOfNtries
+        {
+            get => nbOfNtriesField;
+            set => nbOfNtriesField = value;
+        }
+
+        public decimal Sum
+        {
+            get => sumField;
+            set => sumField = value;
+        }
+
+        [XmlIgnore()]
+        public bool SumSpecified
+        {
+            get => sumFieldSpecified;
+            set => sumFieldSpecified = value;
+        }
+    }
+
+}

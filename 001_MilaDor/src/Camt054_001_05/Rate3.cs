@@ -1,0 +1,30 @@
+using System;
+using System.Xml.Serialization;
+
+namespace MilaDor.Camt054_001_05
+{
+    [Serializable]
+    [System.CodeDom.Compiler.GeneratedCode("xsd", "2.0.50727.3038")]
+    [System.Diagnostics.DebuggerStepThrough]
+    [System.ComponentModel.DesignerCategory("code")]
+    [System.Xml.Serialization.XmlType(Namespace = "urn:iso:std:iso:20022:tech:xsd:camt.054.001.05")]
+    public class Rate3
+    {
+        private RateType4Choice tpField;
+
+        private CurrencyAndAmountRange2 vldtyRgField;
+
+        public RateType4Choice Tp
+        {
+            get => tpField;
+            set => tpField = value;
+        }
+
+        public CurrencyAndAmountRange2 VldtyRg
+        {
+            get => vldtyRgField;
+            set => vldtyRgField = value;
+        }
+    }
+
+}
