@@ -362,7 +362,7 @@ Partial Public Class Client
             Dim oEx As System.Exception = Nothing
 
             Dim sLeafname As String = List & "/" & FolderName
-            If FindFolder(ClientContext, List, sLeafname, oEx) = False Then
+            If FindFolder(ClientContext, List, FolderName, oEx) = False Then
                 Dim oTmpList As List = Nothing
                 ' If GetList throws, oTmpList stays Nothing and no item is added.
                 Try

@@ -288,7 +288,7 @@ Partial Public Class Client
                 opener.sourceDocumentName = ""
                 ' The file picker runs on its own STA thread because common dialogs require STA,
                 ' and this thread pumps messages until it ends.
-                Dim th As New System.Threading.Thread(AddressOf opener.WorkerThread)
+                Dim th As New System.Threading.Thread(AddressOf opener.ChooseSource)
                 th.SetApartmentState(System.Threading.ApartmentState.STA)
                 th.Start()
                 While th.IsAlive
@@ -438,7 +438,7 @@ Partial Public Class Client
             If SrcDokumentName = "" Then
                 Dim opener As New OpenFile
                 opener.sourceDocumentName = ""
-                Dim openThread As New System.Threading.Thread(AddressOf opener.WorkerThread)
+                Dim openThread As New System.Threading.Thread(AddressOf opener.ChooseSource)
                 openThread.SetApartmentState(System.Threading.ApartmentState.STA)
                 openThread.Start()
                 While openThread.IsAlive
@@ -515,7 +515,7 @@ Partial Public Class Client
             uploader.fileSize = fi.Length
             ' A background thread does not keep the process alive. This thread keeps pumping
             ' messages while the upload runs.
-            Dim th As New System.Threading.Thread(AddressOf uploader.WorkerThread)
+            Dim th As New System.Threading.Thread(AddressOf uploader.f)
             th.SetApartmentState(System.Threading.ApartmentState.STA)
             th.IsBackground = True
             th.Start()
@@ -605,7 +605,7 @@ Partial Public Class Client
             finder.DocumentName = DstDokumentName
             finder.ClientContext = ClientContext
             finder.List = List
-            Dim th As New System.Threading.Thread(AddressOf finder.WorkerThread)
+            Dim th As New System.Threading.Thread(AddressOf finder.FindFile)
             th.SetApartmentState(System.Threading.ApartmentState.STA)
             th.IsBackground = True
             th.Start()

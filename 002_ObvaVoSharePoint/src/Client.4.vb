@@ -138,7 +138,7 @@ Partial Public Class Client
                         Reference.destinationDocumentName = oListItem.File.Name
                         Reference.extension = oListItem.FieldValues("File_x0020_Type").ToString
 
-                        Dim myThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Reference.DoWork))
+                        Dim myThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Reference.ChooseDestination))
                         ' The worker may be a thread-pool thread, which is MTA, while Windows
                         ' Forms UI needs a single-threaded apartment. That is why this work
                         ' gets its own STA thread.
@@ -202,7 +202,7 @@ Partial Public Class Client
                             If dSpan.TotalMilliseconds > 2000 And Not started Then
                                 started = True
                                 progress = New CopyFile
-                                progressThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf progress.StartProgress))
+                                progressThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf progress.d))
                                 progressThread.SetApartmentState(ApartmentState.STA)
                                 ' Background thread, so an open progress window cannot keep
                                 ' the process alive.

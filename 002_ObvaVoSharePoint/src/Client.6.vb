@@ -583,6 +583,7 @@ Partial Public Class Client
 
 
             ListItem = Client.GetListItem(ClientContext, List, 0, oCamlQuery, ex)
+            Exception = ex
         End Sub
     End Class
 
@@ -601,7 +602,11 @@ Partial Public Class Client
                 ' BeginInvoke marshals the update onto the dialog's own thread, because these
                 ' setters are called from the copying thread. It needs the dialog handle to exist,
                 ' which is only true once d has shown the dialog.
-                moCopyFile.BeginInvoke(New Action(Of Boolean)(AddressOf m_Progress), True)
+                Try
+                    moCopyFile.BeginInvoke(New Action(Of Boolean)(AddressOf m_Progress), True)
+                Catch ex As Exception
+
+                End Try
             End Set
         End Property
         ReadOnly Property Canceled As Boolean

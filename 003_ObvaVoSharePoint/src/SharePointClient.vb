@@ -15,7 +15,6 @@ Imports Microsoft.SharePoint.Client
 ''' binding to the component.
 ''' </summary>
 <ComClass(SharePointClient.ClassId, SharePointClient.InterfaceId, SharePointClient.EventsId), _
-ClassInterface(ClassInterfaceType.None), _
 ToolboxBitmap(GetType(SharePointClient)), _
 Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Public Class SharePointClient
     Inherits Component

@@ -9,8 +9,7 @@ Imports System.Runtime.InteropServices
 ''' <remarks>
 ''' Has only basic properties
 ''' </remarks>
-<Guid("f9028324-9f09-4189-b9b0-2e746030416a"), _
-ToolboxBitmap(GetType(SharePointContentType)),
+<ToolboxBitmap(GetType(SharePointContentType)),
 ComClass("f9028324-9f09-4189-b9b0-2e746030416a", _
          "d8829fbd-3e55-4b49-b91b-9f96b1b7941d", _
          "0271376a-11d8-47ea-a2b2-7e3f2ccc2f5d"), _

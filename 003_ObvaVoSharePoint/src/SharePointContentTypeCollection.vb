@@ -8,8 +8,7 @@ Imports System.Runtime.InteropServices
 ''' <remarks>
 ''' Has only basic properties
 ''' </remarks>
-<Guid("932af26a-2ce2-4799-b785-581cb757df63"), _
-ClassInterface(ClassInterfaceType.None),ComClass("932af26a-2ce2-4799-b785-581cb757df63", _
+<ComClass("932af26a-2ce2-4799-b785-581cb757df63", _
          "aa04fddd-84ae-4199-a011-227a201534ee", _
          "cbb49164-cf70-4390-a13c-2fb12ac5bd89"), _
 ToolboxBitmap(GetType(SharePointContentTypeCollection))> Public Class SharePointContentTypeCollection

@@ -9,9 +9,7 @@ Imports System.ComponentModel
 ''' <remarks>
 ''' Describes the value of a Field in comparison to a ListItem, Document or ListDocument.
 ''' </remarks>
-<Guid("da45e712-03c4-4ea8-acfc-b149b18d0aff"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("da45e712-03c4-4ea8-acfc-b149b18d0aff", _
+<ComClass("da45e712-03c4-4ea8-acfc-b149b18d0aff", _
      "b4dc9e72-07a1-4b71-8971-9bcdbb301e0d", _
      "17bca75b-1d92-4de7-ac5c-77529794148d"), _
 ToolboxBitmap(GetType(SharePointField)),

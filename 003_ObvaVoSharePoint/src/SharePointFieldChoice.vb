@@ -8,8 +8,7 @@ Imports System.Runtime.InteropServices
 ''' <remarks>
 ''' Holds the choices of an Choice-based Field
 ''' </remarks>
-<Guid("a4b82c87-a518-420b-88e6-72a9b45b3370"), _
-ClassInterface(ClassInterfaceType.None),ComClass("a4b82c87-a518-420b-88e6-72a9b45b3370", _
+<ComClass("a4b82c87-a518-420b-88e6-72a9b45b3370", _
          "1cd4d7aa-c910-41a7-82cf-0448dea0e7ae", _
          "56837540-1c20-463f-8133-30501638688e"), _
 ToolboxBitmap(GetType(SharePointFieldChoice))> Public Class SharePointFieldChoice

@@ -8,9 +8,7 @@ Imports System.Runtime.InteropServices
 ''' <remarks>
 ''' Can hold a group of fields
 ''' </remarks>
-<Guid("33b0a47c-2f3e-4441-aeb8-b8d7f7d645d4"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("33b0a47c-2f3e-4441-aeb8-b8d7f7d645d4", _
+<ComClass("33b0a47c-2f3e-4441-aeb8-b8d7f7d645d4", _
          "30261b1b-53be-4cc3-b454-77d15468f358", _
          "c584e99d-6f22-4a23-b4c7-b10c3c85c540"), _
 ToolboxBitmap(GetType(SharePointFieldCollection))> Public Class SharePointFieldCollection

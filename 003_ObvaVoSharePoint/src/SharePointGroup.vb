@@ -7,11 +7,9 @@ Imports System.Runtime.InteropServices
 ''' <remarks>
 ''' Describes the SharePoint-group as context referring to certain authorizations and roles
 ''' </remarks>
-<ClassInterface(ClassInterfaceType.None), _
-ComClass("3aac4ac9-7896-4381-b32b-a3474beabfe8", _
+<ComClass("3aac4ac9-7896-4381-b32b-a3474beabfe8", _
        "4d8ac990-2e2c-4ed2-b6de-f7c2d445f956", _
-       "22316bc3-485e-423e-9259-558d00e526b4"), _
-Guid("3aac4ac9-7896-4381-b32b-a3474beabfe8")> Public Class SharePointGroup
+       "22316bc3-485e-423e-9259-558d00e526b4")> Public Class SharePointGroup
     ''' <summary>
     ''' COM clients bind to these IDs. They must stay equal to the strings in the ComClass and
     ''' Guid attributes above.

@@ -10,7 +10,6 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 <ToolboxBitmap(GetType(SharePointViewColumnHeader))> _
 <Microsoft.VisualBasic.ComClass("aaa2e219-2a41-47d0-9810-ab505e9dac8b", "f591e931-5cda-4837-a353-39ab6a335164", "3a67ae92-ae9b-4b47-9fce-004adbe9624b")> _
-<Guid("aaa2e219-2a41-47d0-9810-ab505e9dac8b"), ClassInterface(ClassInterfaceType.None)> _
 <ComponentModel.TypeConverter(GetType(SharePointViewColumnHeaderConverter))> _
 Public Class SharePointViewColumnHeader
 #Region "COM GUIDs"

@@ -7,7 +7,6 @@ Imports System.Runtime.InteropServices
 Imports System.Drawing
 
 <Microsoft.VisualBasic.ComClass("27f08d39-7cc0-4266-9e24-a5ab2c040e91", "87b14b90-09e6-484a-b620-7c5c15125283", "fa1e2ef4-814a-4b61-9e4e-1988ae6c699e")> _
-<Guid("27f08d39-7cc0-4266-9e24-a5ab2c040e91"), ClassInterface(ClassInterfaceType.None)> _
 <ToolboxBitmap(GetType(SharePointViewColumnHeaderCollection))> _
 Public Class SharePointViewColumnHeaderCollection
 #Region "COM GUIDs"

@@ -12,8 +12,7 @@ Imports Microsoft.SharePoint.Client
 ''' not reflected.
 ''' </summary>
 <Microsoft.VisualBasic.ComClass("6926613b-238d-41e8-82d7-6869f6b18027", "cf5e0cf0-019f-4b15-9ba6-3ee8721e9f1e", "eff92786-24cb-4f1e-9fe4-ef9d6463b609")> _
-<Guid("6926613b-238d-41e8-82d7-6869f6b18027"), ClassInterface(ClassInterfaceType.None)> _
-<ComponentModel.TypeConverter(GetType(SharePointWebConverter))> _
+<System.ComponentModel.TypeConverter(GetType(SharePointWebConverter))> _
 <ToolboxBitmap(GetType(SharePointWeb))> _
 Public Class SharePointWeb
 #Region "COM GUIDs"
@@ -29,12 +28,12 @@ Public Class SharePointWeb
 #Region "COM Registration Function(s)"
     ' These routines perform a basic COM registration
     ' and unregistration
-    <ComRegisterFunction(), EditorBrowsable(ComponentModel.EditorBrowsableState.Never)> _
+    <ComRegisterFunction(), EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)> _
     Private Shared Sub Register(ByVal t As Type)
         ComRegistration.RegisterControl(t, "103")
     End Sub
 
-    <ComUnregisterFunction(), EditorBrowsable(ComponentModel.EditorBrowsableState.Never)> _
+    <ComUnregisterFunction(), EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)> _
     Private Shared Sub Unregister(ByVal t As Type)
         ComRegistration.UnregisterControl(t)
     End Sub

@@ -227,13 +227,17 @@ namespace ObriTra
         }
        
         public delegate void ErrorEventHandler(ErrorMessageArgs eargs);
+        public event ErrorEventHandler OnError;
         public void OnErrorEvent(ErrorMessageArgs eargs)
         {
+            OnError?.Invoke(eargs);
         }
 
         public delegate void RechnungenListEventHandler(RechnungenListEventArgs eargs);
+        public event RechnungenListEventHandler OnRechnungenListChanged;
         public void OnRechnungenListChangedEvent(RechnungenListEventArgs eargs)
         {
+            OnRechnungenListChanged?.Invoke(eargs);
         }
         public void LoadERechnungCockpit()
         {

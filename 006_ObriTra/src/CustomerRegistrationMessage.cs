@@ -1,5 +1,6 @@
 using System.Xml.Serialization;
 
+namespace ObriTra {
 [System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.8.4084.0")]
 [System.SerializableAttribute()]
 [System.Diagnostics.DebuggerStepThroughAttribute()]
@@ -385,4 +386,5 @@ public partial class NamePrivate
             this.familyNameField = value;
         }
     }
+}
 }

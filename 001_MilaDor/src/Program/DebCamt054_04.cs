@@ -2,7 +2,6 @@ namespace MilaDor.Program {
     using System;
     using System.Collections.Generic;
     using System.Windows.Forms;
-    using MilaDor.TextNotes;
     using MilaDor.Interface;
     using System.IO;
     using System.Xml.Serialization;
@@ -95,6 +94,9 @@ namespace MilaDor.Program {
             }
             try
             {
+                Zahlungslist = new List<IDebZahlung>();
+                AnzahlTxs = 0;
+                TotalBetrag = 0;
                 foreach (var accountNotification in this._oCamt054.BkToCstmrDbtCdtNtfctn.Ntfctn)
                 {
                     retValue += "CAMT054 " + "Ntfctn-Id " + accountNotification.Id + Environment.NewLine;
@@ -140,9 +142,6 @@ namespace MilaDor.Program {
             try
             {
                 string retValue = string.Empty;
-                Zahlungslist = new List<IDebZahlung>();
-                AnzahlTxs = 0;
-                TotalBetrag = 0;
                 Gebueheren = 0;
                 Taxen = 0;
 
@@ -153,10 +152,7 @@ namespace MilaDor.Program {
                     //Storno 
                     isStorno = reportEntry.CdtDbtInd.ToString() == "DBIT";
 
-                    if (this.GetStatus(reportEntry.BkTxCd) == 99)
-                    {
-                        oohStatus = true;
-                    }
+                    oohStatus = this.GetStatus(reportEntry.BkTxCd) == 99;
 
                     foreach (EntryDetails3 entryDetail in reportEntry.NtryDtls)
                     {

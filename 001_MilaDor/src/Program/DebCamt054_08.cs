@@ -6,7 +6,6 @@ using System.Collections.Generic;
 using System.Linq;
 using MilaDor.Camt054_08;
 using MilaDor.Interface;
-using MilaDor.Pain001_003_03.CH;
 
 namespace MilaDor.Program
 {
@@ -80,6 +79,9 @@ namespace MilaDor.Program
 
             try
             {
+                Zahlungslist = new List<IDebZahlung>();
+                AnzahlTxs = 0;
+                TotalBetrag = 0M;
                 foreach (AccountNotification17 notification in _oCamt054.BkToCstmrDbtCdtNtfctn.Ntfctn)
                 {
                     retValue += "CAMT054 Ntfctn-Id " + notification.Id + Environment.NewLine;
@@ -124,9 +126,6 @@ namespace MilaDor.Program
             try
             {
                 string retValue = string.Empty;
-                Zahlungslist = new List<IDebZahlung>();
-                AnzahlTxs = 0;
-                TotalBetrag = 0M;
                 Gebueheren = 0M;
                 Taxen = 0M;
                 bool isBadzahlung = false;
@@ -135,10 +134,7 @@ namespace MilaDor.Program
                 {
                     isStorno = reportEntry.CdtDbtInd.ToString() == "DBIT"; // dann Storno
 
-                    if (GetStatus(reportEntry.BkTxCd) == 99)
-                    {
-                        isBadzahlung = true;
-                    }
+                    isBadzahlung = GetStatus(reportEntry.BkTxCd) == 99;
 
 
                     foreach (EntryDetails9 entryDetail in reportEntry.NtryDtls)
@@ -250,7 +246,7 @@ namespace MilaDor.Program
                 {
                     RemittanceInformation16 rmtInf = txdetail.RmtInf;
 
-                    if (rmtInf.Strd.Length > 0)
+                    if (rmtInf.Strd != null && rmtInf.Strd.Length > 0)
                     {
                         if (rmtInf.Strd[0].CdtrRefInf != null)
                         {

@@ -1,5 +1,4 @@
 using MilaDor.Interface;
-using MilaDor.SEPA.Direct_Debit.Camt054.Schweiz;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -45,6 +44,8 @@ namespace MilaDor.Program
         {
             sqlManager = new SqlManager();
             sqlManager.CreateConnection(datasource, database, username, password);
+            DateiName = dateiname;
+            Visum = userDbVisum;
         }
 
         

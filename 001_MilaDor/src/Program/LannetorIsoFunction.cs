@@ -80,7 +80,7 @@ namespace MilaDor.Program
                 }
 
                 //Lade Zahlstelle
-                SetCurrentZahlStelle(fibPain001[0].ZahlStelle);
+                if (fibPain001.Count > 0) SetCurrentZahlStelle(fibPain001[0].ZahlStelle);
                 return fibPain001;
             }
             catch (LannetorIsoException ex)
@@ -122,7 +122,8 @@ namespace MilaDor.Program
                 _pain001.KontoNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "BankKtoNr"));
                 _pain001.Iban = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "IBAN")).ToUpper();
                 _pain001.BankClearingNr = _sqlManager.GetFieldValue(row, "BclNr").Trim();
-                _pain001.BankClearingNr = Converter.HelpSetGetBankClearingNummer(_pain001, false);
+                if (string.IsNullOrEmpty(_pain001.BankClearingNr))
+                    _pain001.BankClearingNr = Converter.HelpSetGetBankClearingNummer(_pain001, false);
                 _pain001.ZahlungsArt = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Zahlungsart"));
                 _pain001.Waehrungscode = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Waehrungscode")).ToUpper();
                 _pain001.Bic = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "BIC")).ToUpper();
@@ -667,7 +668,8 @@ namespace MilaDor.Program
                 _pain008.KontoNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "PostKontoNr"));
                 _pain008.Iban = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "IBANKonto"));
                 _pain008.BankClearingNr = _sqlManager.GetFieldValue(row, "BclNr").Trim();
-                _pain008.BankClearingNr = Converter.HelpSetGetBankClearingNummer(_pain008, false);
+                if (string.IsNullOrEmpty(_pain008.BankClearingNr))
+                    _pain008.BankClearingNr = Converter.HelpSetGetBankClearingNummer(_pain008, false);
                 if (_pain008.BankClearingNr == "9000") _pain008.BankClearingNr = "09000"; //Comes without 09000
                 _pain008.Waehrungscode = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Waehrungscode"));
                 _pain008.Bic = _sqlManager.GetFieldValue(row, "BIC").ToUpper();

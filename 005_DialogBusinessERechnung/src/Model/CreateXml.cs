@@ -449,7 +449,7 @@ namespace Dialog.Business.ERechnung.Model
 			var executeGetAddresCommand = SQLManager.Inst.ExecuteGetAddresCommand(personId, true, isSteuern);
 			if (!string.IsNullOrWhiteSpace(executeGetAddresCommand))
 			{
-				var adress = executeGetAddresCommand.Split(new[] { Environment.NewLine }, StringSplitOptions.None);
+				var adress = executeGetAddresCommand.Split(new[] { "\r\n" }, StringSplitOptions.None);
 				if (adress.Length == 8)
 				{
 					xmlBillHeader.TitleReceiveParty = adress[0];
@@ -482,7 +482,7 @@ namespace Dialog.Business.ERechnung.Model
 			var executeGetAddresCommand = SQLManager.Inst.ExecuteGetAddresCommand(personId, false, isSteuern);
 			if (!string.IsNullOrWhiteSpace(executeGetAddresCommand))
 			{
-				var adress = executeGetAddresCommand.Split(new[] { Environment.NewLine }, StringSplitOptions.None);
+				var adress = executeGetAddresCommand.Split(new[] { "\r\n" }, StringSplitOptions.None);
 				if (adress.Length == 8)
 				{
 					xmlBillHeader.TitleDeliveryPlace = adress[0];

@@ -36,14 +36,14 @@ namespace Dialog.Business.ERechnung.Model
 					return pdfpathbeilage;
 			}
 
-			if( Path.GetExtension(pdfpathbeilage) == ".pdf" )
+			_pdfpathbeilageOrg = pdfpathbeilage;
+			if( Path.GetExtension(pdfpathbeilage).ToLowerInvariant() == ".pdf" )
 			{
 				orginaleBeilageIstPdf = true;
 				outputDocument = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
 			}
 			else
 			{
-				_pdfpathbeilageOrg = pdfpathbeilage;
 				pdfpathbeilage = ConvertToPdf( pdfpathbeilage );
 				outputDocument = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
 			}
@@ -63,16 +63,16 @@ namespace Dialog.Business.ERechnung.Model
 
 		public static string ConvertToPdf(string pdfpathbeilage)
 		{
-			switch (Path.GetExtension(pdfpathbeilage))
+			switch (Path.GetExtension(pdfpathbeilage).ToLowerInvariant())
 			{
 				case ".doc":
 				case ".docx":
 					var appWord = new Microsoft.Office.Interop.Word.Application();
-					var doc = appWord.Documents;
+					var docs = appWord.Documents;
 					object fileName = pdfpathbeilage;
 					object missing = System.Type.Missing;
 					object readOnly = false;
-					WordDocument= doc.Open(ref fileName, ref missing, ref missing,
+					WordDocument= docs.Open(ref fileName, ref missing, ref missing,
 							  ref missing, ref missing, ref missing, ref missing, ref missing, ref missing,
 							  ref missing, ref missing, ref readOnly, ref missing, ref missing, ref missing,
 							  ref missing);
@@ -137,7 +137,7 @@ namespace Dialog.Business.ERechnung.Model
 
 		public static bool DeletePdf( string pdfpath )
 		{
-			if( Path.GetExtension(_pdfpathbeilageOrg) != ".pdf")
+			if( Path.GetExtension(_pdfpathbeilageOrg).ToLowerInvariant() != ".pdf")
 			{
 				File.Delete(pdfpath);
 				return true;

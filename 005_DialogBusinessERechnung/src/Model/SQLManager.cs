@@ -74,7 +74,7 @@ namespace Dialog.Business.ERechnung.Model
 
                 if (kvp.Length == 2)
                 {
-                    dict.Add(kvp[0].Trim(), kvp[1].Trim());
+                    dict[kvp[0].Trim()] = kvp[1].Trim();
                 }
             }
 

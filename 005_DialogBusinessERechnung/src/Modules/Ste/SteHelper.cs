@@ -254,7 +254,7 @@ where p.STEUERPOSTEN = 1" +
                         if (reader.HasRows)
                         {
                             reader.Read();
-                            var size = reader.GetBytes(0, 0, null, 0, int.MaxValue) - 1;
+                            var size = reader.GetBytes(0, 0, null, 0, int.MaxValue);
                             byte[] buffer = new byte[size];
                             reader.GetBytes(0, 0, buffer, 0, buffer.Length);
                             var fileType = reader["FileType"];
