@@ -157,8 +157,11 @@ namespace Microsoft.SharePoint.Client
         /// <summary>The same child object on every call, so that what Load fills is what the caller reads.</summary>
         internal T Child<T>(string kind, string arg = "") where T : ClientObject
         {
-            if (!_children.TryGetValue(kind + "\u0001" + arg, out var c)) _children[kind + "\u0001" + arg] = c = Create<T>(Context, Path.Add(kind, arg));
-            return (T)c;
+            lock (_children)
+            {
+                if (!_children.TryGetValue(kind + "\u0001" + arg, out var c)) _children[kind + "\u0001" + arg] = c = Create<T>(Context, Path.Add(kind, arg));
+                return (T)c;
+            }
         }
         internal XElement PathXml() => Path.ToXml();
         internal void Call(string method, params object[] args)

@@ -474,6 +474,14 @@ static class Program
         if (dir != "" && !dstList.Elements("Item").Any(i => IsFolder(i) && RelPath(i) == dir)) throw new SpError($"Folder not found: {dir}", 404);
         if (existing != null && !overwrite) throw new SpError($"A file with the name {newUrl} already exists.", 409);
         if (existing == item) return;
+        if (move && existing == null && dstList == list)   // a move inside the library keeps the item and its ID
+        {
+            var from = ContentPath(list, item);
+            item.SetAttributeValue("Dir", dir); item.SetAttributeValue("Leaf", rel[^1]);
+            Directory.CreateDirectory(Path.GetDirectoryName(ContentPath(list, item)));
+            if (File.Exists(from)) File.Move(from, ContentPath(list, item));
+            return;
+        }
         var content = File.Exists(ContentPath(list, item)) ? File.ReadAllBytes(ContentPath(list, item)) : Array.Empty<byte>();
         XElement target = existing;
         if (target == null)

@@ -41,9 +41,6 @@ static class Rewrite
         ("ORDER BY after UNION", UnionOrderBy),
         ("XQuery base64 of a column", s => Regex.Replace(s, @"\bCAST\s*\(\s*\u0001\d+\u0001\s+AS\s+XML\s*\)\s*\.\s*value\s*\(\s*\u0001(\d+)\u0001\s*,\s*\u0001\d+\u0001\s*\)",
             m => Regex.Match(Literal(m.Groups[1].Value), @"base64Binary\(sql:column\(""([\w.]+)""\)\)") is { Success: true } c ? $"replace(encode({c.Groups[1].Value}, 'base64'), chr(10), '')" : m.Value, I)),
-        ("UPDATE alias SET … FROM table alias JOIN …", s => Regex.Replace(s, @"^\s*UPDATE\s+(\w+)\s+SET\s+(.+?)\s+FROM\s+(\w+)\s+(?:AS\s+)?(\w+)\s+(?:INNER\s+)?JOIN\s+(.+?)\s+ON\s+(.+?)(\s+(?:INNER\s+)?JOIN\s+.+?)?\s+WHERE\s+(.+)$",
-            m => !m.Groups[1].Value.Equals(m.Groups[4].Value, StringComparison.OrdinalIgnoreCase) ? m.Value : $"UPDATE {m.Groups[3]} {m.Groups[4]} SET " +
-                Regex.Replace(m.Groups[2].Value, $@"\b{m.Groups[1]}\.(\w+)\s*=", "$1 =", I) + $" FROM {m.Groups[5]}{m.Groups[7]} WHERE ({m.Groups[6]}) AND ({m.Groups[8]})", I | RegexOptions.Singleline)),
         ("trailing blanks of a literal compared with = in WHERE (SQL Server ignores them)", s =>
         {
             var where = Regex.Match(s, @"\bWHERE\b", I);

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
-using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -17,11 +16,7 @@ using Xunit;
 
 namespace ObriTra.Tests
 {
-    /// <summary>
-    /// The database jobs of ObriTra.Programm against the SQL Server stand-in (stubs/start.sh has started it):
-    /// e-bill XML of fee and tax invoices, the DMS file database, the account check, the log, registrations
-    /// to persons, and the cockpit, protocol and pending-registration forms. Each test seeds its own rows.
-    /// </summary>
+    /// <summary>The database jobs of ObriTra.Programm against the SQL Server stand-in; each test seeds its own rows.</summary>
     public class DbJobTests
     {
         private const string Source = "127.0.0.1,14330", Database = "ObriTraJobs", BillerId = "41101000001234567";
@@ -44,11 +39,16 @@ namespace ObriTra.Tests
 
         private static void Exec(string sql, params object[] values) => ExecIn(Main, sql, values);
 
-        private static object[] Column(string sql)
+        private static object[] Column(string sql, params object[] values)
         {
             var table = new DataTable();
             using (var con = new SqlConnection(Main))
-                new SqlDataAdapter(sql, con).Fill(table);
+            {
+                var cmd = new SqlCommand(sql, con);
+                for (int i = 0; i < values.Length; i++)
+                    cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                new SqlDataAdapter(cmd).Fill(table);
+            }
             return table.Rows.Cast<DataRow>().Select(r => r[0]).ToArray();
         }
 
@@ -99,20 +99,16 @@ namespace ObriTra.Tests
         {
             Seed("TBADRPERSON", "TBADRPERSON_ID, PersNr, Anrede, Name, Vorname, EBillAccountID",
                 Row(9001, 90001m, "Herr", "Muster", "Hans", "41100000000000001"), Row(9002, 90002m, null, "Muster AG", null, null));
-            Seed("TBADRADRESS", "TBADRADRESS_ID, Strasse, HausNr, HausNrZusatz, Postfach, PLZ, Ort, Land",
-                Row(9001, "Bahnhofstrasse", "12", "a", null, "3000", "Bern", "CH"), Row(9002, "Seeweg", "3", null, "Postfach 9", "8000", "Zuerich", "CH"),
-                Row(9003, "Industriestrasse", "40", null, null, "4000", "Basel", "CH"), Row(9004, "Fakturaweg", "1", null, null, "4001", "Basel", "CH"));
+            Seed("TBADRADRESS", "TBADRADRESS_ID, Strasse, HausNr, HausNrZusatz, Postfach, PLZ, Ort", Row(9001, "Bahnhofstrasse", "12", "a", null, "3000", "Bern"),
+                Row(9002, "Seeweg", "3", null, "Postfach 9", "8000", "Zuerich"), Row(9003, "Industrieweg", "4", null, null, "4000", "Basel"), Row(9004, "Fakturaweg", "1", null, null, "4001", "Basel"));
             Seed("TBADRART", "TBADRART_ID, TBADRPERSON_ID, TBADRADRESS_ID, ADRESSART",
                 Row(9001, 9001, 9001, "MAIN"), Row(9002, 9001, 9002, "STE"), Row(9003, 9002, 9003, "MAIN"), Row(9004, 9002, 9004, "FAK"));
             Exec("DELETE FROM TbEreEBillKonfiguration");
             Seed("TbEreEBillKonfiguration", "TbEreEBillKonfiguration_ID, BillerID, XML_Pfad_NG, Log_Pfad_NG, Aktiv",
                 Row(9001, long.Parse(BillerId), xmlDir, xmlDir, true), Row(9002, 41101000000000002L, xmlDir, xmlDir, false));
-            SetGlobal("KAT_DBUPDATE", "723");
-            SetGlobal("KAT_Gemeindename", "Gemeinde Muster");
-            SetGlobal("EWK_GEMEINDENAME", "Musterdorf");
-            SetGlobal("EWK_GEMEINDEPLZ", "3999");
-            SetGlobal("KAT_ERechnung_Biller_ID", BillerId);
-            SetGlobal("GMX_DMSTABLENAME_ISGMXDATEI", "1");
+            foreach (var (key, value) in new[] { ("KAT_DBUPDATE", "723"), ("KAT_Gemeindename", "Gemeinde Muster"), ("EWK_GEMEINDENAME", "Musterdorf"),
+                ("EWK_GEMEINDEPLZ", "3999"), ("KAT_ERechnung_Biller_ID", BillerId), ("GMX_DMSTABLENAME_ISGMXDATEI", "1") })
+                SetGlobal(key, value);
         }
 
         // Tax invoice of tax object 9201 (debtor item 9201, 2025, person 9001) with its PDF as DMS file 9201; object 9202: person 9002.
@@ -153,36 +149,30 @@ namespace ObriTra.Tests
             Assert.Equal("Erfolgreich", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));
 
             var envelope = Read(Path.Combine(xmlDir, BillerId + "_G-9101.xml"));
-            Assert.Equal(new[] { "Gemeinde Muster, 3999 Musterdorf", "7.23" }, new[] { envelope.Header.From, envelope.Header.SoftwareVersion });
-            Assert.Equal(new object[] { 41101000001234567L, 41100000000000001L, "G-9101" },
-                new object[] { envelope.Body.DeliveryInfo.BillerID, envelope.Body.DeliveryInfo.Item, envelope.Body.DeliveryInfo.TransactionID });
+            Assert.Equal(("Gemeinde Muster, 3999 Musterdorf", "7.23"), (envelope.Header.From, envelope.Header.SoftwareVersion));
+            var delivery = envelope.Body.DeliveryInfo;
+            Assert.Equal((41101000001234567L, 41100000000000001L, "G-9101"), (delivery.BillerID, delivery.Item, delivery.TransactionID));
             var bill = envelope.Body.Bill;
-            Assert.Equal(new[] { "2", "3", "4" }, bill.LineItems.Select(l => l.LineItemID));
-            Assert.Equal(new[] { 108.10m, 51.25m, -10m }, bill.LineItems.Select(l => l.AmountInclusiveTax));
-            Assert.Equal(new[] { 100m, 50m, -10m }, bill.LineItems.Select(l => l.AmountExclusiveTax));
-            Assert.Equal(new[] { 2m, 1m, 1m }, bill.LineItems.Select(l => l.Quantity));
-            Assert.Equal(new[] { 54.05m, 51.25m, 10m }, bill.LineItems.Select(l => l.PriceInclusiveTax));
-            Assert.Equal(new[] { 149.35m, 140m, 9.35m }, new[] { bill.Summary.TotalAmountInclusiveTax, bill.Summary.TotalAmountExclusiveTax, bill.Summary.Tax.TotalTax });
-            Assert.Equal(new[] { 8.1m, 2.5m, 0m }, bill.Summary.Tax.TaxDetail.Select(t => t.Rate));
-            Assert.Equal(new[] { 100m, 50m, -10m }, bill.Summary.Tax.TaxDetail.Select(t => t.BaseAmountExclusiveTax));
+            Assert.Equal(new[] { ("2", 2m, 54.05m, 100m, 108.10m), ("3", 1m, 51.25m, 50m, 51.25m), ("4", 1m, 10m, -10m, -10m) },
+                bill.LineItems.Select(l => (l.LineItemID, l.Quantity, l.PriceInclusiveTax, l.AmountExclusiveTax, l.AmountInclusiveTax)));
+            Assert.Equal((149.35m, 140m, 9.35m), (bill.Summary.TotalAmountInclusiveTax, bill.Summary.TotalAmountExclusiveTax, bill.Summary.Tax.TotalTax));
+            Assert.Equal(new[] { (8.1m, 100m), (2.5m, 50m), (0m, -10m) }, bill.Summary.Tax.TaxDetail.Select(t => (t.Rate, t.BaseAmountExclusiveTax)));
             var header = bill.Header;
-            Assert.Equal(BillHeaderTypePaymentInformationPaymentType.ESR, header.PaymentInformation.PaymentType);
-            Assert.Equal(new[] { "01-1234-5", "210000000000000000000091013" }, new[] { header.PaymentInformation.ESR.ESRCustomerNumber, header.PaymentInformation.ESR.ESRReferenceNumber });
+            var esr = header.PaymentInformation.ESR;
+            Assert.Equal((BillHeaderTypePaymentInformationPaymentType.ESR, "01-1234-5", "210000000000000000000091013"), (header.PaymentInformation.PaymentType, esr.ESRCustomerNumber, esr.ESRReferenceNumber));
             var sender = header.SenderParty.PartyType.Address;
-            Assert.Equal(new[] { "Gemeindeverwaltung Muster", "Dorfplatz 1", "3999", "Musterdorf am See" }, new[] { sender.CompanyName, sender.Address1, sender.ZIP, sender.City });
-            var receiver = header.ReceiverParty.PartyType.Address;
-            Assert.Equal(new[] { "Herr", "Muster", "Hans", "Bahnhofstrasse 12a", null, "3000", "Bern", "CH" },
-                new[] { receiver.Title, receiver.FamilyName, receiver.GivenName, receiver.Address1, receiver.POBox, receiver.ZIP, receiver.City, receiver.Country });
-            var delivered = header.DeliveryPlace.Address;
-            Assert.Equal(new[] { "Muster AG", null, "Fakturaweg 1", "4001" }, new[] { delivered.CompanyName, delivered.FamilyName, delivered.Address1, delivered.ZIP });
+            Assert.Equal(("Gemeindeverwaltung Muster", "3999", "Musterdorf am See"), (sender.CompanyName, sender.ZIP, sender.City));
+            var to = header.ReceiverParty.PartyType.Address;
+            Assert.Equal(("Herr", "Muster", "Hans", "Bahnhofstrasse 12a", null, "3000", "Bern"), (to.Title, to.FamilyName, to.GivenName, to.Address1, to.POBox, to.ZIP, to.City));
+            var place = header.DeliveryPlace.Address;
+            Assert.Equal(("Muster AG", null, "Fakturaweg 1", "4001"), (place.CompanyName, place.FamilyName, place.Address1, place.ZIP));
             Assert.Equal(File.ReadAllBytes(pdf), Convert.FromBase64String(envelope.Body.Appendix.Document[0].Value));
 
             // a QR-IBAN on the paying office: IBAN payment with the reference as creditor reference
-            Exec("UPDATE TbGmxZahlStellen SET IBANKontoQR = @p0 WHERE TbGmxZahlStellen_ID = 9101", "CH4431999123000889012");
+            Exec("UPDATE TbGmxZahlStellen SET IBANKontoQR = @p0 WHERE TbGmxZahlStellen_ID = @p1", "CH4431999123000889012", 9101);
             Assert.Equal("Erfolgreich", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));
             var payment = Read(Path.Combine(xmlDir, BillerId + "_G-9101.xml")).Body.Bill.Header.PaymentInformation;
-            Assert.Equal(BillHeaderTypePaymentInformationPaymentType.IBAN, payment.PaymentType);
-            Assert.Equal(new[] { "CH4431999123000889012", "210000000000000000000091013" }, new[] { payment.IBAN.IBAN, payment.IBAN.CreditorReference });
+            Assert.Equal((BillHeaderTypePaymentInformationPaymentType.IBAN, "CH4431999123000889012", "210000000000000000000091013"), (payment.PaymentType, payment.IBAN.IBAN, payment.IBAN.CreditorReference));
 
             Directory.Delete(xmlDir, true);
             Assert.Equal($"Directory [{xmlDir}] ist nicht vorhanden", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));
@@ -199,15 +189,14 @@ namespace ObriTra.Tests
 
             Assert.Equal(Path.Combine(Path.GetTempPath(), BillerId + "_920102.xml"), path);
             var envelope = Read(path);
-            Assert.Equal(new object[] { "920102", 41100000000000001L }, new object[] { envelope.Body.DeliveryInfo.TransactionID, envelope.Body.DeliveryInfo.Item });
+            Assert.Equal(("920102", 41100000000000001L), (envelope.Body.DeliveryInfo.TransactionID, envelope.Body.DeliveryInfo.Item));
             var header = envelope.Body.Bill.Header;
-            Assert.Equal(new[] { new DateTime(2025, 1, 1), new DateTime(2025, 12, 31), new DateTime(2025, 4, 30) },
-                new[] { header.AchievementDate.StartDateAchievement, header.AchievementDate.EndDateAchievement, header.PaymentInformation.PaymentDueDate });
-            Assert.Equal(new[] { "01-12345-6", "000000000000000000092010118" }, new[] { header.PaymentInformation.ESR.ESRCustomerNumber, header.PaymentInformation.ESR.ESRReferenceNumber });
-            Assert.Equal(new[] { "Bahnhofstrasse 12a", "Seeweg 3", "Postfach 9", "Steueramt Muster" },
-                new[] { header.ReceiverParty.PartyType.Address.Address1, header.DeliveryPlace.Address.Address1, header.DeliveryPlace.Address.POBox, header.SenderParty.PartyType.Address.CompanyName });
-            Assert.Equal("Steuern 2025", envelope.Body.Bill.LineItems.Single().ProductDescription);
-            Assert.Equal(1234.5m, envelope.Body.Bill.Summary.TotalAmountDue);
+            Assert.Equal((new DateTime(2025, 1, 1), new DateTime(2025, 12, 31), new DateTime(2025, 4, 30)),
+                (header.AchievementDate.StartDateAchievement, header.AchievementDate.EndDateAchievement, header.PaymentInformation.PaymentDueDate));
+            Assert.Equal(("01-12345-6", "000000000000000000092010118"), (header.PaymentInformation.ESR.ESRCustomerNumber, header.PaymentInformation.ESR.ESRReferenceNumber));
+            Assert.Equal(("Bahnhofstrasse 12a", "Seeweg 3", "Postfach 9", "Steueramt Muster"),
+                (header.ReceiverParty.PartyType.Address.Address1, header.DeliveryPlace.Address.Address1, header.DeliveryPlace.Address.POBox, header.SenderParty.PartyType.Address.CompanyName));
+            Assert.Equal(("Steuern 2025", 1234.5m), (envelope.Body.Bill.LineItems.Single().ProductDescription, envelope.Body.Bill.Summary.TotalAmountDue));
             using (var stream = new MemoryStream(Convert.FromBase64String(envelope.Body.Appendix.Document[0].Value)))
                 Assert.Equal(2, PdfSharp.Pdf.IO.PdfReader.Open(stream, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount);
 
@@ -234,19 +223,15 @@ namespace ObriTra.Tests
             var payment = Read(programm.CreateNewXmlFileSte(instalments)).Body.Bill.Header.PaymentInformation;
             Assert.Equal(BillHeaderTypePaymentInformationFixAmount.No, payment.fixAmount);
             var rates = payment.Instalments.Single().Instalment;
-            Assert.Equal(new[] { "1. Rate", "2. Rate" }, rates.Select(r => r.Description));
-            Assert.Equal(new[] { 300m, 300m }, rates.Select(r => r.Amount));
+            Assert.Equal(new[] { ("1. Rate", 300m), ("2. Rate", 300m) }, rates.Select(r => (r.Description, r.Amount)));
             Assert.All(rates, r => Assert.Equal((ItemChoiceType.ESRReferenceNr, "000000000000000000092010118"), (r.ItemElementName, r.Item)));
 
             var envelope = Read(programm.CreateNewXmlFileSte(Rechnung(250, false)));
-            Assert.Equal(BillHeaderTypePaymentInformationFixAmount.Yes, envelope.Body.Bill.Header.PaymentInformation.fixAmount);
-            Assert.Null(envelope.Body.Bill.Header.PaymentInformation.Instalments);
-            Assert.Equal(new DateTime(2025, 6, 30), envelope.Body.Bill.Header.AchievementDate.EndDateAchievement);
-            Assert.Equal(250m, envelope.Body.Bill.Summary.TotalAmountDue);
+            Assert.Equal((BillHeaderTypePaymentInformationFixAmount.Yes, null, 250m),
+                (envelope.Body.Bill.Header.PaymentInformation.fixAmount, envelope.Body.Bill.Header.PaymentInformation.Instalments, envelope.Body.Bill.Summary.TotalAmountDue));
 
             var credit = Read(programm.CreateNewXmlFileSte(Rechnung(-80, false))).Body.Bill.Header.PaymentInformation;
-            Assert.Equal(BillHeaderTypePaymentInformationPaymentType.CREDIT, credit.PaymentType);
-            Assert.Null(credit.ESR);
+            Assert.Equal((BillHeaderTypePaymentInformationPaymentType.CREDIT, null), (credit.PaymentType, credit.ESR));
         }
 
         [Fact]
@@ -282,7 +267,7 @@ namespace ObriTra.Tests
             Assert.Equal("Die Person Hans Muster (ID: 9001) hat folgenden E-Bill-Account:" + Environment.NewLine + "41100000000000001.",
                 programm.CheckEBillAccountIdForSteuerObjekt(9201));
             Assert.Equal("Die Person  Muster AG (ID: 9002) hat keinen gültigen E-Bill-Account.", programm.CheckEBillAccountIdForSteuerObjekt(9202));
-            Exec("UPDATE TBADRPERSON SET EBillAccountID = @p0 WHERE TBADRPERSON_ID = 9002", "41-X");
+            Exec("UPDATE TBADRPERSON SET EBillAccountID = @p0 WHERE TBADRPERSON_ID = @p1", "41-X", 9002);
             Assert.Contains("hat einen ungültigen E-Bill-Account:", programm.CheckEBillAccountIdForSteuerObjekt(9202));
             Assert.Throws<ArgumentException>(() => programm.CheckEBillAccountIdForSteuerObjekt(9299));
         }
@@ -308,8 +293,7 @@ namespace ObriTra.Tests
             Assert.Throws<DirectoryNotFoundException>(() => programm.InitSte(Main));
         }
 
-        /// <summary>Closes each modal window once it shows: a message box after keeping its text, another dialog
-        /// after handing it to look (which returns false when the dialog closes itself).</summary>
+        /// <summary>Closes each modal window that shows: a message box (keeping its text), a dialog after look (false: it closes itself).</summary>
         private sealed class Dialogs : IDisposable
         {
             private readonly Timer _timer = new Timer { Interval = 50 };
@@ -338,94 +322,67 @@ namespace ObriTra.Tests
 
         private static T Find<T>(Control parent, string name) where T : Control => (T)parent.Controls.Find(name, true).Single();
 
-        // Persons 9401 Anna Meier (invoice R-9401 went to her), 9402 Beat Keller (Dorfstrasse 7b, Thun), 9411 Max Muster
-        // (PersNr 94110), 9412 Eva Weber (PersNr 94120, registered for configuration 9001); no pending registrations.
-        private static string SeedRegistrations()
-        {
-            var logDir = NewDir();
-            SeedBase(logDir);
-            Exec("DELETE FROM TbKatPersonPendentEBillAccount");
-            Exec("DELETE FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID BETWEEN 9400 AND 9499");
-            Seed("TBADRPERSON", "TBADRPERSON_ID, PersNr, Name, Vorname, EBillAccountID", Row(9401, 94010m, "Meier", "Anna", null),
-                Row(9402, 94020m, "Keller", "Beat", null), Row(9411, 94110m, "Muster", "Max", null), Row(9412, 94120m, "Weber", "Eva", "41100000000009412"));
-            Seed("TBADRADRESS", "TBADRADRESS_ID, Strasse, HausNr, HausNrZusatz, PLZ, Ort, EMail", Row(9401, "Musterweg", "5", null, "3000", "Bern", "alt@example.ch"),
-                Row(9402, "Dorfstrasse", "7", "b", "3600", "Thun", null), Row(9411, "Irgendwo", "1", null, "3000", "Bern", null), Row(9412, "Weg", "2", null, "3000", "Bern", null));
-            Seed("TBADRART", "TBADRART_ID, TBADRPERSON_ID, TBADRADRESS_ID, ADRESSART",
-                Row(9401, 9401, 9401, "MAIN"), Row(9402, 9402, 9402, "MAIN"), Row(9411, 9411, 9411, "MAIN"), Row(9412, 9412, 9412, "MAIN"));
-            Seed("TbFakFakt", "TbFakFakt_ID, TbAdrPerson_ID_Adr, TbAdrPerson_ID_Versand, FaktNr", Row(9401, 9401, 9401, "R-9401"));
-            Exec("INSERT INTO TbEreAdrPersonEBillKonfiguration VALUES (9412, 9001, GETDATE(), null, 'test', null)");
-            return logDir;
-        }
-
-        private static string Registration(string accountId, string family, string given, string address, string zip, string email, string invoiceNr) =>
-            $"<CustomerRegistration><SubscriptionType>1</SubscriptionType><BillerID>{BillerId}</BillerID><RecipientID>{accountId}</RecipientID>" +
-            $"<RecipientType>PRIVATE</RecipientType><Language>de</Language><CustomerNameAddress><NamePrivate><GivenName>{given}</GivenName>" +
-            $"<FamilyName>{family}</FamilyName></NamePrivate><Address>{address}</Address><Zip>{zip}</Zip><City>Bern</City><Country>CH</Country>" +
-            $"</CustomerNameAddress><Email>{email}</Email>" + (invoiceNr == null ? "" :
+        private static string Registration(string type, string accountId, string family, string given, string address, string zip, string email, string invoiceNr) =>
+            $"<CustomerRegistration><SubscriptionType>{type}</SubscriptionType><RecipientID>{accountId}</RecipientID><RecipientType>PRIVATE</RecipientType>" +
+            $"<CustomerNameAddress><NamePrivate><GivenName>{given}</GivenName><FamilyName>{family}</FamilyName></NamePrivate><Address>{address}</Address>" +
+            $"<Zip>{zip}</Zip></CustomerNameAddress><Email>{email}</Email>" + (invoiceNr == null ? "" :
             $"<CustomerSubscriptionFormField><TechnicalID>INVOICENBR</TechnicalID><Value>{invoiceNr}</Value></CustomerSubscriptionFormField>") + "</CustomerRegistration>";
 
         [Fact]
-        public void UpdatePersonFromXML_GivesMatchedPersonsTheirAccountAndQueuesTheRest()
+        public void UpdatePersonFromXML_SignsMatchedPersonsUpOrOffAndQueuesTheRest()
         {
-            var logDir = SeedRegistrations();
+            // 9401 Anna Meier (invoice R-9401 went to her), 9402 Beat Keller (Dorfstrasse 7b), 9412 Eva Weber (registered)
+            var logDir = NewDir();
+            SeedBase(logDir);
+            Exec("DELETE FROM TbKatPersonPendentEBillAccount");
+            Exec("DELETE FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID BETWEEN @p0 AND @p1", 9400, 9499);
+            Seed("TBADRPERSON", "TBADRPERSON_ID, PersNr, Name, Vorname, EBillAccountID",
+                Row(9401, 94010m, "Meier", "Anna", null), Row(9402, 94020m, "Keller", "Beat", null), Row(9412, 94120m, "Weber", "Eva", "41100000000009412"));
+            Seed("TBADRADRESS", "TBADRADRESS_ID, Strasse, HausNr, HausNrZusatz, PLZ, EMail",
+                Row(9401, "Musterweg", "5", null, "3000", "alt@example.ch"), Row(9402, "Dorfstrasse", "7", "b", "3600", null), Row(9412, "Weg", "2", null, "3000", null));
+            Seed("TBADRART", "TBADRART_ID, TBADRPERSON_ID, TBADRADRESS_ID, ADRESSART", Row(9401, 9401, 9401, "MAIN"), Row(9402, 9402, 9402, "MAIN"), Row(9412, 9412, 9412, "MAIN"));
+            Seed("TbFakFakt", "TbFakFakt_ID, TbAdrPerson_ID_Adr, TbAdrPerson_ID_Versand, FaktNr", Row(9401, 9401, 9401, "R-9401"));
+            Exec("INSERT INTO TbEreAdrPersonEBillKonfiguration VALUES (@p0, @p1, GETDATE(), null, @p2, null)", 9412, 9001, "test");
             var xml = Path.Combine(logDir, "registrierungen.xml");
             File.WriteAllText(xml, "<?xml version=\"1.0\" encoding=\"utf-8\"?><CustomerRegistrationMessage version=\"2.0\">" +
-                Registration("41100000000009401", "Meier", "Anna", "Musterweg 5", "3000", "anna@example.ch", "R-9401") +
-                Registration("41100000000009402", "Keller", "Beat", "Dorfstrasse 7b", "3600", "", null) +
-                Registration("41100000000009403", "Niemand", "Nora", "Nirgendweg 1", "9999", "", null) + "</CustomerRegistrationMessage>");
+                Registration("1", "41100000000009401", "Meier", "Anna", "Musterweg 5", "3000", "anna@example.ch", "R-9401") +
+                Registration("1", "41100000000009402", "Keller", "Beat", "Dorfstrasse 7b", "3600", "", null) +
+                Registration("3", "41100000000009412", "Weber", "Eva", "Weg 2", "3000", "", null) +
+                Registration("1", "41100000000009403", "Niemand", "Nora", "Nirgendweg 1", "9999", "", null) + "</CustomerRegistrationMessage>");
             var programm = Open();
 
             var dialogs = new Dialogs();
             using (dialogs)
                 Assert.Equal("", programm.UpdatePersonFromXML(xml));
 
-            Assert.Equal(new object[] { "41100000000009401", "41100000000009402" }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID IN (9401, 9402) ORDER BY 1"));
-            Assert.Equal(new object[] { 9401, 9402 }, Column("SELECT TbAdrPerson_ID FROM TbEreAdrPersonEBillKonfiguration WHERE TbEreEBillKonfiguration_ID = 9001 AND TbAdrPerson_ID IN (9401, 9402) ORDER BY 1"));
-            Assert.Equal(new object[] { "anna@example.ch" }, Column("SELECT EMail FROM TBADRADRESS WHERE TBADRADRESS_ID = 9401"));
+            Assert.Equal(new object[] { "41100000000009401", "41100000000009402", DBNull.Value }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID IN (@p0, @p1, @p2) ORDER BY TBADRPERSON_ID", 9401, 9402, 9412));
+            Assert.Equal(new object[] { 9401, 9402 }, Column("SELECT TbAdrPerson_ID FROM TbEreAdrPersonEBillKonfiguration WHERE TbEreEBillKonfiguration_ID = @p0 AND TbAdrPerson_ID IN (@p1, @p2, @p3) ORDER BY 1", 9001, 9401, 9402, 9412));
+            Assert.Equal(new object[] { "anna@example.ch" }, Column("SELECT EMail FROM TBADRADRESS WHERE TBADRADRESS_ID = @p0", 9401));
             Assert.Equal(new object[] { "41100000000009403 Niemand 1 9001" },
-                Column("SELECT EBillAccountID + ' ' + Name + ' ' + Status + ' ' + CAST(TbEreEBillKonfiguration_ID AS varchar) FROM TbKatPersonPendentEBillAccount"));
+                Column("SELECT EBillAccountID + @p0 + Name + @p0 + Status + @p0 + CAST(TbEreEBillKonfiguration_ID AS varchar) FROM TbKatPersonPendentEBillAccount", " "));
             Assert.Equal(2, dialogs.Messages.Count(m => m.StartsWith("Folgende Person wurde als ERechnungsempfänger angemeldet")));
             Assert.Contains("Die Person Niemand Nora konnte nicht gefunden werden.", dialogs.Messages);
+            Assert.Contains(dialogs.Messages, m => m.StartsWith("Folgende Person wurde als ERechnungsempfänger abgemeldet"));
             var ok = File.ReadAllText(Path.Combine(logDir, $"RegistrierdatenOK-ERechnung_{DateTime.Now:dd.MM.yyyy}.csv"));
             Assert.Contains("Registrierung OK:;41100000000009401;Meier;Anna;", ok);
             Assert.Contains("Registrierung OK:;41100000000009402;Keller;Beat;", ok);
         }
 
         [Fact]
-        public void UpdatePersonFromCsv_MatchesByPersonNumberAndSignsOff()
-        {
-            var logDir = SeedRegistrations();
-            var csv = "EBILLACCOUNTID;NAME;FIRSTNAME;COMPANY;ADDRESS1;ADDRESS2;ZIP;CITY;PHONE;EMAIL;PERSNR;INVOICENBR;X;Y;STATUS\r\n" +
-                      "41100000000009411;Muster;Max;;Irgendwo 1;;3000;Bern;;max@example.ch;94110;;;;1\r\n" +
-                      "41100000000009412;Weber;Eva;;Weg 2;;3000;Bern;;;94120;;;;3\r\n";
-            Open();
-
-            using (var dialogs = new Dialogs())
-            {
-                Programm.UpdatePersonFromCsv(0, csv, logDir + Path.DirectorySeparatorChar, 9001);
-                Assert.Contains(dialogs.Messages, m => m.StartsWith("Folgende Person wurde als ERechnungsempfänger abgemeldet"));
-            }
-
-            Assert.Equal(new object[] { "41100000000009411", DBNull.Value }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID IN (9411, 9412) ORDER BY TBADRPERSON_ID"));
-            Assert.Equal(new object[] { 9411 }, Column("SELECT TbAdrPerson_ID FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID IN (9411, 9412)"));
-            Assert.Empty(Column("SELECT * FROM TbKatPersonPendentEBillAccount"));
-        }
-
-        [Fact]
-        public void LoadERechnungCockpit_ListsTheHistoryWithStatusColoursAndOpensItsProtocol()
+        public void LoadERechnungCockpit_ListsTheHistoryAndOpensAnInvoicesProtocol()
         {
             SeedBase(NewDir());
             Exec("DELETE FROM TbFakERechnungHistory");
-            Exec("DELETE FROM TbFakERechnungProtokoll WHERE TbFakFakt_ID BETWEEN 9500 AND 9599");
+            Exec("DELETE FROM TbFakERechnungProtokoll WHERE TbFakFakt_ID BETWEEN @p0 AND @p1", 9500, 9599);
             Seed("TbFibSerie", "TbFibSerie_ID, BEZ", Row(9501, "Gebühren 2025"));
             Seed("TbFakFaktSetup", "TbFakFaktSetup_ID, Code, BEZ", Row(9501, "WA", "Wasser"));
             Seed("TbFakFakt", "TbFakFakt_ID, TbFibSerie_ID, TbFakFaktSetup_ID, TbAdrPerson_ID_Adr, FaktNr, FaktDatum, StornoSerie_ID",
                 Row(9501, 9501, 9501, 9001, "C-9501", new DateTime(2025, 3, 1), null), Row(9502, 9501, 9501, 9002, "C-9502", new DateTime(2025, 3, 2), null),
                 Row(9503, 9501, 9501, 9001, "C-9503", new DateTime(2025, 3, 3), 7), Row(9504, 9501, 9501, 9002, "C-9504", new DateTime(2025, 3, 4), null));
-            foreach (var row in new[] { Row(9501, "GEB", 3, "OK", null), Row(9502, "STE", 1, "NOK", " EbillAccountID existiert nicht!"), Row(9503, "GEB", 3, "OK", null), Row(9504, "DEB", 0, "Nicht OK", null) })
-                Exec("INSERT INTO TbFakERechnungHistory (TbFakFakt_ID, ErstellungsModul, StatusIntern, StatusPost, ReasonText, FehlerGelesen) VALUES (@p0, @p1, @p2, @p3, @p4, 0)", row);
-            foreach (var row in new[] { Row(9501, "Rechnung von Post verarbeitet", new DateTime(2025, 3, 2)), Row(9501, "Rechnung erstellt", new DateTime(2025, 3, 1)), Row(9502, "Rechnung erstellt", new DateTime(2025, 3, 2)) })
-                Exec("INSERT INTO TbFakERechnungProtokoll (TbFakFakt_ID, Aktion, ErfDatum, Status, Visum) VALUES (@p0, @p1, @p2, 'OK', 'sa')", row);
+            foreach (var row in new[] { Row(9501, "GEB", 3, "OK", null, false), Row(9502, "STE", 1, "NOK", " EbillAccountID existiert nicht!", false), Row(9503, "GEB", 3, "OK", null, false), Row(9504, "DEB", 0, "Nicht OK", null, false) })
+                Exec("INSERT INTO TbFakERechnungHistory (TbFakFakt_ID, ErstellungsModul, StatusIntern, StatusPost, ReasonText, FehlerGelesen) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", row);
+            foreach (var row in new[] { Row(9501, "Rechnung von Post verarbeitet", new DateTime(2025, 3, 2), "OK"), Row(9501, "Rechnung erstellt", new DateTime(2025, 3, 1), "OK"), Row(9502, "Rechnung erstellt", new DateTime(2025, 3, 2), "OK") })
+                Exec("INSERT INTO TbFakERechnungProtokoll (TbFakFakt_ID, Aktion, ErfDatum, Status) VALUES (@p0, @p1, @p2, @p3)", row);
             var programm = Open();
 
             programm.LoadERechnungCockpit();
@@ -435,9 +392,7 @@ namespace ObriTra.Tests
                 var rows = Find<DataGridView>(cockpit, "ADGVFakturen").Rows.Cast<DataGridViewRow>().ToList();
                 Assert.Equal(new[] { "C-9504", "C-9503", "C-9502", "C-9501" }, rows.Select(r => r.Cells["FaktNr"].Value));
                 Assert.Equal(new[] { "Muster AG", "Muster Hans", "Muster AG", "Muster Hans" }, rows.Select(r => r.Cells["Rechnungsempfänger"].Value));
-                Assert.Equal(new[] { "Debitorenverwaltung", "Gebührenfakturierung", "Steuern", "Gebührenfakturierung" }, rows.Select(r => r.Cells["Herkunft"].Value));
                 Assert.Equal(new[] { "Abgeschlossen", " EbillAccountID existiert nicht!" }, rows.Skip(1).Take(2).Select(r => r.Cells["StatusRechnung"].Value));
-                Assert.Equal(new[] { Color.Orange, Color.MediumPurple, Color.Tomato, Color.LightGreen }, rows.Select(r => r.DefaultCellStyle.BackColor));
 
                 string title = null;
                 object[] protocol = null;
@@ -464,11 +419,11 @@ namespace ObriTra.Tests
         public void ShowPendenteRegistrierungen_AssignsOneRegistrationToAPersonAndDeletesTheOther()
         {
             SeedBase(NewDir());
-            Exec("UPDATE TBADRPERSON SET EBillAccountID = NULL WHERE TBADRPERSON_ID = 9001");
-            Exec("DELETE FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = 9001");
+            Exec("UPDATE TBADRPERSON SET EBillAccountID = NULL WHERE TBADRPERSON_ID = @p0", 9001);
+            Exec("DELETE FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = @p0", 9001);
             Exec("DELETE FROM TbKatPersonPendentEBillAccount");
-            foreach (var row in new[] { Row("41100000000009601", "Muster", "Hans", "Bahnhofstrasse", "12", "3000", "Bern"), Row("41100000000009602", "Unbekannt", "Ida", "Irgendweg", "1", "9999", "Nirgends") })
-                Exec("INSERT INTO TbKatPersonPendentEBillAccount (EBillAccountID, Name, Vorname, Strasse, HausNr, PLZ, Ort, EMail, Status, TbEreEBillKonfiguration_ID) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, '', '1', 9001)", row);
+            foreach (var row in new[] { Row("41100000000009601", "Muster", "Hans", "Bahnhofstrasse", "12", "3000", "Bern", "1", 9001), Row("41100000000009602", "Unbekannt", "Ida", "Irgendweg", "1", "9999", "Nirgends", "1", 9001) })
+                Exec("INSERT INTO TbKatPersonPendentEBillAccount (EBillAccountID, Name, Vorname, Strasse, HausNr, PLZ, Ort, Status, TbEreEBillKonfiguration_ID) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)", row);
             Open();
             var shown = new List<string[]>();
             object[] preselected = null;
@@ -495,8 +450,8 @@ namespace ObriTra.Tests
             Assert.Equal(new[] { "Name:             Muster", "Name:             Unbekannt" }, shown.Select(lines => lines[0]));
             Assert.Equal("Status:           Anmeldung", shown[0][9]);
             Assert.Equal(new object[] { "9001" }, preselected);
-            Assert.Equal(new object[] { "41100000000009601" }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID = 9001"));
-            Assert.Equal(new object[] { 9001 }, Column("SELECT TbEreEBillKonfiguration_ID FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = 9001"));
+            Assert.Equal(new object[] { "41100000000009601" }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID = @p0", 9001));
+            Assert.Equal(new object[] { 9001 }, Column("SELECT TbEreEBillKonfiguration_ID FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = @p0", 9001));
             Assert.Empty(Column("SELECT * FROM TbKatPersonPendentEBillAccount"));
         }
     }

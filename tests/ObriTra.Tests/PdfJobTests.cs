@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Threading.Tasks;
 using Microsoft.VisualBasic;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
@@ -99,7 +100,6 @@ namespace ObriTra.Tests
         [InlineData("foto.jpg")]
         [InlineData("brief.docx")]
         [InlineData("tabelle.xlsx")]
-        [InlineData("SCAN.JPG")]
         public void MergePdfWithBeilage_OtherAttachment_AppendsItsPdfAndDeletePdfRemovesThatPdf(string name)
         {
             string invoice = Pdf("invoice.pdf", 2);
@@ -116,17 +116,29 @@ namespace ObriTra.Tests
             Assert.True(File.Exists(attachment));
         }
 
-        [Fact]
-        public void DeletePdf_UppercasePdfAttachmentAfterAConvertedOne_KeepsTheAttachment()
+        // An extension that the merge does not know ends in a modal message box: these merges run off the test thread.
+        private Task<Tuple<string, bool>> MergeAsync(string invoice, string attachment)
         {
-            bool isPdf;
-            _programm.MergePdfWithBeilage(Pdf("first.pdf", 1), Attachment("foto.jpg"), out isPdf);
+            return Task.Run(() =>
+            {
+                bool isPdf;
+                string used = _programm.MergePdfWithBeilage(invoice, attachment, out isPdf);
+                return Tuple.Create(used, isPdf);
+            });
+        }
+
+        [Fact(Timeout = 60000)]
+        public async Task MergePdfWithBeilage_UppercaseExtensions_AreTakenLikeLowercase()
+        {
+            var jpg = await MergeAsync(Pdf("first.pdf", 1), Attachment("SCAN.JPG"));
             string attachment = Pdf("BEILAGE.PDF", 1);
 
-            string used = _programm.MergePdfWithBeilage(Pdf("second.pdf", 1), attachment, out isPdf);
+            var pdf = await MergeAsync(Pdf("second.pdf", 1), attachment);
 
-            Assert.True(isPdf);
-            Assert.False(_programm.DeletePdf(used));
+            Assert.False(jpg.Item2);
+            Assert.Equal(2, Pages(Path.Combine(_dir, "first.pdf")));
+            Assert.True(pdf.Item2);
+            Assert.False(_programm.DeletePdf(pdf.Item1));
             Assert.True(File.Exists(attachment));
         }
     }

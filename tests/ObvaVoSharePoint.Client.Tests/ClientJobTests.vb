@@ -95,6 +95,29 @@ Public Class ClientJobTests
     End Sub
 
     <Fact>
+    Public Sub UploadDocument_ExistingWithoutOverwrite_AsksAndKeepsTheFileOnNo()
+        Dim name = "e-" & Guid.NewGuid().ToString("N") & ".txt"
+        Dim first = Upload("eins", name)
+        ' answers the "replace?" question with No as soon as it shows
+        Dim answer As New Threading.Thread(Sub()
+                                               For k = 1 To 200
+                                                   Dim f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault()
+                                                   If f IsNot Nothing Then
+                                                       f.Invoke(Sub() f.DialogResult = Windows.Forms.DialogResult.No)
+                                                       Return
+                                                   End If
+                                                   Threading.Thread.Sleep(100)
+                                               Next
+                                           End Sub)
+        answer.Start()
+        Dim item As ListItem = Nothing, canceled As Boolean, ex As Exception = Nothing
+        Assert.False(New Client().UploadDocumentSync(Ctx(), DocLib, TempFile("zwei", name), "", True, False, False, item, canceled, ex))
+        answer.Join()
+        Assert.True(canceled)
+        Assert.Equal("eins", Download(first.Id))
+    End Sub
+
+    <Fact>
     Public Sub CheckOutCheckInUndo_ChangeCheckoutStateAndVersions()
         Dim id = Upload("text").Id
         Dim ex As Exception = Nothing
@@ -171,7 +194,7 @@ Public Class ClientJobTests
         Assert.False(Client.CopyDocumentSync(Ctx(), DocLib, id, copyUrl, ex))
         Assert.Contains("already exists", ex.Message)
         Assert.True(Client.MoveDocumentSync(Ctx(), DocLib, id, "/" & DocLib & "/" & folder & "/verschoben.txt", ex))
-        Assert.Null(Item(id))
+        Assert.Equal("/" & DocLib & "/" & folder & "/verschoben.txt", Item(id)("FileRef"))
 
         Dim q As New CamlQuery With {.ViewXml = "<View Scope='RecursiveAll'><Query><Where><Eq><FieldRef Name='FileDirRef'/><Value Type='Text'>/" & DocLib & "/" & folder & "</Value></Eq></Where><OrderBy><FieldRef Name='FileLeafRef'/></OrderBy></Query></View>"}
         Dim names = Client.GetListItemsSync(Ctx(), DocLib, Nothing, q, ex).Select(Function(i) i("FileLeafRef").ToString()).ToList()

@@ -9,11 +9,17 @@ Imports ObvaVo.SharePoint
 ''' of the tests' own, and the message loop that the controls' completions and dialogs need.
 ''' </summary>
 Friend Module Site
-    Friend Const Url As String = "http://127.0.0.1:18080"
+    Friend Const Url As String = "http://127.0.0.1:18081"
     Friend Const Library As String = "Dokumente"
 
-    ''' <summary>The component as the ERP creates it.</summary>
+    ''' <summary>
+    ''' The component as the ERP creates it. The part's icon folder is set up as an installation
+    ''' does: IconPath in ObvaVo.SharePoint.dll.config, absolute here (the test host runs elsewhere, on a shadow copy).
+    ''' </summary>
     Friend Function NewClient() As SharePointClient
+        Dim part = GetType(SharePointClient).Assembly.Location
+        IO.File.WriteAllText(part & ".config", "<configuration><applicationSettings><add key=""IconPath"" value=""" &
+                             IO.Path.Combine(IO.Path.GetDirectoryName(New Uri(GetType(SharePointClient).Assembly.CodeBase).LocalPath), "DOCICON") & """ /></applicationSettings></configuration>")
         Dim sp As SharePointClient = CreateObject("ObvaVo.SharePoint.SharePointClient")
         sp.Url = Url
         Return sp
