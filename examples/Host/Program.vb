@@ -20,6 +20,8 @@ Module Program
                 Console.WriteLine("Error: " & ex.Message)
             End Try
         Next
+        ' Forms a job left open (shown modeless, as inside the ERP) run until closed.
+        If Application.OpenForms.Count > 0 Then Application.Run(Application.OpenForms(0))
         Return 0
     End Function
 

@@ -21,5 +21,13 @@ namespace Zuby.ADGV
             base.OnColumnAdded(e);
             e.Column.SortMode = FilterAndSortEnabled ? DataGridViewColumnSortMode.Automatic : DataGridViewColumnSortMode.NotSortable;
         }
+
+        // Mono's DataGridView raises no RowsAdded for data-bound rows (.NET's does); the forms colour rows there.
+        protected override void OnDataBindingComplete(DataGridViewBindingCompleteEventArgs e)
+        {
+            base.OnDataBindingComplete(e);
+            if (e.ListChangedType == System.ComponentModel.ListChangedType.Reset && Rows.Count > 0)
+                OnRowsAdded(new DataGridViewRowsAddedEventArgs(0, Rows.Count));
+        }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
@@ -393,6 +394,7 @@ namespace ObriTra.Tests
                 Assert.Equal(new[] { "C-9504", "C-9503", "C-9502", "C-9501" }, rows.Select(r => r.Cells["FaktNr"].Value));
                 Assert.Equal(new[] { "Muster AG", "Muster Hans", "Muster AG", "Muster Hans" }, rows.Select(r => r.Cells["Rechnungsempfänger"].Value));
                 Assert.Equal(new[] { "Abgeschlossen", " EbillAccountID existiert nicht!" }, rows.Skip(1).Take(2).Select(r => r.Cells["StatusRechnung"].Value));
+                Assert.Equal(new[] { Color.Orange, Color.MediumPurple, Color.Tomato, Color.LightGreen }, rows.Select(r => r.DefaultCellStyle.BackColor));
 
                 string title = null;
                 object[] protocol = null;

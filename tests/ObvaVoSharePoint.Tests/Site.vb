@@ -9,7 +9,7 @@ Imports ObvaVo.SharePoint
 ''' of the tests' own, and the message loop that the controls' completions and dialogs need.
 ''' </summary>
 Friend Module Site
-    Friend Const Url As String = "http://127.0.0.1:18081"
+    Friend Const Url As String = "http://127.0.0.1:18080"
     Friend Const Library As String = "Dokumente"
 
     ''' <summary>

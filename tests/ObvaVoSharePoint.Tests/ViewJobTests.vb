@@ -87,10 +87,10 @@ Public Class ViewJobTests
         Upload(sp, name)
         Dim v = FilledView()
         Menu(v, name, "Auschecken")
-        WaitFor(Function() Row(v, name).ImageKey = "checkedoutICtxt.gif")
+        WaitFor(Function() Row(v, name)?.ImageKey = "checkedoutICtxt.gif")
         Assert.NotEqual("", Row(v, name).SubItems(3).Text)
         Menu(v, name, "Einchecken")
-        WaitFor(Function() Row(v, name).ImageKey = "ICtxt.gif")
+        WaitFor(Function() Row(v, name)?.ImageKey = "ICtxt.gif")
         Assert.Equal("", Row(v, name).SubItems(3).Text)
     End Sub
 
