@@ -5,8 +5,8 @@
 -- four invoices for the cockpit.
 INSERT INTO TBGMXGLOBAL (CODEKEY, Inhalt) VALUES ('KAT_DBUPDATE', '723'), ('KAT_Gemeindename', 'Gemeinde Muster'),
   ('EWK_GEMEINDENAME', 'Musterdorf'), ('EWK_GEMEINDEPLZ', '3999'), ('KAT_ERechnung_Biller_ID', '41101000001234567'),
-  ('KAT_ERechnung_LogPath', '/tmp'), ('GMX_DMSTABLENAME_ISGMXDATEI', '1');
-INSERT INTO TbEreEBillKonfiguration (TbEreEBillKonfiguration_ID, BillerID, XML_Pfad_NG, Log_Pfad_NG, Aktiv) VALUES (1, '41101000001234567', '/tmp', '/tmp', 1);
+  ('KAT_ERechnung_LogPath', '/tmp/'), ('GMX_DMSTABLENAME_ISGMXDATEI', '1');
+INSERT INTO TbEreEBillKonfiguration (TbEreEBillKonfiguration_ID, BillerID, XML_Pfad_NG, Log_Pfad_NG, Aktiv) VALUES (1, '41101000001234567', '/tmp', '/tmp/', 1);
 
 -- persons: 1 Hans Muster (main and tax address), 2 Muster AG (main and invoice address)
 INSERT INTO TBADRPERSON (TbAdrPerson_ID, PersNr, Anrede, Name, Vorname, EBillAccountID) VALUES

@@ -5,9 +5,10 @@ Module Program
 
     Function Main(args As String()) As Integer
         If args.Length < 1 Then
-            Console.WriteLine("usage: Host.exe script.txt")
+            Console.WriteLine("usage: Host.exe script.txt [--confirm]")
             Return 2
         End If
+        If args.Contains("--confirm") Then ConfirmMessageBoxes()
         For Each raw In IO.File.ReadAllLines(args(0))
             Dim line = raw.Trim()
             If line = "" OrElse line.StartsWith("'") Then Continue For
@@ -59,6 +60,21 @@ Module Program
                 End If
             End If
         End If
+    End Sub
+
+    ' --confirm: the user of the ERP answers each message box a job shows with its default button.
+    Private Sub ConfirmMessageBoxes()
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.Modal AndAlso f.GetType().FullName.Contains("MessageBox") Then
+                                       Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)
+                                       Console.WriteLine("MessageBox: " & If(text, f.Text).ToString())
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
     End Sub
 
     Private Sub Show(o As Object)
