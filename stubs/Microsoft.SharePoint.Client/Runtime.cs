@@ -19,7 +19,7 @@ namespace Microsoft.SharePoint.Client
     /// <summary>Thrown by SaveBinaryDirect when the file exists and overwrite is False.</summary>
     public class ClientRequestException : Exception
     {
-        public ClientRequestException(string message) : base(message) { }
+        internal ClientRequestException(string message) : base(message) { }
     }
 
     public class ClientRuntimeContext

@@ -49,6 +49,7 @@ static class Program
                 new NpgsqlCommand($"DROP DATABASE IF EXISTS \"{pg}\" WITH (FORCE)", c).ExecuteNonQuery();
                 new NpgsqlCommand($"CREATE DATABASE \"{pg}\" TEMPLATE template0 ENCODING 'UTF8'", c).ExecuteNonQuery();
             }
+            Names.Loading = true;
             using (var c = new NpgsqlConnection(Conn(pg) + ";Pooling=false;Application Name=setup"))
             {
                 c.Open();
@@ -63,6 +64,7 @@ static class Program
                             if (!exec.Run(new() { st }, null, new TokenWriter(), false) && !(exec.LastState == "42P07" && MergeTable(exec, st)))
                                 Console.Error.WriteLine($"{f}: {exec.LastError}");
             }
+            Names.Loading = false;
             Created.Add(pg);
             return pg;
         }
@@ -285,13 +287,21 @@ class Executor
     }
 }
 
-/// <summary>PostgreSQL folds unquoted names to lower case; result columns get back the spelling last seen in the SQL.</summary>
+/// <summary>PostgreSQL folds unquoted names to lower case; result columns get back the spelling last seen in the SQL
+/// of this connection (each runs on its own thread, so other connections don't change it), else in the db files.</summary>
 static class Names
 {
-    static readonly System.Collections.Concurrent.ConcurrentDictionary<string, string> Seen = new();
+    static readonly System.Collections.Concurrent.ConcurrentDictionary<string, string> Loaded = new();
+    [ThreadStatic] static Dictionary<string, string> _session;
+    [ThreadStatic] public static bool Loading;
     public static void Learn(string sql)
     {
-        foreach (Match m in Regex.Matches(sql, @"\b[A-Za-z_][\w]*\b")) if (m.Value.Any(char.IsUpper)) Seen[m.Value.ToLowerInvariant()] = m.Value;
+        IDictionary<string, string> seen = Loading ? Loaded : _session ??= new();
+        foreach (Match m in Regex.Matches(sql, @"\b[A-Za-z_][\w]*\b")) if (m.Value.Any(char.IsUpper)) seen[m.Value.ToLowerInvariant()] = m.Value;
     }
-    public static string Spelling(string name) => Seen.TryGetValue(name, out var s) ? s : name;
+    public static string Spelling(string name)
+    {
+        if (_session != null && _session.TryGetValue(name, out var s)) return s;
+        return Loaded.TryGetValue(name, out s) ? s : name;
+    }
 }

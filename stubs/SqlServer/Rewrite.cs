@@ -19,19 +19,15 @@ static class Rewrite
 
     public static readonly List<(string Name, Func<string, string> Apply)> Rules = new()
     {
-        ("WITH (NOLOCK) hints", Re(@"\bWITH\s*\(\s*NOLOCK\s*\)|\(\s*NOLOCK\s*\)", " ")),
         ("dbo. and database prefixes", s => Re(@"\b(?:\w+\.)?dbo\.", "")(Re(@"\btempdb\.\w*\.(\w+)", "tempdb_$1")(s))),
         ("## global and # local temp tables", s => Re(@"\bCREATE\s+TABLE\s+_tt_", "CREATE TEMP TABLE _tt_")(
             Re(@"\bINTO\s+_tt_", "INTO TEMP _tt_")(Re(@"(?<![\w#])#(\w+)", "_tt_$1")(Re(@"##(\w+)", "_gtt_$1")(s))))),
         ("a number glued to a keyword (5And)", Re(@"(?<![\w.\u0001])(\d+(?:\.\d+)?)(?![xX][0-9a-fA-F])(?=[A-Za-z_])", "$1 ")),
-        ("@@IDENTITY", Re(@"@@IDENTITY\b", "scope_identity()")),
-        ("CONVERT(type, x[, style])", Convert),
+        ("CONVERT(type, x), CONVERT(datetime, x, style)", Convert),
         ("CREATE TABLE types", CreateTable),
-        ("types", s => Re(@"\b(n?varchar)\s*\(\s*max\s*\)|\bntext\b", "text")(Re(@"\bvarbinary\s*(\(\s*(\d+|max)\s*\))?|\bimage\b(?=\s*[,)])", "bytea")(
-            Re(@"\b(small)?datetime2?\b(\s*\(\s*\d\s*\))?", "timestamp")(Re(@"\bnvarchar\b", "varchar")(Re(@"\bnchar\b", "char")(
-            Re(@"\bbit\b", "boolean")(Re(@"\btinyint\b", "smallint")(Re(@"\bmoney\b", "numeric(19,4)")(Re(@"\buniqueidentifier\b", "uuid")(s)))))))))),
+        ("types", s => Re(@"\bvarchar\s*\(\s*max\s*\)", "text")(Re(@"\bvarbinary\s*(\(\s*(\d+|max)\s*\))?", "bytea")(
+            Re(@"\bdatetime\b", "timestamp")(Re(@"\bbit\b", "boolean")(s))))),
         ("CHAR(n) function", CharFunction),
-        ("date parts as words", Re(@"\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',")),
         ("UPDATE alias SET … FROM table alias JOIN …", UpdateFrom),
         ("DELETE without FROM", Re(@"^(\s*)DELETE\s+(?!FROM\b)(?=\w+\s*(WHERE\b|$))", "$1DELETE FROM ")),
         ("alias = expr in select lists", AliasEquals),
@@ -217,8 +213,7 @@ static class Rewrite
             var args = Items(s, open + 1, close).Select(x => s[x.a..x.b].Trim()).ToList();
             string type = args[0], repl;
             if (args.Count < 3) repl = $"CAST({args[1]} AS {type})";
-            else if (Regex.IsMatch(type, @"date", I)) repl = $"tsql_todate(CAST({args[1]} AS text), {args[2]})";
-            else repl = $"CAST(tsql_datestr({args[1]}, {args[2]}) AS {type})";
+            else repl = $"tsql_todate(CAST({args[1]} AS text), {args[2]})";
             s = s[..m.Index] + repl + s[(close + 1)..];
         }
         return s;

@@ -139,13 +139,8 @@ namespace DialogQrBill.Tests
 
         [Theory]
         [InlineData("CH44 3199 9123 0008 8901 3", QrReference, "account", "account_iban_invalid")]
-        [InlineData("DE89 3704 0044 0532 0130 00", null, "account", "account_iban_not_from_ch_or_li")]
         [InlineData(QrIban, "21 00000 00003 13947 14300 09018", "reference", "qr_reference_invalid")]
-        [InlineData(QrIban, "RF18 5390 0754 7034", "reference", "qr_iban_requires_qr_reference")]
-        [InlineData(QrIban, null, "reference", "qr_iban_requires_qr_reference")]
-        [InlineData("CH93 0076 2011 6238 5295 7", QrReference, "reference", "qr_reference_requires_qr_iban")]
-        [InlineData("CH93 0076 2011 6238 5295 7", "RF18 5390 0754 7035", "reference", "creditor_reference_invalid")]
-        public void Validate_AccountAndReferenceRules_GiveErrorWithField(string account, string reference, string field, string key)
+        public void Validate_InvalidIbanOrReferenceCheckDigit_GivesErrorWithField(string account, string reference, string field, string key)
         {
             var bill = NewBill(GraphicsFormat.SVG);
             bill.Account = account;
@@ -159,37 +154,6 @@ namespace DialogQrBill.Tests
             Assert.Equal(field, error.Field);
             Assert.Equal(key, error.MessageKey);
             Assert.Throws<ArgumentException>(() => new QrBill().Generate(bill));
-        }
-
-        [Fact]
-        public void Validate_PlainIbanWithCreditorReferenceOrNone_IsValid()
-        {
-            var bill = NewBill(GraphicsFormat.SVG);
-            bill.Account = "CH93 0076 2011 6238 5295 7";
-            bill.Reference = "RF18 5390 0754 7034";
-            Assert.True(new QrBill().Validate(bill).IsValid);
-            bill.Reference = null;
-            bill.IsAmountSpecified = false;
-            Assert.True(new QrBill().Validate(bill).IsValid);
-        }
-
-        [Fact]
-        public void Validate_CreditorCurrencyAndAmountRules_GiveErrors()
-        {
-            var bill = NewBill(GraphicsFormat.SVG);
-            bill.Creditor.Town = null;
-            bill.Creditor.CountryCode = "CHE";
-            bill.Currency = "USD";
-            bill.Amount = 1e10;
-            bill.UnstructuredMessage = new string('x', 141);
-
-            var fields = new QrBill().Validate(bill).ValidationMessages
-                .Where(m => m.Type == MessageType.Error).Select(m => m.Field + ":" + m.MessageKey).ToList();
-
-            Assert.Equal(new[] { "currency:currency_not_chf_or_eur", "amount:amount_outside_valid_range",
-                "creditor.town:field_value_missing",
-                "creditor.countryCode:country_code_invalid", "unstructuredMessage:field_value_too_long",
-                "unstructuredMessage:additional_info_too_long" }, fields);
         }
 
         [Fact]

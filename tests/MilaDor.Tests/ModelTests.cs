@@ -1,17 +1,12 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Text;
-using System.Xml;
-using System.Xml.Linq;
-using System.Xml.Serialization;
 using MilaDor.Program;
 using Xunit;
-using P09 = MilaDor.pain001_009;
 
 namespace MilaDor.Tests
 {
-    // The pain.001.001.09 final form and the reading of a camt.054.001.04 bank file, which need no database.
+    // The reading of a camt.054.001.04 bank file (its ESR credits), which needs no database.
     public class ModelTests
     {
         private static string TempFile(string text)
@@ -19,72 +14,6 @@ namespace MilaDor.Tests
             var path = Path.Combine(Path.GetTempPath(), "milador-" + Guid.NewGuid().ToString("N") + ".xml");
             File.WriteAllText(path, text);
             return path;
-        }
-
-        [Fact]
-        public void Pain001V09_WrittenAsFibPain001_09Does_HasSchemaRootAndNoTypeAttribute()
-        {
-            var strd = new P09.StructuredRemittanceInformation16_pain001_ch
-            {
-                CdtrRefInf = new P09.CreditorReferenceInformation2
-                {
-                    Tp = new P09.CreditorReferenceType2 { CdOrPrtry = new P09.CreditorReferenceType1Choice { Item = "QRR" } },
-                    Ref = "210000000003139471430009017"
-                }
-            };
-            var doc = new P09.Document
-            {
-                CstmrCdtTrfInitn = new P09.CustomerCreditTransferInitiationV09_pain001_ch
-                {
-                    GrpHdr = new P09.GroupHeader85_pain001_ch { MsgId = "M1", CreDtTm = new DateTime(2024, 10, 20, 10, 15, 0), NbOfTxs = "1", CtrlSum = 12.5m, CtrlSumSpecified = true },
-                    PmtInf = new[]
-                    {
-                        new P09.PaymentInstruction30_pain001_ch
-                        {
-                            PmtInfId = "KRE1", NbOfTxs = "1", CtrlSum = 12.5m,
-                            ReqdExctnDt = new P09.DateAndDateTime2Choice { Item = new DateTime(2024, 10, 22) },
-                            CdtTrfTxInf = new[]
-                            {
-                                new P09.CreditTransferTransaction34_pain001_ch
-                                {
-                                    Amt = new P09.AmountType4Choice { Item = new P09.ActiveOrHistoricCurrencyAndAmount { Ccy = "CHF", Value = 12.5m } },
-                                    RmtInf = new P09.RemittanceInformation16_pain001_ch { Strd = new P09.StructuredRemittanceInformation16[] { strd } }
-                                }
-                            }
-                        }
-                    }
-                }
-            };
-
-            // the steps of FibPain001_09.WritePain001
-            string xml;
-            using (var ms = new MemoryStream())
-            {
-                var encoding = new UTF8Encoding(false);
-                var writer = new NoTypeAttributeXmlWriter(ms, encoding) { Formatting = Formatting.Indented };
-                var settings = new XmlWriterSettings { Indent = true, OmitXmlDeclaration = true, Encoding = encoding };
-                using (var xmlWriter = XmlWriter.Create(writer, settings))
-                {
-                    new XmlSerializer(typeof(P09.Document)).Serialize(xmlWriter, doc);
-                }
-                xml = Encoding.UTF8.GetString(ms.ToArray());
-                xml = XmlUtils.AdjustRootAttributes(XmlUtils.RemoveAllXmlNamespace(xml));
-            }
-
-            Assert.DoesNotContain("type=", xml);
-            Assert.StartsWith("<?xml version=\"1.0\" encoding=\"utf-8\"?>", xml);
-            var root = XDocument.Parse(xml).Root;
-            XNamespace ns = "urn:iso:std:iso:20022:tech:xsd:pain.001.001.09";
-            Assert.Equal(ns + "Document", root.Name);
-                        Assert.Equal("<Document xmlns=\"urn:iso:std:iso:20022:tech:xsd:pain.001.001.09\" xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" "
-                + "xsi:schemaLocation=\"urn:iso:std:iso:20022:tech:xsd:pain.001.001.09 pain.001.001.09.ch.03.xsd\">", xml.Split('\n')[1].Trim());
-            var pmtInf = root.Descendants(ns + "PmtInf").Single();
-            Assert.Equal("2024-10-22", (string)pmtInf.Element(ns + "ReqdExctnDt").Element(ns + "Dt"));
-            Assert.Equal(new[] { "PmtInfId", "NbOfTxs", "CtrlSum", "ReqdExctnDt", "CdtTrfTxInf" },
-                pmtInf.Elements().Where(e => e.Name.LocalName != "PmtMtd" && e.Name.LocalName != "BtchBookg").Select(e => e.Name.LocalName).ToArray());
-            var strdXml = root.Descendants(ns + "Strd").Single();
-            Assert.Equal("QRR", (string)strdXml.Element(ns + "CdtrRefInf").Element(ns + "Tp").Element(ns + "CdOrPrtry").Element(ns + "Prtry"));
-            Assert.Equal("210000000003139471430009017", (string)strdXml.Element(ns + "CdtrRefInf").Element(ns + "Ref"));
         }
 
         internal const string Camt04 = @"<?xml version=""1.0"" encoding=""UTF-8""?>

@@ -102,6 +102,8 @@ namespace MilaDor.Tests
             var xml = job.GetPain001ForFibuKreditor(3, 11, new DateTime(2025, 1, 31), 7);
 
             Assert.Empty(errors);
+            Assert.DoesNotContain("xsi:type", xml);
+            Assert.Contains("xsi:schemaLocation=\"urn:iso:std:iso:20022:tech:xsd:pain.001.001.09 pain.001.001.09.ch.03.xsd\"", xml);
             var doc = XElement.Parse(xml);
             Assert.Equal(P001 + "Document", doc.Name);
             var hdr = doc.Descendants(P001 + "GrpHdr").Single();

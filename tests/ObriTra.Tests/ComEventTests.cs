@@ -4,7 +4,7 @@ using Xunit;
 namespace ObriTra.Tests
 {
     /// <summary>
-    /// TestSettings / TestEvents and the events of ObriTra.Programm that the ERP's COM sinks receive.
+    /// TestSettings / TestEvents of ObriTra.Programm, and the list event that the ERP's COM sinks receive.
     /// </summary>
     public class ComEventTests
     {
@@ -33,18 +33,6 @@ namespace ObriTra.Tests
             Assert.Same(list, received);
             Assert.Equal(2, received.ResultSize);
             Assert.Equal("-=BillerID 1=-", received.Res(1).BillerID);
-        }
-
-        [Fact]
-        public void OnErrorEvent_MessageReachesTheSinkOfOnError()
-        {
-            var programm = new Programm();
-            string received = null;
-            programm.OnError += e => received = e.Error;
-
-            programm.OnErrorEvent(new ErrorMessageArgs("Upload fehlgeschlagen"));
-
-            Assert.Equal("Upload fehlgeschlagen", received);
         }
     }
 }

@@ -295,7 +295,7 @@ namespace ObriTra.Tests
         }
 
         /// <summary>Closes each modal window that shows: a message box (keeping its text), a dialog after look (false: it closes itself).</summary>
-        private sealed class Dialogs : IDisposable
+        internal sealed class Dialogs : IDisposable
         {
             private readonly Timer _timer = new Timer { Interval = 50 };
             private readonly HashSet<Form> _seen = new HashSet<Form>();

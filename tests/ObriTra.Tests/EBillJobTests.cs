@@ -1,8 +1,6 @@
 using System;
 using System.Data.SqlClient;
 using System.IO;
-using System.Linq;
-using System.Text;
 using Xunit;
 
 namespace ObriTra.Tests
@@ -37,27 +35,28 @@ namespace ObriTra.Tests
             return path;
         }
 
-        static object Scalar(string sql)
+        static object Scalar(string sql, params object[] values)
         {
             using (var c = new SqlConnection("Data Source=" + Source + ";database=" + Db + ";User id=sa;Password=x;Connect Timeout=60"))
             {
                 c.Open();
-                return new SqlCommand(sql, c).ExecuteScalar();
+                var command = new SqlCommand(sql, c);
+                for (int i = 0; i < values.Length; i++)
+                    command.Parameters.AddWithValue("@p" + i, values[i]);
+                return command.ExecuteScalar();
             }
         }
 
-        /// <summary>Empties the tables the jobs touch, then runs the inserts.</summary>
-        static void Seed(params string[] inserts)
+        /// <summary>Empties the tables the jobs touch, configures the biller (ID 1, XML and log folder), then runs the inserts.</summary>
+        static void Seed(string billerId, string folder, params string[] inserts)
         {
             foreach (var table in new[] { "TbEreEBillKonfiguration", "TbFakFakt", "TbFakERechnungHistory", "TbFakERechnungProtokoll", "TbFakERechnungProcessProtocol",
                                           "TBADRPERSON", "TBADRADRESS", "TBADRART", "TbEreAdrPersonEBillKonfiguration", "TbKatPersonPendentEBillAccount" })
                 Scalar("DELETE FROM " + table);
+            Scalar("INSERT INTO TbEreEBillKonfiguration (TbEreEBillKonfiguration_ID, BillerID, XML_Pfad_NG, Log_Pfad_NG, Aktiv) VALUES (1, @p0, @p1, @p1, 1)", billerId, folder);
             foreach (var sql in inserts)
                 Scalar(sql);
         }
-
-        static string Konfiguration(string billerId, string folder) =>
-            $"INSERT INTO TbEreEBillKonfiguration (TbEreEBillKonfiguration_ID, BillerID, XML_Pfad_NG, Log_Pfad_NG, Aktiv) VALUES (1, '{billerId}', '{folder}', '{folder}', 1)";
 
         static Programm Job()
         {
@@ -82,25 +81,6 @@ namespace ObriTra.Tests
             string folder = Path.Combine(EBillFolder, billerId, "registrations");
             Directory.CreateDirectory(folder);
             File.WriteAllText(Path.Combine(folder, name), content);
-        }
-
-        /// <summary>Runs the job while the message boxes it shows are confirmed (WinForms reached through 006's forms).</summary>
-        static T Confirming<T>(Func<T> job)
-        {
-            var forms = typeof(frmERechnungCockpit).BaseType.Assembly;
-            var openForms = (System.Collections.IEnumerable)forms.GetType("System.Windows.Forms.Application").GetProperty("OpenForms").GetValue(null);
-            dynamic timer = Activator.CreateInstance(forms.GetType("System.Windows.Forms.Timer"));
-            timer.Interval = 200;
-            timer.Tick += new EventHandler((s, e) => { foreach (dynamic form in openForms.Cast<object>().ToList()) form.Close(); });
-            timer.Start();
-            try
-            {
-                return job();
-            }
-            finally
-            {
-                timer.Dispose();
-            }
         }
 
         [Fact]
@@ -130,7 +110,7 @@ namespace ObriTra.Tests
         public void UploadService_UploadsTheFeeInvoiceAndItsPdfAndRecordsTheUpload()
         {
             string billerId = NewBiller(), folder = NewFolder();
-            Seed(Konfiguration(billerId, folder), "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (3, '2025-0003')");
+            Seed(billerId, folder, "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (3, '2025-0003')");
             InvoiceXml(folder, billerId, "2025-0003", "41100000000000009");
             File.WriteAllText(folder + "2025-0003.pdf", "%PDF-1.4\n%%EOF\n");
 
@@ -145,7 +125,7 @@ namespace ObriTra.Tests
         public void UploadService_FileRejectedByTheService_GivesFalseAndNoProtocol()
         {
             string billerId = NewBiller(), folder = NewFolder();
-            Seed(Konfiguration(billerId, folder), "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (3, '2025-0003')");
+            Seed(billerId, folder, "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (3, '2025-0003')");
             InvoiceXml(folder, billerId, "2025-0003", "41100000000000009");
             File.WriteAllText(folder + "scan.pdf", "kein PDF");
 
@@ -158,7 +138,7 @@ namespace ObriTra.Tests
         public void GetRegistrationList_SignsUpThePersonOfTheRegistration()
         {
             string billerId = NewBiller(), folder = NewFolder();
-            Seed(Konfiguration(billerId, folder),
+            Seed(billerId, folder,
                 "INSERT INTO TBADRPERSON (TbAdrPerson_ID, PersNr, Name, Vorname) VALUES (5, 1005, 'Muster', 'Hans')",
                 "INSERT INTO TBADRADRESS (TBADRADRESS_ID, Strasse, HausNr, PLZ, Ort) VALUES (5, 'Dorfstrasse', '5', '3000', 'Bern')",
                 "INSERT INTO TBADRART (TBADRART_ID, TBADRPERSON_ID, TBADRADRESS_ID, ADRESSART) VALUES (5, 5, 5, 'MAIN')");
@@ -166,7 +146,8 @@ namespace ObriTra.Tests
                 + "41100000000000005;Muster;Hans;;Dorfstrasse 5;;3000;Bern;031 123 45 67;hans@example.ch;1005;;de;01.03.2025;1\r\n");
             var job = Job();
 
-            Assert.Equal(1, Confirming(job.GetRegistrationList));
+            using (new DbJobTests.Dialogs())
+                Assert.Equal(1, job.GetRegistrationList());
 
             Assert.Equal("41100000000000005", Scalar("SELECT EBillAccountID FROM TBADRPERSON WHERE TbAdrPerson_ID = 5"));
             Assert.Equal(1, Convert.ToInt32(Scalar("SELECT COUNT(*) FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = 5 AND TbEreEBillKonfiguration_ID = 1")));
@@ -178,7 +159,7 @@ namespace ObriTra.Tests
         public void GetRegistrationProtocolList_BooksTheRegistrationOfTheInvoiceNumber()
         {
             string billerId = NewBiller(), folder = NewFolder();
-            Seed(Konfiguration(billerId, folder),
+            Seed(billerId, folder,
                 "INSERT INTO TBADRPERSON (TbAdrPerson_ID, PersNr, Name, Vorname) VALUES (6, 1006, 'Beispiel', 'Anna')",
                 "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr, TbAdrPerson_ID_Adr, TbAdrPerson_ID_Versand) VALUES (6, '2025-0006', 6, 6)");
             PlaceRegistration(billerId, "CustomerRegistration.xml", "<?xml version=\"1.0\" encoding=\"utf-8\"?><CustomerRegistrationMessage version=\"2.0\"><CustomerRegistration>"
@@ -189,7 +170,8 @@ namespace ObriTra.Tests
                 + "</CustomerRegistration></CustomerRegistrationMessage>");
             var job = Job();
 
-            Assert.Equal(1, Confirming(job.GetRegistrationProtocolList));
+            using (new DbJobTests.Dialogs())
+                Assert.Equal(1, job.GetRegistrationProtocolList());
 
             Assert.True(File.Exists(folder + "CustomerRegistration.xml"));
             Assert.Equal("41100000000000006", Scalar("SELECT EBillAccountID FROM TBADRPERSON WHERE TbAdrPerson_ID = 6"));
@@ -199,7 +181,7 @@ namespace ObriTra.Tests
         public void GetProcessProtocolList_SetsTheStatusOfEachProcessedInvoice()
         {
             string billerId = NewBiller(), folder = NewFolder();
-            Seed(Konfiguration(billerId, folder),
+            Seed(billerId, folder,
                 "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (1, '2025-0001')",
                 "INSERT INTO TbFakFakt (TbFakFakt_ID, FaktNr) VALUES (2, '2025-0002')",
                 "INSERT INTO TbFakERechnungHistory (TbFakFakt_ID, ErstellungsModul, StatusIntern) VALUES (1, 'GEB', 1)",
@@ -210,7 +192,8 @@ namespace ObriTra.Tests
             Assert.True(job.UploadServiceSte(InvoiceXml(folder, billerId, "2025-0001", "41100000000000001")));
             Assert.True(job.UploadServiceSte(InvoiceXml(folder, billerId, "2025-0002", "41100000000000002")));
 
-            Assert.Equal(2, Confirming(job.GetProcessProtocolList));
+            using (new DbJobTests.Dialogs())
+                Assert.Equal(2, job.GetProcessProtocolList());
 
             Assert.Equal("OK", Scalar("SELECT StatusPost FROM TbFakERechnungHistory WHERE TbFakFakt_ID = 1"));
             Assert.Equal("Rechnung von Post verarbeitet", Scalar("SELECT Aktion FROM TbFakERechnungProtokoll WHERE TbFakFakt_ID = 1"));

@@ -8,7 +8,6 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
     using System.Text;
     using System.Xml.Linq;
     using Geb;
-    using Model;
 
     /// <summary>
     /// Fetches, for each active e-bill configuration (TbEreEBillKonfiguration), the registrations and protocols
@@ -84,8 +83,8 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
                             if ((string)invoice.Element("Status") == "OK")
                             {
                                 GebHelper.UpdateRechnungAufOk(transactionId);
-                                string fakfaktId = SQLManager.Inst.GetFieldValue("TbFakFakt", "TbFakFakt_ID", "FaktNr = '" + transactionId.Replace("'", "''") + "'");
-                                if (fakfaktId != "-1")
+                                string fakfaktId = Uploader.FakFaktId(transactionId);
+                                if (fakfaktId != null)
                                     GebHelper.InsertIntoERechnungProtokoll(fakfaktId);
                             }
                             else

@@ -21,17 +21,12 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
 
     public class ProcessedInvoice
     {
-        public string FileType { get; set; }
-        public DateTime SubmitDate { get; set; }
-        public string TransactionID { get; set; }
         public string ProcessingState { get; set; }
     }
 
     public class Report
     {
         public DateTime CreateDate { get; set; }
-        public string FileType { get; set; }
-        public int Count { get; set; }
     }
 
     public class DownloadFile
@@ -112,9 +107,7 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
         {
             return result.Elements(Ns + "Report").Select(x => new Report
             {
-                CreateDate = XmlConvert.ToDateTime(Text(x, "CreateDate"), XmlDateTimeSerializationMode.RoundtripKind),
-                FileType = Text(x, "FileType"),
-                Count = int.Parse(Text(x, "Count") ?? "0")
+                CreateDate = XmlConvert.ToDateTime(Text(x, "CreateDate"), XmlDateTimeSerializationMode.RoundtripKind)
             }).ToArray();
         }
 
@@ -146,9 +139,6 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
             return Invoke("UploadFilesReport", "BillerID", billerId, "invoices", invoices)
                 .Elements(XName.Get("ProcessedInvoice", Namespace)).Select(x => new ProcessedInvoice
                 {
-                    FileType = Text(x, "FileType"),
-                    SubmitDate = XmlConvert.ToDateTime(Text(x, "SubmitDate"), XmlDateTimeSerializationMode.RoundtripKind),
-                    TransactionID = Text(x, "TransactionID"),
                     ProcessingState = Text(x, "ProcessingState")
                 }).ToArray();
         }

@@ -34,8 +34,8 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
             if (!Upload(billerId, invoices.ToArray()))
                 return false;
 
-            string fakfaktId = SQLManager.Inst.GetFieldValue("TbFakFakt", "TbFakFakt_ID", "FaktNr = '" + transactionId.Replace("'", "''") + "'");
-            if (fakfaktId != "-1")
+            string fakfaktId = FakFaktId(transactionId);
+            if (fakfaktId != null)
                 GebHelper.InsertIntoERechnungProtokoll(fakfaktId, "Rechnung an Post übermittelt");
             return true;
         }
@@ -69,6 +69,13 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
         {
             var report = new UploadInvoice().UploadFilesReport(billerId, invoices);
             return report.Length == invoices.Length && report.All(x => x.ProcessingState == "OK");
+        }
+
+        /// <summary>The TbFakFakt_ID of the invoice number, or null.</summary>
+        internal static string FakFaktId(string transactionId)
+        {
+            var rows = Query("SELECT TbFakFakt_ID FROM TbFakFakt WHERE FaktNr = @faktNr", "@faktNr", transactionId).Rows;
+            return rows.Count > 0 ? Convert.ToString(rows[0][0]) : null;
         }
 
         internal static DataTable Query(string sql, params object[] parameters)
