@@ -33,8 +33,8 @@ Module Program
             vars(rest.Substring(0, eq).Trim()) = Eval(rest.Substring(eq + 1).Trim())
         ElseIf StartsWord(line, "Print") Then
             Dim v = Eval(line.Substring(5).Trim())
-            If TypeOf v Is Byte() Then
-                Console.WriteLine(DirectCast(v, Byte()).Length)
+            If TypeOf v Is IEnumerable AndAlso Not TypeOf v Is String Then
+                Console.WriteLine(DirectCast(v, IEnumerable).Cast(Of Object)().Count())
             Else
                 Console.WriteLine(If(v Is Nothing, "", v.ToString()))
             End If
