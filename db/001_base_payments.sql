@@ -16,21 +16,27 @@ CREATE TABLE TBGMXCODE (
   PRIMARY KEY (CODEART, CODEKEY)
 );
 
--- persons and their addresses by kind (MAIN, ...); a file that needs more columns of these tables names them
--- in its own CREATE TABLE (the stand-in adds the missing columns)
+-- persons and their addresses by kind (MAIN, STE, ZUST, KONT, RECH, FAK, ...), for 001 and 005/006
 CREATE TABLE TBADRPERSON (
   TbAdrPerson_ID int NOT NULL PRIMARY KEY,
+  PersNr decimal(18,0),
+  Anrede varchar(50),
   Name varchar(100),
-  Vorname varchar(100)
+  Vorname varchar(100),
+  GEBDAT datetime,
+  EBillAccountID varchar(50)
 );
 
 CREATE TABLE TBADRADRESS (
   TBADRADRESS_ID int NOT NULL PRIMARY KEY,
   Strasse varchar(100),
   HausNr varchar(10),
+  HausNrZusatz varchar(10),
+  Postfach varchar(50),
   PLZ varchar(10),
   Ort varchar(100),
-  Land varchar(2)
+  Land varchar(2),
+  EMail varchar(100)
 );
 
 CREATE TABLE TBADRART (
@@ -178,7 +184,13 @@ CREATE TABLE TbDebPosten (
   FAKTDAT datetime,
   FAKTNR varchar(20),
   TbAdrPerson_ID_Versand int,
-  TbDebZahlVerb_ID int
+  TbDebZahlVerb_ID int,
+  TbFakFaktSetup_ID int,
+  STEUEROBJEKT int,
+  STEUERPOSTEN bit,
+  JAHR int,
+  VALUTA datetime,
+  SALDO decimal(18,2)
 );
 
 CREATE TABLE TbDebRueckZahlung (

@@ -1,10 +1,7 @@
 -- 005/006 (e-bill invoices, registrations, cockpit): the ERP tables, columns and views these jobs
 -- read and write, in their plainest working form. Plain T-SQL types. Tests and examples load their own rows.
--- Tables that db/001_*.sql makes too are named with the columns these jobs need (the stand-in adds the missing ones).
-CREATE TABLE TBGMXGLOBAL (CODEKEY varchar(50) NOT NULL PRIMARY KEY, Inhalt varchar(max));
-CREATE TABLE TbGmxZahlStellen (TbGmxZahlStellen_ID int NOT NULL PRIMARY KEY, ZAHLST_CD varchar(20), IBANKontoQR varchar(34));
-CREATE TABLE TbFibSerie (TbFibSerie_ID int NOT NULL PRIMARY KEY, BEZ varchar(100));
-CREATE TABLE TbDebDebitor (TbDebDebitor_ID int NOT NULL PRIMARY KEY, TBADRPERSON_ID int);
+-- The tables 001 uses too (globals, paying accounts, series, debtors, debtor items, persons, addresses and
+-- address kinds) stand in db/001_base_payments.sql with these jobs' columns.
 
 -- Geb: fee invoices (GebXmlCreator, cockpit)
 CREATE TABLE TbEreEBillKonfiguration (
@@ -97,38 +94,6 @@ CREATE TABLE TbFakERechnungProcessProtocol (
   MutDatum datetime
 );
 
--- persons and addresses (registrations, sp_callgetstring)
-CREATE TABLE TBADRPERSON (
-  TbAdrPerson_ID int NOT NULL PRIMARY KEY,
-  PersNr decimal(18,0),
-  Anrede varchar(50),
-  Name varchar(100),
-  Vorname varchar(100),
-  GEBDAT datetime,
-  EBillAccountID varchar(50)
-);
-
-CREATE TABLE TBADRADRESS (
-  TBADRADRESS_ID int NOT NULL PRIMARY KEY,
-  Strasse varchar(100),
-  HausNr varchar(10),
-  HausNrZusatz varchar(10),
-  Postfach varchar(50),
-  PLZ varchar(10),
-  Ort varchar(100),
-  Land varchar(2),
-  EMail varchar(100)
-);
-
--- a person's addresses by kind (MAIN, STE, ZUST, KONT, RECH, FAK, ...)
-CREATE TABLE TBADRART (
-  TBADRART_ID int NOT NULL PRIMARY KEY,
-  TBADRPERSON_ID int NOT NULL,
-  TBADRADRESS_ID int NOT NULL,
-  ADRESSART varchar(10) NOT NULL,
-  GUELTIGBIS datetime
-);
-
 CREATE TABLE TbEreAdrPersonEBillKonfiguration (
   TbAdrPerson_ID int NOT NULL,
   TbEreEBillKonfiguration_ID int NOT NULL,
@@ -157,20 +122,6 @@ CREATE TABLE TbKatPersonPendentEBillAccount (
 );
 
 -- Ste: tax invoices
-CREATE TABLE TbDebPosten (
-  TbDebPosten_ID int NOT NULL PRIMARY KEY,
-  TbDebDebitor_ID_Adr int NOT NULL,
-  TbFakFaktSetup_ID int,
-  FAKTNR varchar(20),
-  FAKTDAT datetime,
-  STEUEROBJEKT int,
-  STEUERPOSTEN bit,
-  JAHR int,
-  VALUTA datetime,
-  BETREFF varchar(100),
-  SALDO decimal(18,2)
-);
-
 CREATE TABLE TBDEBPOSTENPOS (
   TBDEBPOSTENPOS_ID int NOT NULL PRIMARY KEY,
   TBDEBPOSTEN_ID int NOT NULL,

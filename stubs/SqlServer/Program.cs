@@ -61,25 +61,13 @@ static class Program
                 foreach (var f in files)
                     foreach (var batch in Regex.Split(File.ReadAllText(f), @"^\s*GO\s*$", RegexOptions.Multiline | RegexOptions.IgnoreCase))
                         foreach (var st in Rewrite.Batch(batch))
-                            if (!exec.Run(new() { st }, null, new TokenWriter(), false) && !(exec.LastState == "42P07" && MergeTable(exec, st)))
+                            if (!exec.Run(new() { st }, null, new TokenWriter(), false))
                                 Console.Error.WriteLine($"{f}: {exec.LastError}");
             }
             Names.Loading = false;
             Created.Add(pg);
             return pg;
         }
-    }
-
-    /// <summary>A db file's CREATE TABLE of a table that an earlier file made adds the columns it lacks.</summary>
-    static bool MergeTable(Executor exec, Stmt st)
-    {
-        var m = Regex.Match(st is SqlStmt s ? s.Sql : "", @"^\s*CREATE\s+TABLE\s+(\w+)\s*\((.*)\)\s*;?\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
-        if (!m.Success) return false;
-        var body = m.Groups[2].Value;
-        var adds = Rewrite.Items(body, 0, body.Length).Select(x => body[x.a..x.b].Trim())
-            .Where(c => !Regex.IsMatch(c, @"^(PRIMARY|CONSTRAINT|UNIQUE|FOREIGN|CHECK)\b", RegexOptions.IgnoreCase))
-            .Select(c => new SqlStmt($"ALTER TABLE {m.Groups[1].Value} ADD COLUMN IF NOT EXISTS {Regex.Replace(c, @"\bPRIMARY\s+KEY\b", "", RegexOptions.IgnoreCase)}"));
-        return exec.Run(adds.ToList<Stmt>(), null, new TokenWriter(), false);
     }
 
     public static string Conn(string db) => PgConnection + ";Database=" + db;
@@ -178,7 +166,7 @@ class Session
 class Executor
 {
     readonly NpgsqlConnection _c;
-    public string LastError, LastState;
+    public string LastError;
     public Executor(NpgsqlConnection c) { _c = c; }
 
     NpgsqlCommand Command(string sql, List<(string name, object value)> pars)
@@ -222,7 +210,6 @@ class Executor
             }
             catch (Exception e) when (e is PostgresException || e is NpgsqlException || e is InvalidCastException || e is FormatException)
             {
-                LastState = (e as PostgresException)?.SqlState;
                 LastError = e.Message + (st is SqlStmt s ? "\n--- as PostgreSQL:\n" + s.Sql : "");
                 int number = e is PostgresException pe ? pe.SqlState switch { "42P01" => 208, "42703" => 207, "23505" => 2627, "42601" => 102, _ => 50000 } : 50000;
                 w.Error(number, e is PostgresException pe2 ? pe2.MessageText : e.Message);
