@@ -8,6 +8,7 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
     using System.Text;
     using System.Xml.Linq;
     using Geb;
+    using Model;
 
     /// <summary>
     /// Fetches, for each active e-bill configuration (TbEreEBillKonfiguration), the registrations and protocols
@@ -20,45 +21,28 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
         /// <summary>Registration files (CSV, one registration a line after the header): persons get their EBillAccountID.</summary>
         public static int GetRegistrationList()
         {
-            int count = 0;
-            foreach (DataRow konfig in GetActiveKonfigurationen())
+            var service = new DownloadInvoice();
+            return ForEachFile(service.GetRegistrationList, service.GetRegistration, (konfig, file) =>
             {
-                string billerId = Convert.ToString(konfig["BillerID"]);
-                var service = new DownloadInvoice();
-                foreach (var report in service.GetRegistrationList(billerId, false))
-                {
-                    foreach (var file in service.GetRegistration(billerId, report.CreateDate, false))
-                    {
-                        string csv = Encoding.UTF8.GetString(file.Data);
-                        count += csv.Split(new[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries)
-                                    .Count(line => line.Split(';').Length > 4 && line.Split(';')[4] != "ADDRESS1");
-                        CallProgramm(null, "UpdatePersonFromCsv", 0, csv, Convert.ToString(konfig["Log_Pfad_NG"]), Convert.ToDecimal(konfig["TbEreEBillKonfiguration_ID"]));
-                    }
-                }
-            }
-            return count;
+                string csv = Encoding.UTF8.GetString(file.Data);
+                CallProgramm(null, "UpdatePersonFromCsv", 0, csv, Convert.ToString(konfig["Log_Pfad_NG"]), Convert.ToDecimal(konfig["TbEreEBillKonfiguration_ID"]));
+                return csv.Split(new[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries)
+                          .Select(line => line.Split(';')).Count(fields => fields.Length > 4 && fields[4] != "ADDRESS1");
+            });
         }
 
         /// <summary>Registration protocols (CustomerRegistrationMessage XML), kept in the log folder and booked to the persons.</summary>
         public static int GetRegistrationProtocolList()
         {
-            int count = 0;
-            foreach (DataRow konfig in GetActiveKonfigurationen())
+            var service = new BillerDownloadServices();
+            return ForEachFile(service.GetRegistrationProtocolList, service.GetRegistrationProtocol, (konfig, file) =>
             {
-                string billerId = Convert.ToString(konfig["BillerID"]);
-                var service = new BillerDownloadServices();
-                foreach (var report in service.GetRegistrationProtocolList(billerId, false))
-                {
-                    foreach (var file in service.GetRegistrationProtocol(billerId, report.CreateDate, false))
-                    {
-                        string path = Path.Combine(Convert.ToString(konfig["Log_Pfad_NG"]), Path.GetFileName(file.Filename));
-                        File.WriteAllBytes(path, file.Data);
-                        count += XDocument.Load(path).Root.Elements("CustomerRegistration").Count();
-                        CallProgramm(Activator.CreateInstance(ProgrammType()), "UpdatePersonFromXML", path);
-                    }
-                }
-            }
-            return count;
+                string path = Path.Combine(Convert.ToString(konfig["Log_Pfad_NG"]), Path.GetFileName(file.Filename));
+                File.WriteAllBytes(path, file.Data);
+                int count = XDocument.Load(path).Root.Elements("CustomerRegistration").Count();
+                CallProgramm(Activator.CreateInstance(ProgrammType()), "UpdatePersonFromXML", path);
+                return count;
+            });
         }
 
         /// <summary>
@@ -67,42 +51,46 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
         /// </summary>
         public static int GetProcessProtocolList()
         {
-            int count = 0;
-            foreach (DataRow konfig in GetActiveKonfigurationen())
+            var service = new BillerDownloadServices();
+            return ForEachFile(service.GetProcessProtocolList, service.GetProcessProtocol, (konfig, file) =>
             {
-                string billerId = Convert.ToString(konfig["BillerID"]);
-                var service = new BillerDownloadServices();
-                foreach (var report in service.GetProcessProtocolList(billerId, false))
+                var invoices = XDocument.Load(new MemoryStream(file.Data)).Root.Elements("Invoice").ToList();
+                foreach (var invoice in invoices)
                 {
-                    foreach (var file in service.GetProcessProtocol(billerId, report.CreateDate, false))
+                    string transactionId = (string)invoice.Element("TransactionID");
+                    if ((string)invoice.Element("Status") == "OK")
                     {
-                        var protocol = XDocument.Load(new MemoryStream(file.Data));
-                        foreach (var invoice in protocol.Root.Elements("Invoice"))
-                        {
-                            string transactionId = (string)invoice.Element("TransactionID");
-                            if ((string)invoice.Element("Status") == "OK")
-                            {
-                                GebHelper.UpdateRechnungAufOk(transactionId);
-                                string fakfaktId = Uploader.FakFaktId(transactionId);
-                                if (fakfaktId != null)
-                                    GebHelper.InsertIntoERechnungProtokoll(fakfaktId);
-                            }
-                            else
-                            {
-                                CallProgramm(null, "ErrorHandlingPost", (string)invoice.Element("ReasonCode"), transactionId, (string)invoice.Element("ReasonText"));
-                            }
-                            count++;
-                        }
-                        GebHelper.InsertIntoERechnungERechnungProcessProtocol(file.Filename);
+                        GebHelper.UpdateRechnungAufOk(transactionId);
+                        string fakfaktId = Uploader.FakFaktId(transactionId);
+                        if (fakfaktId != null)
+                            GebHelper.InsertIntoERechnungProtokoll(fakfaktId);
+                    }
+                    else
+                    {
+                        CallProgramm(null, "ErrorHandlingPost", (string)invoice.Element("ReasonCode"), transactionId, (string)invoice.Element("ReasonText"));
                     }
                 }
-            }
-            return count;
+                GebHelper.InsertIntoERechnungERechnungProcessProtocol(file.Filename);
+                return invoices.Count;
+            });
         }
 
-        private static DataRowCollection GetActiveKonfigurationen()
+        /// <summary>
+        /// For each active e-bill configuration, every file of every report the service lists for its biller,
+        /// handed to book; the sum of what book counts.
+        /// </summary>
+        private static int ForEachFile(Func<string, bool, Report[]> list, Func<string, DateTime, bool, DownloadFile[]> get, Func<DataRow, DownloadFile, int> book)
         {
-            return Uploader.Query("SELECT TbEreEBillKonfiguration_ID, BillerID, Log_Pfad_NG FROM TbEreEBillKonfiguration WHERE Aktiv = 1").Rows;
+            int count = 0;
+            var konfigurationen = SQLManager.Inst.CreateSqlDataset("SELECT * FROM TbEreEBillKonfiguration WHERE Aktiv = 1", "TbEreEBillKonfiguration");
+            foreach (DataRow konfig in konfigurationen.Tables["TbEreEBillKonfiguration"].Rows)
+            {
+                string billerId = Convert.ToString(konfig["BillerID"]);
+                foreach (var report in list(billerId, false))
+                    foreach (var file in get(billerId, report.CreateDate, false))
+                        count += book(konfig, file);
+            }
+            return count;
         }
 
         private static Type ProgrammType()

@@ -78,7 +78,7 @@ namespace Dialog.Business.ERechnung.Modules.Ste.SteuerUndGebühren
             return rows.Count > 0 ? Convert.ToString(rows[0][0]) : null;
         }
 
-        internal static DataTable Query(string sql, params object[] parameters)
+        private static DataTable Query(string sql, params object[] parameters)
         {
             var command = new SqlCommand(sql, SQLManager.Inst.Con);
             for (int i = 0; i + 1 < parameters.Length; i += 2)
