@@ -213,7 +213,7 @@ CREATE TABLE TbDebBADLSV (
   TbGmxZahlStellen_ID int,
   FaelligkeitsDatum datetime,
   AuftragsNr varchar(20),
-  TransLaufNr varchar(20),
+  TransLaufNr varchar(35),
   Betrag decimal(18,2),
   PostKontoNr varchar(34),
   Mitteilung1 varchar(70), Mitteilung2 varchar(70), Mitteilung3 varchar(70), Mitteilung4 varchar(70),
@@ -221,10 +221,10 @@ CREATE TABLE TbDebBADLSV (
   TransArt varchar(10),
   RückWeisBuchGrund varchar(100),
   Status int,
-  Name varchar(100),
+  Name varchar(140),
   IbanKonto varchar(34),
   Preise decimal(18,2),
   ValutaDatum datetime,
-  ESRKundenNr varchar(20),
+  ESRKundenNr varchar(35),
   BuchDat datetime
 );

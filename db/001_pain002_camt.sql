@@ -10,7 +10,7 @@ CREATE TABLE TbGmxPain2Kopf (
   Erfassungsdatum datetime,
   Validationsportal varchar(140),
   ValidationsId varchar(35),
-  OrgnMsgId varchar(35),
+  OrgnMsgId varchar(50),  -- echoes the MsgId of 001's own pain.001 (39 characters)
   OrgnMsgNmId varchar(35),
   ValidationStatus varchar(10),
   ErfDatum datetime,

@@ -109,7 +109,7 @@ CREATE TABLE TbKatPersonPendentEBillAccount (
   Name varchar(100),
   Vorname varchar(100),
   Strasse varchar(100),
-  HausNr varchar(10),
+  HausNr varchar(100),
   PLZ varchar(10),
   Ort varchar(100),
   TelefonNr varchar(30),

@@ -2,7 +2,7 @@
 -- by the SQL Server stand-in when it makes that database): the e-bill configuration (biller 41101000001234567,
 -- XML and logs to /tmp), two persons with addresses, fee invoice 1 (FaktNr 2025-0001: two VAT rates and a credit),
 -- the tax invoice of tax object 100 with its PDF in the DMS table TbDmsBlob (file 1), and the e-bill history of
--- four invoices for the cockpit.
+-- four invoices for the cockpit and one pending e-bill registration.
 INSERT INTO TBGMXGLOBAL (CODEKEY, Inhalt) VALUES ('KAT_DBUPDATE', '723'), ('KAT_Gemeindename', 'Gemeinde Muster'),
   ('EWK_GEMEINDENAME', 'Musterdorf'), ('EWK_GEMEINDEPLZ', '3999'), ('KAT_ERechnung_Biller_ID', '41101000001234567'),
   ('KAT_ERechnung_LogPath', '/tmp/'), ('GMX_DMSTABLENAME_ISGMXDATEI', '1');
@@ -45,6 +45,10 @@ INSERT INTO TbFakERechnungHistory (TbFakFakt_ID, ErstellungsModul, StatusIntern,
 INSERT INTO TbFakERechnungProtokoll (TbFakFakt_ID, Aktion, Status, Visum, ErfDatum, MutDatum) VALUES
   (1, 'Rechnung erstellt', 'OK', 'sa', '20250301 08:00', '20250301 08:00'), (1, 'Rechnung an Post übermittelt', 'OK', 'sa', '20250301 08:05', '20250301 08:05'),
   (1, 'Rechnung von Post verarbeitet', 'OK', 'sa', '20250302 06:00', '20250302 06:00'), (2, 'Rechnung an Post übermittelt', 'OK', 'sa', '20250302 08:05', '20250302 08:05');
+
+-- a pending e-bill registration (examples/obritra-cockpit.txt): a second account for Hans Muster, not yet assigned
+INSERT INTO TbKatPersonPendentEBillAccount (EBillAccountID, Name, Vorname, Strasse, HausNr, PLZ, Ort, TelefonNr, EMail, Status, TbEreEBillKonfiguration_ID)
+  VALUES ('41100000000000021', 'Muster', 'Hans', 'Bahnhofstrasse 12a', '', '3000', 'Bern', '031 123 45 67', 'hans.muster@example.ch', '1', 1);
 
 -- tax invoice of tax object 100 (debtor item 1, year 2025, person 1) and its PDF (DMS file 1)
 INSERT INTO TbSteSysSte (SysJahr, SysVesrKontoArt, SysVesrTeilNr, SysZaStCd) VALUES (2025, 'P', '010123456', 'STE');

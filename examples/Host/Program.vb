@@ -30,7 +30,9 @@ Module Program
         If StartsWord(line, "Set") Then
             Dim rest = line.Substring(3).Trim()
             Dim eq = rest.IndexOf("="c)
-            vars(rest.Substring(0, eq).Trim()) = Eval(rest.Substring(eq + 1).Trim())
+            Dim name = rest.Substring(0, eq).Trim()
+            vars(name) = Eval(rest.Substring(eq + 1).Trim())
+            SinkEvents(name, vars(name))
         ElseIf StartsWord(line, "Print") Then
             Dim v = Eval(line.Substring(5).Trim())
             If TypeOf v Is IEnumerable AndAlso Not TypeOf v Is String Then
@@ -76,6 +78,39 @@ Module Program
                            End Sub
         t.Start()
     End Sub
+
+    ' The ERP sinks the events of the objects it keeps: each public event that a part's class declares prints a
+    ' line "Event x.Name: arguments" when it is raised.
+    Private Sub SinkEvents(name As String, o As Object)
+        If o Is Nothing OrElse o.GetType().Assembly.GlobalAssemblyCache Then Return
+        For Each ev In o.GetType().GetEvents().Where(Function(e) e.DeclaringType.Assembly Is o.GetType().Assembly)
+            Dim ps = ev.EventHandlerType.GetMethod("Invoke").GetParameters().Select(Function(p) Linq.Expressions.Expression.Parameter(p.ParameterType)).ToArray()
+            Dim args = Linq.Expressions.Expression.NewArrayInit(GetType(Object), ps.Select(Function(p) Linq.Expressions.Expression.Convert(p, GetType(Object))))
+            Dim body = Linq.Expressions.Expression.Call(GetType(Program).GetMethod(NameOf(PrintEvent), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static),
+                                                        Linq.Expressions.Expression.Constant(name & "." & ev.Name), args)
+            ev.AddEventHandler(o, Linq.Expressions.Expression.Lambda(ev.EventHandlerType, body, ps).Compile())
+        Next
+    End Sub
+
+    ' An argument object is shown by the values of its public properties (ErrorMessageArgs by its Error text).
+    Private Sub PrintEvent(name As String, args As Object())
+        Console.WriteLine("Event " & name & ": " & String.Join(", ", args.Select(AddressOf Describe)))
+    End Sub
+
+    Private Function Describe(a As Object) As String
+        If a Is Nothing OrElse TypeOf a Is String OrElse a.GetType().IsPrimitive OrElse TypeOf a Is Decimal OrElse TypeOf a Is Date Then Return CStr(a)
+        If TypeOf a Is Exception Then Return DirectCast(a, Exception).Message
+        Dim values As New List(Of String)
+        For Each p In a.GetType().GetProperties().Where(Function(q) q.GetIndexParameters().Length = 0)
+            Try
+                Dim v = p.GetValue(a)
+                values.Add(If(TypeOf v Is Exception, DirectCast(v, Exception).Message, Convert.ToString(v)))
+            Catch ex As Reflection.TargetInvocationException
+                values.Add(ex.InnerException.Message)   ' a getter that throws (Result of a failed job)
+            End Try
+        Next
+        Return String.Join(", ", values)
+    End Function
 
     Private Sub Show(o As Object)
         Dim frm = TryCast(o, Form)

@@ -220,8 +220,11 @@ static class Program
             }
             else if (file.EndsWith(".xml", StringComparison.OrdinalIgnoreCase))
             {
-                foreach (var id in XDocument.Load(file).Descendants("RecipientID"))
-                    accounts.Add(id.Value);
+                foreach (var reg in XDocument.Load(file).Descendants("CustomerRegistration"))
+                {
+                    string id = (string)reg.Element("RecipientID");
+                    if ((string)reg.Element("SubscriptionType") == "3") accounts.Remove(id); else accounts.Add(id);
+                }
             }
         }
         return accounts;

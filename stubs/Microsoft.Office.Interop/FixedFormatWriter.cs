@@ -30,7 +30,7 @@ namespace Microsoft.Office.Interop
 
             string top = (page.Height.Point - 72).ToString(CultureInfo.InvariantCulture);
             string text = $"BT /F1 14 Tf 72 {top} Td ({Escape(name)}) Tj ET";
-            page.Contents.CreateSingleContent().Stream.Value = Encoding.GetEncoding("ISO-8859-1").GetBytes(text);
+            page.Contents.AppendContent().CreateStream(Encoding.GetEncoding("ISO-8859-1").GetBytes(text));
             document.Save(pdfFile);
         }
 

@@ -13,6 +13,7 @@ using System.Data;
 using System.Globalization;
 using System.Net;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Xml.Linq;
 
 static class Program
@@ -676,13 +677,14 @@ static class Program
     }
 
     /// <summary>Full-text search over every list: an item matches when each word occurs in its
-    /// name, its values or (for files) its content. The answer is a DataSet "Results" with table
+    /// name, its values or (for files) its content; SITE:"url" keeps the items whose URL begins with url. The answer is a DataSet "Results" with table
     /// RelevantResults, written as schema plus diffgram.</summary>
     static XElement QueryEx(string queryXml)
     {
         var packet = XElement.Parse(queryXml);
-        var words = (packet.Descendants().FirstOrDefault(e => e.Name.LocalName == "QueryText")?.Value ?? "")
-            .Split(' ', StringSplitOptions.RemoveEmptyEntries);
+        var query = packet.Descendants().FirstOrDefault(e => e.Name.LocalName == "QueryText")?.Value ?? "";
+        var site = Regex.Match(query, "SITE:\"([^\"]*)\"", RegexOptions.IgnoreCase);
+        var words = query.Remove(site.Index, site.Length).Split(' ', StringSplitOptions.RemoveEmptyEntries);
         var ds = new DataSet("Results");
         var tbl = ds.Tables.Add("RelevantResults");
         tbl.Columns.Add("WorkId", typeof(long)); tbl.Columns.Add("Rank", typeof(int)); tbl.Columns.Add("Title", typeof(string));
@@ -697,6 +699,7 @@ static class Program
                 if (words.Length == 0 || !words.All(w => text.Contains(w, StringComparison.OrdinalIgnoreCase))) continue;
                 var title = Raw(list, item, "Title") ?? A(item, "Leaf");
                 var url = Base + (IsLibrary(list) ? FileRef(list, item) : ListUrl(list) + "/DispForm.aspx?ID=" + A(item, "Id"));
+                if (site.Success && !url.StartsWith(site.Groups[1].Value, StringComparison.OrdinalIgnoreCase)) continue;
                 var summary = string.Join(" ... ", words.Select(w => Snippet(text, w)));
                 tbl.Rows.Add(long.Parse(A(item, "Id")), 1000, title, A(item, "Author"), long.Parse(A(item, "Size", "0")), url,
                     DateTime.Parse(A(item, "Modified"), Inv), summary, "<HHTitle>" + title + "</HHTitle><HHUrl>" + url + "</HHUrl>", IsLibrary(list));

@@ -187,6 +187,7 @@ class Executor
     /// <summary>Runs a batch; false after an error (written as an ERROR token).</summary>
     public bool Run(List<Stmt> stmts, List<(string, object)> pars, TokenWriter w, bool inProc)
     {
+        new NpgsqlCommand("SELECT nextval('tsql_batch_start')", _c).ExecuteNonQuery();
         bool ok = Exec(stmts, pars, w, inProc ? 0xFF : 0xFD);
         if (!inProc) w.Done(0xFD, ok ? 0 : 2, 0);
         return ok;

@@ -8,8 +8,10 @@ CREATE FUNCTION isnull(boolean, integer) RETURNS integer LANGUAGE sql IMMUTABLE 
 CREATE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 CREATE FUNCTION replicate(text, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT repeat($1, $2)';
 CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql AS 'SELECT localtimestamp(3)';
+-- SCOPE_IDENTITY(): NULL until the batch inserts a row (each batch first draws from this descending sequence)
+CREATE SEQUENCE tsql_batch_start INCREMENT -1;
 CREATE FUNCTION scope_identity() RETURNS numeric LANGUAGE plpgsql AS
-  'BEGIN RETURN lastval(); EXCEPTION WHEN object_not_in_prerequisite_state THEN RETURN NULL; END';
+  'BEGIN RETURN NULLIF(GREATEST(lastval(), 0), 0); EXCEPTION WHEN object_not_in_prerequisite_state THEN RETURN NULL; END';
 -- CONVERT(datetime, x, style) (the rewrite calls this)
 CREATE FUNCTION tsql_todate(text, integer) RETURNS timestamp LANGUAGE sql IMMUTABLE AS
   'SELECT CASE $2 WHEN 104 THEN to_timestamp($1, ''DD.MM.YYYY'') WHEN 103 THEN to_timestamp($1, ''DD/MM/YYYY'')

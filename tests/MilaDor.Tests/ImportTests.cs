@@ -77,6 +77,7 @@ namespace MilaDor.Tests
 <StsRsnInf><Rsn><Cd>AC01</Cd></Rsn><AddtlInf>IBAN ungueltig</AddtlInf></StsRsnInf>
 <OrgnlTxRef><RmtInf><Strd><CdtrRefInf><Ref>210000000003139471430009017</Ref></CdtrRefInf></Strd></RmtInf></OrgnlTxRef></TxInfAndSts>
 <TxInfAndSts><StsId>2</StsId><OrgnlInstrId>KRE4712</OrgnlInstrId><OrgnlEndToEndId>F-2</OrgnlEndToEndId><TxSts>ACCP</TxSts></TxInfAndSts>
+<TxInfAndSts><StsId>3</StsId><OrgnlInstrId>KRE4713</OrgnlInstrId><OrgnlEndToEndId>F-3</OrgnlEndToEndId><TxSts>ACCP</TxSts><OrgnlTxRef><RmtInf><Ustrd>Rechnung 3</Ustrd></RmtInf></OrgnlTxRef></TxInfAndSts>
 </OrgnlPmtInfAndSts></CstmrPmtStsRpt></Document>");
             File.WriteAllText(Path.Combine(dir, "other.xml"), ModelTests.Camt04);
             var (job, errors) = Job();
@@ -93,9 +94,16 @@ namespace MilaDor.Tests
             Assert.Equal(new DateTime(2024, 10, 21), heads[1]["Erfassungsdatum"]);
             Assert.Contains("<OrgnlMsgId>MSG-B</OrgnlMsgId>", System.Text.Encoding.UTF8.GetString((byte[])heads[1]["Dokument"]));
             var txs = Rows("SELECT * FROM TbGmxPain2InfAndSts ORDER BY StatusId");
-            Assert.Equal(new[] { "KRE4711|F-1|RJCT|AC01|IBAN ungueltig;|210000000003139471430009017", "KRE4712|F-2|ACCP|||" },
+            Assert.Equal(new[] { "KRE4711|F-1|RJCT|AC01|IBAN ungueltig;|210000000003139471430009017", "KRE4712|F-2|ACCP|||", "KRE4713|F-3|ACCP|||" },
                 txs.Select(r => string.Join("|", r["OrgnTableId"], r["OrgnBelegNr"], r["TxStatus"], r["StatusReasonCd"], r["StatusReasonTxt"], r["OrgnReferenz"])).ToArray());
             Assert.All(txs, r => Assert.Equal(heads[1]["TbGmxPain2Kopf_ID"], r["TbGmxPain2Kopf_ID"]));
+
+            // a file read again (same name and original message) adds no head and no transaction
+            File.Copy(Path.Combine(dir, "Gelesen", "partly.xml"), Path.Combine(dir, "partly.xml"));
+            File.WriteAllText(Path.Combine(dir, "partly.xml"), File.ReadAllText(Path.Combine(dir, "partly.xml")).Replace("KRE4713", "KRE4799"));
+            job.GetPain002(dir, "TST");
+            Assert.Equal(2, Rows("SELECT * FROM TbGmxPain2Kopf").Length);
+            Assert.Empty(Rows("SELECT * FROM TbGmxPain2InfAndSts WHERE OrgnTableId = 'KRE4799'"));
         }
 
         static string Entry(string fmly, string sub, string cdtDbt, decimal amount, string refs, string party, string rmtInf) =>
@@ -106,11 +114,11 @@ namespace MilaDor.Tests
 <BkTxCd><Domn><Cd>PMNT</Cd><Fmly><Cd>{fmly}</Cd><SubFmlyCd>{sub}</SubFmlyCd></Fmly></Domn></BkTxCd>
 <RltdPties><Dbtr><Pty>{party}</Pty></Dbtr></RltdPties><RmtInf>{rmtInf}</RmtInf></TxDtls></NtryDtls></Ntry>";
 
-        static string Camt08(string msgId, params string[] notifications) => $@"<?xml version=""1.0"" encoding=""UTF-8""?>
+        static string Camt08(string msgId, params (string iban, string entries)[] notifications) => $@"<?xml version=""1.0"" encoding=""UTF-8""?>
 <Document xmlns=""urn:iso:std:iso:20022:tech:xsd:camt.054.001.08""><BkToCstmrDbtCdtNtfctn>
 <GrpHdr><MsgId>{msgId}</MsgId><CreDtTm>2025-02-04T06:00:00</CreDtTm><MsgPgntn><PgNb>3</PgNb><LastPgInd>true</LastPgInd></MsgPgntn></GrpHdr>"
             + string.Concat(notifications.Select((n, i) => $@"<Ntfctn><Id>N{i}</Id><CreDtTm>2025-02-04T06:00:00</CreDtTm>
-<Acct><Id><IBAN>CH9300762011623852957</IBAN></Id></Acct>{n}</Ntfctn>")) + "</BkToCstmrDbtCdtNtfctn></Document>";
+<Acct><Id><IBAN>{n.iban}</IBAN></Id></Acct>{n.entries}</Ntfctn>")) + "</BkToCstmrDbtCdtNtfctn></Document>";
 
         [Fact]
         public void CamtImport_Zahl_WritesCreditsAndTotalOfEveryNotification_AndTheReturnsToTheTempTable()
@@ -119,11 +127,12 @@ namespace MilaDor.Tests
             Exec("INSERT INTO TbDebZaLauf (TbDebZaLauf_ID, CamtMsgID) VALUES (1, 'CAMT08-OLD')");
             const string qr = "<Nm>Anna Beispiel</Nm><PstlAdr><StrtNm>Hauptgasse</StrtNm><BldgNb>4</BldgNb><PstCd>3011</PstCd><TwnNm>Bern</TwnNm><Ctry>CH</Ctry></PstlAdr>";
             var file = Path.Combine(NewFolder(), "camt08.xml");
+            // a PostFinance account's notification, then the bank's with an LSV return (unstructured message)
             File.WriteAllText(file, Camt08("CAMT08-NEW",
-                Entry("RCDT", "VCOM", "CRDT", 120.50m, "<AcctSvcrRef>QR-1</AcctSvcrRef>", qr,
+                ("CH4409000000123456789", Entry("RCDT", "VCOM", "CRDT", 9.50m, "<AcctSvcrRef>QR-2</AcctSvcrRef>", "<Nm>Beat Muster</Nm>", "<Ustrd>ohne Referenz</Ustrd>")),
+                ("CH9300762011623852957", Entry("RCDT", "VCOM", "CRDT", 120.50m, "<AcctSvcrRef>QR-1</AcctSvcrRef>", qr,
                     "<Strd><CdtrRefInf><Ref>210000000003139471430009017</Ref></CdtrRefInf></Strd>")
-                + Entry("IDDT", "UPDD", "DBIT", 40m, "<AcctSvcrRef>LSV-9</AcctSvcrRef><InstrId>DEB123-4</InstrId>", "<Nm>Hans Meier</Nm>", "<Strd><AddtlRmtInf>Rechnung 9;Beitrag</AddtlRmtInf></Strd>"),
-                Entry("RCDT", "VCOM", "CRDT", 9.50m, "<AcctSvcrRef>QR-2</AcctSvcrRef>", "<Nm>Beat Muster</Nm>", "<Ustrd>ohne Referenz</Ustrd>")));
+                + Entry("IDDT", "UPDD", "DBIT", 40m, "<AcctSvcrRef>LSV-9</AcctSvcrRef><InstrId>DEB123-4</InstrId>", "<Nm>Hans Meier</Nm>", "<Ustrd>Rechnung 9;Beitrag</Ustrd>"))));
             var (job, errors) = Job();
             job.SetSource("ZAHL");
 
@@ -152,6 +161,7 @@ namespace MilaDor.Tests
             Assert.Equal("4|03|-40.00|Hans Meier|Rechnung 9|123", string.Join("|", lsv["TransLaufNr"], lsv["AuftragsNr"],
                 ((decimal)lsv["Betrag"]).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture), lsv["Name"], lsv["Mitteilung1"], lsv["TbDebPosten_ID"]));
             Assert.Equal(new DateTime(2025, 2, 4), lsv["ValutaDatum"]);
+            Assert.Equal(new DateTime(2025, 2, 3), lsv["BuchDat"]);
 
             File.WriteAllText(file, Camt08("CAMT08-OLD"));
             Assert.True(job.GetCamtDateiUnique(file, "TST"));

@@ -188,6 +188,8 @@ namespace ObriTra.Tests
                 "INSERT INTO TbFakERechnungHistory (TbFakFakt_ID, ErstellungsModul, StatusIntern) VALUES (2, 'GEB', 1)");
             PlaceRegistration(billerId, "registrierungen.csv", CsvHeader + "\r\n"
                 + "41100000000000001;Muster;Hans;;Dorfstrasse 5;;3000;Bern;;;1001;;de;01.03.2025;1\r\n");
+            PlaceRegistration(billerId, "Abmeldung.xml", "<CustomerRegistrationMessage version=\"2.0\"><CustomerRegistration><SubscriptionType>3</SubscriptionType>"
+                + $"<BillerID>{billerId}</BillerID><RecipientID>41100000000000002</RecipientID></CustomerRegistration></CustomerRegistrationMessage>");
             var job = Job();
             Assert.True(job.UploadServiceSte(InvoiceXml(folder, billerId, "2025-0001", "41100000000000001")));
             Assert.True(job.UploadServiceSte(InvoiceXml(folder, billerId, "2025-0002", "41100000000000002")));

@@ -110,6 +110,7 @@ namespace MilaDor.Program {
                     else
                     {
                         retValue += "CAMT054 IBAN " + cashAccount.Id.Item?.ToString() + Environment.NewLine;
+                        this.IsPostFinance = false;
                         if (cashAccount.Id.Item.ToString().Substring(4, 5) == "09000")
                         {
                             this.IsPostFinance = true;
@@ -436,9 +437,9 @@ namespace MilaDor.Program {
                 if (txdetail.RmtInf != null)
                 {
                     var rmtInf = txdetail.RmtInf;
-                    if (rmtInf.Strd != null)
+                    if (rmtInf.Strd != null || rmtInf.Ustrd != null)
                     {
-                        if (rmtInf.Strd.Length != 0)
+                        if (rmtInf.Strd != null && rmtInf.Strd.Length != 0)
                         {
                             if (rmtInf.Strd[0].CdtrRefInf != null)
                             {

@@ -498,6 +498,10 @@ namespace MilaDor.Program
             try
             {
                 MilaDor.Pain002.PartyIdentification32 cSchmeId = tx.OrgnlTxRef.CdtrSchmeId;
+                if (cSchmeId == null)
+                {
+                    return;
+                }
                 if (cSchmeId.Id.Item is MilaDor.Pain002.OrganisationIdentification4)
                 {
                     MilaDor.Pain002.OrganisationIdentification4 orgId = (MilaDor.Pain002.OrganisationIdentification4)cSchmeId.Id.Item;
