@@ -677,8 +677,8 @@ static class Program
     }
 
     /// <summary>Full-text search over every list: an item matches when each word occurs in its
-    /// name, its values or (for files) its content; SITE:"url" keeps the items whose URL begins with url. The answer is a DataSet "Results" with table
-    /// RelevantResults, written as schema plus diffgram.</summary>
+    /// name, its values or (for files) its content; SITE:"url" keeps the items whose URL begins with url.
+    /// The answer is a DataSet "Results" with table RelevantResults, written as schema plus diffgram.</summary>
     static XElement QueryEx(string queryXml)
     {
         var packet = XElement.Parse(queryXml);

@@ -99,8 +99,7 @@ namespace MilaDor.Tests
             Assert.All(txs, r => Assert.Equal(heads[1]["TbGmxPain2Kopf_ID"], r["TbGmxPain2Kopf_ID"]));
 
             // a file read again (same name and original message) adds no head and no transaction
-            File.Copy(Path.Combine(dir, "Gelesen", "partly.xml"), Path.Combine(dir, "partly.xml"));
-            File.WriteAllText(Path.Combine(dir, "partly.xml"), File.ReadAllText(Path.Combine(dir, "partly.xml")).Replace("KRE4713", "KRE4799"));
+            File.WriteAllText(Path.Combine(dir, "partly.xml"), File.ReadAllText(Path.Combine(dir, "Gelesen", "partly.xml")).Replace("KRE4713", "KRE4799"));
             job.GetPain002(dir, "TST");
             Assert.Equal(2, Rows("SELECT * FROM TbGmxPain2Kopf").Length);
             Assert.Empty(Rows("SELECT * FROM TbGmxPain2InfAndSts WHERE OrgnTableId = 'KRE4799'"));
