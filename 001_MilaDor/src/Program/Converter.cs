@@ -295,9 +295,7 @@ namespace MilaDor.Program
 
         public static string EncodeStringToUTF8(string input)
         {
-            byte[] bytes = new byte[input.Length];
-            for (int index = 0; index < input.Length; ++index)
-                bytes[index] = (byte)input[index];
+            byte[] bytes = Encoding.UTF8.GetBytes(input);
             return Encoding.UTF8.GetString(bytes, 0, bytes.Length);
         }
 
