@@ -1,6 +1,7 @@
 using MilaDor.Interface;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Data;
 using System.Linq;
 
@@ -60,7 +61,7 @@ namespace MilaDor.Program
             if (LsvValuta == 0 && !IsPostFinance)
                 throw new LannetorIsoException("CAMT054.Error.ParameterMissing : Der Parameter LsvValuta wurde nicht angegeben", null);
             
-            if (ValutaHerkunft.Length == 0 && IsPostFinance)
+            if (string.IsNullOrEmpty(ValutaHerkunft) && IsPostFinance)
                 throw new LannetorIsoException("CAMT054.Error.ParameterMissing : Der Parameter ValutaHerkunft wurde nicht angegeben", null);
 
             return true;
@@ -238,8 +239,8 @@ namespace MilaDor.Program
                 sql += ", '" + SqlText(zahlung.Mitteilung2) + "' Mitteilung2 ";
                 sql += ", '" + SqlText(zahlung.Mitteilung3) + "' Mitteilung3 ";
                 sql += ", '" + SqlText(zahlung.Mitteilung4) + "' Mitteilung4 ";
-                sql += ", " + zahlung.Betrag.ToString() + " Betrag ";
-                sql += ", " + zahlung.Preise.ToString() + " Preise ";
+                sql += ", " + zahlung.Betrag.ToString(CultureInfo.InvariantCulture) + " Betrag ";
+                sql += ", " + zahlung.Preise.ToString(CultureInfo.InvariantCulture) + " Preise ";
                 sql += ", '" + zahlung.ValutaDatum.ToString("yyyyMMdd") + "' ValutaDatum ";
                 sql += ", '" + SqlText(zahlung.EsrKundenNr) + "' EsrKundenNr ";
                 if (zahlung.BuchDat.Year > 2000)
@@ -282,7 +283,7 @@ namespace MilaDor.Program
             foreach (IDebEsrZahlung zahlung in _zahlungslist.OfType<IDebEsrZahlung>())
             {
                 sql += " SELECT GETDATE() ErfDatum, NULL MutDatum , '" + SqlText(Visum) + "' Visum, " + ZahlungslaufId.ToString() + " TbDebZaLauf_ID ";
-                sql += ", " + zahlung.Betrag.ToString() +  " Betrag ";
+                sql += ", " + zahlung.Betrag.ToString(CultureInfo.InvariantCulture) +  " Betrag ";
                 sql += ", '"+ SqlText(zahlung.BuchText) + "' BuchText ";
                 sql += ", '"+ zahlung.VerabeitungsDatum.ToString("yyyyMMdd") + "' VerDat ";
                 sql += ", "+ zahlung.FileGroup.ToString() +  " FileGroup ";
@@ -324,7 +325,7 @@ namespace MilaDor.Program
             }
 
             sql += Environment.NewLine + " UNION ALL SELECT GETDATE() ErfDatum, NULL MutDatum , '" + SqlText(Visum) + "' Visum, " + ZahlungslaufId.ToString() + " TbDebZaLauf_ID ";
-            sql += " ," + _zahlungslist.OfType<IDebEsrZahlung>().Sum(x => x.Betrag) + " Betrag";
+            sql += " ," + _zahlungslist.OfType<IDebEsrZahlung>().Sum(x => x.Betrag).ToString(CultureInfo.InvariantCulture) + " Betrag";
             sql += " , 'Totalrecord' Buchtext ";
             sql += ", '"+ verDat + "' VerDat, 2 FileGroup, '' AufgabeRef, 0 Zuweisung_OK, 0 Abklaerung";
             sql += ", '"+ SqlText(teilNr) + "', " + 3.ToString() + " RecordArt";
