@@ -172,7 +172,7 @@ namespace MilaDor.Program
                 }
                 fibper001DE._ausfuehrungsdatum = ausfuehrungsdatum;
                 Converter.ReplaceUnwalidChars(ZahlStelle);
-                fibper001DE._zahlStelle = fibper001DE.lannetorIsoFunction.GetCurrentZahlstelle();
+                fibper001DE._zahlStelle = (oZahlStelle) ZahlStelle;
                 if (ZahlStelle.IbanKonto == null || fibper001DE._zahlStelle.IbanKonto.Length == 0)
                 {
                     throw new LannetorIsoException(
@@ -254,6 +254,10 @@ namespace MilaDor.Program
                         var endToEndId = endToEndIdTmp.Replace(" ", "").Replace("/", "");
                         pmtId.EndToEndId = endToEndId;
                     }
+                    else
+                    {
+                        pmtId.EndToEndId = "NOTPROVIDED";
+                    }
 
                     cdtTrfTx.PmtId = pmtId;
 
@@ -291,11 +295,14 @@ namespace MilaDor.Program
                                         InstrPrty = Priority2Code.NORM
                                     };
                                     cdtTrfTx.PmtTpInf = pmtTpInf;
-                                    pmtTpInf.LclInstrm = new LocalInstrument2Choice
+                                    if (zahlungsArt.Length != 0)
                                     {
-                                        ItemElementName = ItemChoiceType5.Prtry,
-                                        Item = zahlungsArt
-                                    };
+                                        pmtTpInf.LclInstrm = new LocalInstrument2Choice
+                                        {
+                                            ItemElementName = ItemChoiceType5.Prtry,
+                                            Item = zahlungsArt
+                                        };
+                                    }
                                 }   
                             }
                         }
