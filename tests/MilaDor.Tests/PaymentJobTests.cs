@@ -139,7 +139,7 @@ namespace MilaDor.Tests
                 rows.Add(("TbDebZahlVerb", new { TbDebZahlVerb_ID = d, TbDebDebitor_ID = d, TbGmxSachgebiete_ID = 1, ZahlungAnVertreter = false, Betreff = "Rueckzahlung",
                     IBANKonto = d == 3 ? "ch9300762011623852957" : Iban1, BclNr = "762", Zahl_CD = "I", aktiv = d != 2 }));
                 rows.Add(("TbDebPosten", new { TbDebPosten_ID = d, TbDebDebitor_ID_Adr = d, TbGmxSachgebiete_ID = 1, Betreff = "Steuern 2024", FAKTDAT = new DateTime(2025, 1, 5),
-                    FAKTNR = "R-" + d, TbDebZahlVerb_ID = d }));
+                    FAKTNR = d == 1 ? "" : "R-" + d, TbDebZahlVerb_ID = d }));
                 rows.Add(("TbDebRueckZahlungDetail", new { TbDebRueckZahlungDetail_ID = d, TbDebRueckZahlung_ID = 5, TbDebPosten_ID = d, Saldo = 10m * d, Rueckzahlung = 10m * d }));
             }
             Seed(rows.ToArray());
@@ -158,6 +158,8 @@ namespace MilaDor.Tests
             Assert.Equal(new[] { 10m, 30m }, tx.Select(t => (decimal)t.Descendants(P001 + "InstdAmt").Single()));
             Assert.Equal(new[] { Iban1, Iban1 }, tx.Select(t => (string)t.Element(P001 + "CdtrAcct").Descendants(P001 + "IBAN").Single()));
             Assert.Equal("Rueckzahlung Steuern 2024", (string)tx[0].Descendants(P001 + "Ustrd").Single());
+            // debtor 1 has no invoice number
+            Assert.Equal(new[] { "NOTPROVIDED", "R-3" }, tx.Select(t => (string)t.Descendants(P001 + "EndToEndId").Single()));
             Assert.All(tx, t => Assert.Equal("00762", (string)t.Element(P001 + "CdtrAgt").Descendants(P001 + "MmbId").Single()));
 
             // no rows for the run: OnError and ""

@@ -224,7 +224,7 @@ namespace MilaDor.Program
                 }
                 fibPain._ausfuehrungsdatum = ausfuehrungsdatum;
                 Converter.ReplaceUnwalidChars(ZahlStelle);
-                fibPain._zahlStelle = fibPain.lannetorIsoFunction.GetCurrentZahlstelle();
+                fibPain._zahlStelle = (oZahlStelle)ZahlStelle;
                 if (ZahlStelle.IbanKonto == null || fibPain._zahlStelle.IbanKonto.Length == 0)
                 {
                     throw new LannetorIsoException("CH006 Die gelieferte ZahlStelle verfügt über kein IBAN Konto. @FibPain001_09.GetPain001ForLohn", null, fibPain._listOfPain.First());
@@ -294,6 +294,10 @@ namespace MilaDor.Program
                         var bnr = Converter.ValidateValueAndPattern(fibPain001.BelegNrFaktura, validAddrRegex, 35).Replace(" ", "").Replace("/", "");
                         pmtId.EndToEndId = bnr;
                     }
+                    else
+                    {
+                        pmtId.EndToEndId = "NOTPROVIDED";
+                    }
                     cdtTrfTxInfSingle.PmtId = pmtId;
                     var refNr = string.IsNullOrEmpty(fibPain001.ReferenzNr) ? "  " : fibPain001.ReferenzNr;
 
@@ -325,7 +329,10 @@ namespace MilaDor.Program
 
                                     var lclInstrmInfo = new LocalInstrument2Choice{ItemElementName = ItemChoiceType5.Prtry, Item = lclInstrm };
 
-                                    pmtTpInf.LclInstrm = lclInstrmInfo;
+                                    if (lclInstrm.Length != 0)
+                                    {
+                                        pmtTpInf.LclInstrm = lclInstrmInfo;
+                                    }
                                 }
                             }
                         }
