@@ -56,6 +56,7 @@ namespace MilaDor.Program
                 if (_listOfPain.Count > 0)
                 {
                     ZahlStelle = lannetorIsoFunction.GetCurrentZahlstelle();
+                    debitDirect = false;
 
                     if (ZahlStelle.BclNr == "9000" || ZahlStelle.BclNr == "09000")
                     {
