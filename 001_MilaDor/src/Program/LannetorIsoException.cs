@@ -27,9 +27,9 @@ namespace MilaDor.Program
                 LannetorIsoException lannetorIsoEx = InnerException as LannetorIsoException;
                 if (lannetorIsoEx != null)
                 {
-                    return lannetorIsoEx.InnerTxt;
+                    return lannetorIsoEx.InnerTxt ?? lannetorIsoEx.Message;
                 }
-                return null;
+                return InnerException != null ? InnerException.Message : null;
             }
         }
         public LannetorIsoException(string Meldung, Exception innerEx = null, IFibPain001 fibPain001 = null)
