@@ -348,7 +348,7 @@ namespace MilaDor.Program
                 {
                     _currentArt = Converter.ArtOfPain.Camt054_04;
                     _debCamtFunction = new DebCamtFunction(Datasource, Database, UserName, Password, filename, userVisum);
-                    _debCamtFunction.Source = Source.ToUpper();
+                    _debCamtFunction.Source = Source?.ToUpper();
                     _debCamtFunction.DateiName = filename;
                     return _debCamtFunction.GetDateiUnique(_currentArt);
                 }
@@ -358,7 +358,7 @@ namespace MilaDor.Program
                 {
                     _currentArt = Converter.ArtOfPain.Camt054_08;
                     _debCamtFunction = new DebCamtFunction(Datasource, Database, UserName, Password, filename, userVisum);
-                    _debCamtFunction.Source = Source.ToUpper();
+                    _debCamtFunction.Source = Source?.ToUpper();
                     _debCamtFunction.DateiName = filename;
                     return _debCamtFunction.GetDateiUnique(_currentArt);
                 }
