@@ -47,7 +47,7 @@ namespace Dialog.Business.ERechnung.Modules.Geb
             xmlBillHeader = cxml.FillXmlBillHeaderReceiverParty(xmlBillHeader, faktAdr_ID, false);
             xmlBillHeader = cxml.FillXmlBillHeaderDeliveryParty(xmlBillHeader, faktLief_ID, false);
             BillTypeHeader xmlBillTypeInfo = cxml.GetXmlBillHeader(xmlBillHeader);
-            LineItemType[] xmlBillLineItem = new LineItemType[SQLManager.Inst.GetCount("TbFakFaktPos", "*", string.Format("TbFakFakt_ID ={0}", strTbFakFakt_Id))];
+            LineItemType[] xmlBillLineItem = new LineItemType[SQLManager.Inst.GetCount("TbFakFaktPos", "*", string.Format("TbFakFakt_ID ={0} AND Zeilenart in ('1', '4', '6', '8', '11', '9')", strTbFakFakt_Id))];
             AppendixType xmlBillAppendiz = cxml.GetXmlAppendixType(strPdfPath);
             SummaryType xmlSummary = FillSummaryType(dblFaktFaktId, cxml, xmlBillLineItem);
             DeliveryType xmlDeliveryInfo = cxml.GetXmlDeliveryInfo(billerId, invoiceeProviderId, DateTime.Now, SQLManager.Inst.GetFieldValue(rowFakFakt, "FaktNr"));
