@@ -50,7 +50,7 @@ namespace ObriTra
             eBillBenutzer[1] = "Vorname:".PadRight(18) + words[2];
             eBillBenutzer[2] = "Strasse:".PadRight(18) + words[3];
             eBillBenutzer[3] = "HausNr:".PadRight(18) + words[4];
-            eBillBenutzer[3] = "HausNrZusatz:".PadRight(18) + words[9];
+            eBillBenutzer[3] += " " + words[9];
             eBillBenutzer[4] = "PLZ:".PadRight(18) + words[5];
             eBillBenutzer[5] = "Ort:".PadRight(18) + words[6];
             eBillBenutzer[6] = "TelefonNr:".PadRight(18) + words[7];
@@ -98,7 +98,7 @@ namespace ObriTra
 
         private void ADGVMoeglicheTreffer_MouseDoubleClick(object sender, MouseEventArgs e)
         {
-            string TbAdrPerson_ID = ADGVMoeglicheTreffer.SelectedCells[0].Value.ToString();
+            string TbAdrPerson_ID = ADGVMoeglicheTreffer.SelectedCells[0].OwningRow.Cells["TbAdrPerson_ID"].Value.ToString();
             _updatePerson.UpdatePersonWithEBillAccountId(_words, TbAdrPerson_ID, eBillKonfigurationId);
             Close();
         }
