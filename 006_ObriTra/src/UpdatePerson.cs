@@ -203,17 +203,18 @@ namespace ObriTra
                 _sqlDataSetAdrPerson = SQLManager.Inst.CreateSqlDataset(String.Format("select count(tbadrperson_id) as count, TBADRPERSON_ID from TbAdrPerson where PersNr = '{0}' group by TBADRPERSON_ID", EscapeSql(words[10])), "AdrPerson");
                 foreach (DataRow dataRow in _sqlDataSetAdrPerson.Tables["AdrPerson"].Rows)
                 {
-                    if (Convert.ToInt32(SQLManager.Inst.GetFieldValue(dataRow, "count")) > 1)
+                    if (_sqlDataSetAdrPerson.Tables["AdrPerson"].Rows.Count > 1)
                     {
                         if (strERechnungTest == "1")
                             MessageBox.Show("Die angegebene Personen-Nummer " + words[10] + " ist mehrmals in der Datenbank vorhanden");
 
                         LogWriterWriteSafe(_logWriterError, "Fehler - Personnummer kommt doppelt vor:;" + valuesForLog);
+                        break;
                     }
                     else
                     {
                         LogWriterWriteSafe(_logWriterOk, "Registrierung OK:;" + valuesForLog);
-                        _countRecords = CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
+                        _countRecords += CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
                     }
                 }
             }
@@ -257,8 +258,8 @@ namespace ObriTra
                 #region getName
 
                 h = 0;
-                var nameVornameAdd = words[2];
-                foreach (char t in words[2])
+                var nameVornameAdd = words[2] ?? "";
+                foreach (char t in words[2] ?? "")
                 {
                     if (t.ToString(CultureInfo.InvariantCulture) == "-" |
                         t.ToString(CultureInfo.InvariantCulture) == " ")
@@ -389,16 +390,17 @@ namespace ObriTra
 
                 foreach (DataRow dataRow in _sqlDataSetAdrPerson.Tables["AdrPerson"].Rows)
                 {
-                    if (Convert.ToInt32(SQLManager.Inst.GetFieldValue(dataRow, "count")) > 1)
+                    if (_sqlDataSetAdrPerson.Tables["AdrPerson"].Rows.Count > 1)
                     {
                         if (strERechnungTest == "1")
                             MessageBox.Show("Der Name " + words[1] + " " + words[2] + " kommt an der Adresse " + words[4] + "in " + words[6] + " " + words[7] + " mehrmals vor.");
                         LogWriterWriteSafe(_logWriterError, "Fehler - Person kommt doppelt vor:;" + valuesForLog);
+                        break;
                     }
                     else
                     {
                         LogWriterWriteSafe(_logWriterOk, "Registrierung OK:;" + valuesForLog);
-                        _countRecords = CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
+                        _countRecords += CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
                     }
                 }
             }
@@ -425,7 +427,7 @@ namespace ObriTra
                     || _sqlDataSetAdrPerson.Tables[0].Rows[0].Field<string>("Vorname") == null))
                 {
                     LogWriterWriteSafe(_logWriterOk, "Registrierung OK:;" + line);
-                    _countRecords = CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
+                    _countRecords += CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
                     return true;
                 }
                 else
@@ -460,7 +462,7 @@ namespace ObriTra
                     || _sqlDataSetAdrPerson.Tables[0].Rows[0].Field<string>("Vorname") == null))
                 {
                     LogWriterWriteSafe(_logWriterOk, "Registrierung OK:;" + line);
-                    _countRecords = CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
+                    _countRecords += CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
                     return true;
                 }
                 else
@@ -503,7 +505,7 @@ namespace ObriTra
                         || _sqlDataSetAdrPerson.Tables[0].Rows[0].Field<string>("Vorname") == null))
                 {
                     LogWriterWriteSafe(_logWriterOk, "Registrierung OK:;" + line);
-                    _countRecords = CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
+                    _countRecords += CheckDatasetUpdatePerson(_sqlDataSetAdrPerson, "AdrPerson", words, eBillKonfigurationId);
                     return true;
                 }
                 else

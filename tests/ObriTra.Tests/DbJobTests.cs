@@ -367,6 +367,21 @@ namespace ObriTra.Tests
             var ok = File.ReadAllText(Path.Combine(logDir, $"RegistrierdatenOK-ERechnung_{DateTime.Now:dd.MM.yyyy}.csv"));
             Assert.Contains("Registrierung OK:;41100000000009401;Meier;Anna;", ok);
             Assert.Contains("Registrierung OK:;41100000000009402;Keller;Beat;", ok);
+
+            // two persons of the same name and address get nothing; a company without invoice number (no given name) is queued like an unknown person
+            Seed("TBADRPERSON", "TBADRPERSON_ID, PersNr, Name, Vorname", Row(9421, 94210m, "Graf", "Urs"), Row(9422, 94220m, "Graf", "Urs"));
+            Seed("TBADRADRESS", "TBADRADRESS_ID, Strasse, HausNr, PLZ", Row(9421, "Ringweg", "1", "3000"), Row(9422, "Ringweg", "1", "3000"));
+            Seed("TBADRART", "TBADRART_ID, TBADRPERSON_ID, TBADRADRESS_ID, ADRESSART", Row(9421, 9421, 9421, "MAIN"), Row(9422, 9422, 9422, "MAIN"));
+            File.WriteAllText(xml, "<?xml version=\"1.0\" encoding=\"utf-8\"?><CustomerRegistrationMessage version=\"2.0\">" +
+                Registration("1", "41100000000009421", "Graf", "Urs", "Ringweg 1", "3000", "", null) + "<CustomerRegistration><SubscriptionType>1</SubscriptionType>" +
+                "<RecipientID>41100000000009404</RecipientID><RecipientType>COMPANY</RecipientType><CustomerNameAddress><NameCompany><CompanyName>Firma AG</CompanyName></NameCompany>" +
+                "<Address>Werkstrasse 1</Address><Zip>3000</Zip></CustomerNameAddress><Email></Email></CustomerRegistration></CustomerRegistrationMessage>");
+            using (new Dialogs())
+                Assert.Equal("", programm.UpdatePersonFromXML(xml));
+            Assert.Equal(new object[] { "Firma AG" }, Column("SELECT Name FROM TbKatPersonPendentEBillAccount WHERE EBillAccountID = @p0", "41100000000009404"));
+            Assert.Equal(new object[] { DBNull.Value, DBNull.Value }, Column("SELECT EBillAccountID FROM TBADRPERSON WHERE TBADRPERSON_ID IN (@p0, @p1)", 9421, 9422));
+            Assert.Contains("Fehler - Person kommt doppelt vor:;41100000000009421;Graf;Urs;",
+                File.ReadAllText(Path.Combine(logDir, $"RegistrierdatenFehler-ERechnung_{DateTime.Now:dd.MM.yyyy}.csv")));
         }
 
         [Fact]
