@@ -193,7 +193,7 @@ namespace ObriTra
         /// <param name="e">Die Ereignisdaten</param>
         private void btn_details_Click(object sender, EventArgs e)
         {
-            if (ADGVFakturen.RowCount > 0)
+            if (ADGVFakturen.SelectedCells.Count > 0)
             {
                 LoadFrmERechnungProtokoll(ADGVFakturen.SelectedCells[0].RowIndex);
             }
@@ -237,7 +237,7 @@ namespace ObriTra
         /// <param name="e">Die Ereignisdaten</param>
         private void btnPdfAnzeigen_Click(object sender, EventArgs e)
         {
-            if (ADGVFakturen.RowCount > 0)
+            if (ADGVFakturen.SelectedCells.Count > 0)
             {
                 string strFaktNr = Convert.ToString(ADGVFakturen.Rows[ADGVFakturen.SelectedCells[0].RowIndex].Cells["FaktNr"].Value);
                 string strBase64 = SQLManager.Inst.GetFieldValue("TbFakFakt", "Base64", "FaktNr = '" + strFaktNr.Replace("'", "''") + "'");
@@ -274,6 +274,7 @@ namespace ObriTra
         /// <param name="e">Die Ereignisdaten</param>
         private void btnCopyRechnungsNr_Click(object sender, EventArgs e)
         {
+            if (ADGVFakturen.SelectedRows.Count == 0) return;
             Clipboard.SetText(ADGVFakturen.SelectedRows[0].Cells["FaktNr"].Value.ToString());
             addFlashMessage("Rechnungsnummer in Zwischenablage kopiert", 1);
         }
@@ -289,6 +290,7 @@ namespace ObriTra
             if (e.Control && e.KeyCode == Keys.C)
             {
                 e.SuppressKeyPress = true;
+                if (ADGVFakturen.SelectedRows.Count == 0) return;
                 Clipboard.SetText(ADGVFakturen.SelectedRows[0].Cells["FaktNr"].Value.ToString());
                 addFlashMessage("Rechnungsnummer in Zwischenablage kopiert", 1);
             }
