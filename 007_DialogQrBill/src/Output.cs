@@ -73,8 +73,6 @@ namespace Dialog.QrBill {
                 graphics.DrawImage(bitmap, 0, 0);
             }
 
-            metafile.Save(@"c:\temp\foobar.emf");
-
             return metafile.GetHenhmetafile();
         }
 
@@ -132,9 +130,8 @@ namespace Dialog.QrBill {
 
             using (var ms = new MemoryStream(Convert.FromBase64String(base64))) {
                 bitmap = new Bitmap(ms);
+                return bitmap.GetHbitmap(Color.White);
             }
-
-            return bitmap.GetHbitmap(Color.White);
         }
     }
 }
