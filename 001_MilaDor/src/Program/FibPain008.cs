@@ -606,7 +606,7 @@ namespace MilaDor.Program
                 GenericPersonIdentification1_CH_pain008 personIdentification1CH = new GenericPersonIdentification1_CH_pain008();
                 string pattern = "([A-Za-z0-9]|[+|\\?|/|\\-|:|\\(|\\)|\\.|,|'|\\p{Zs}])*";//<xs:pattern value="([A-Za-z0-9]|[+|\?|/|\-|:|\(|\)|\.|,|']|\p{Zs})*"/>
 
-                // Prtry="CHDD" or Prtry="CHLS" make differnce between direct debit and LSV => #963
+                // Prtry="CHDD" or Prtry="CHLS" make differnce between direct debit and LSV
                 PersonIdentificationSchemeName1Choice_CH_pain008 SchmeNm = new PersonIdentificationSchemeName1Choice_CH_pain008
                 {
                     Item = isDebitDirect ? "CHDD" : "CHLS",
@@ -752,7 +752,7 @@ namespace MilaDor.Program
 
         private PaymentTypeInformation20_CH_pain008 GetPaymentTypInfo(IFibPain008 pain008)
         {
-            //SvcLvl="CHDD" or SvcLvl="CHTA"  make differnce between direct debit and LSV => #960
+            //SvcLvl="CHDD" or SvcLvl="CHTA"  make differnce between direct debit and LSV
 
             PaymentTypeInformation20_CH_pain008 pmtTpInf = new PaymentTypeInformation20_CH_pain008();
             try
@@ -768,7 +768,7 @@ namespace MilaDor.Program
                 else
                 {
                     svcLvl.Item = "CHTA";
-                    lclInstrm.Item = "LSV+"; // Gemäss #823
+                    lclInstrm.Item = "LSV+";
                 }
 
 
