@@ -104,7 +104,7 @@ namespace Dialog.QrBill {
 
             int width = (int)svgDocument.Width.Value;
             int height = (int)svgDocument.Height.Value;
-            var multi = (double)desiredWith / (double)width;
+            var multi = (double)desiredWith / width;
             height = Convert.ToInt32(height * multi);
 
             // Create a bitmap with white background:
@@ -126,11 +126,8 @@ namespace Dialog.QrBill {
 
 
         public static IntPtr GetBitmap(string base64) {
-            Bitmap bitmap;
-
             using (var ms = new MemoryStream(Convert.FromBase64String(base64))) {
-                bitmap = new Bitmap(ms);
-                return bitmap.GetHbitmap(Color.White);
+                return new Bitmap(ms).GetHbitmap(Color.White);
             }
         }
     }
