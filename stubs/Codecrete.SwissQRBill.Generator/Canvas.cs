@@ -26,7 +26,7 @@ namespace Codecrete.SwissQRBill.Generator
         byte[] Finish();
     }
 
-    internal static class Dash
+    internal static class CanvasStyle
     {
         /// <summary>Dash pattern in multiples of the line width, or null for a solid line.</summary>
         internal static double[] Pattern(SeparatorType t) =>
@@ -59,7 +59,7 @@ namespace Codecrete.SwissQRBill.Generator
 
         public void Line(double x1, double y1, double x2, double y2, double widthPt, SeparatorType style)
         {
-            var dash = Dash.Pattern(style);
+            var dash = CanvasStyle.Pattern(style);
             var w = widthPt * Layout.PtMm;
             _sb.Append($"<line x1=\"{N(x1)}\" y1=\"{N(y1)}\" x2=\"{N(x2)}\" y2=\"{N(y2)}\" stroke=\"#000\" stroke-width=\"{N(w)}\"")
                .Append(dash == null ? "" : $" stroke-dasharray=\"{string.Join(" ", dash.Select(d => N(d * w)))}\"").Append("/>\n");
@@ -86,7 +86,7 @@ namespace Codecrete.SwissQRBill.Generator
             _g = Graphics.FromImage(_bitmap);
             _g.Clear(Color.White);
             _g.TextRenderingHint = TextRenderingHint.AntiAlias;
-            _family = Dash.Families(fontFamily).Select(TryFamily).FirstOrDefault(f => f != null) ?? FontFamily.GenericSansSerif;
+            _family = CanvasStyle.Families(fontFamily).Select(TryFamily).FirstOrDefault(f => f != null) ?? FontFamily.GenericSansSerif;
         }
 
         private static FontFamily TryFamily(string name)
@@ -117,7 +117,7 @@ namespace Codecrete.SwissQRBill.Generator
         {
             using (var pen = new Pen(Color.Black, Math.Max(1f, P(widthPt * Layout.PtMm))))
             {
-                var dash = Dash.Pattern(style);
+                var dash = CanvasStyle.Pattern(style);
                 if (dash != null) pen.DashPattern = dash.Select(d => (float)d).ToArray();
                 _g.DrawLine(pen, P(x1), P(y1), P(x2), P(y2));
             }
@@ -155,7 +155,7 @@ namespace Codecrete.SwissQRBill.Generator
         internal PdfCanvas(double w, double h, string fontFamily)
         {
             FontFiles.Install();
-            _family = Dash.Families(fontFamily).FirstOrDefault() ?? "Helvetica";
+            _family = CanvasStyle.Families(fontFamily).FirstOrDefault() ?? "Helvetica";
             var page = _doc.AddPage();
             page.Width = XUnit.FromMillimeter(w);
             page.Height = XUnit.FromMillimeter(h);
@@ -171,7 +171,7 @@ namespace Codecrete.SwissQRBill.Generator
         public void Line(double x1, double y1, double x2, double y2, double widthPt, SeparatorType style)
         {
             var pen = new XPen(XColors.Black, widthPt);
-            var dash = Dash.Pattern(style);
+            var dash = CanvasStyle.Pattern(style);
             if (dash != null) pen.DashPattern = dash;
             _g.DrawLine(pen, x1 * Pt, y1 * Pt, x2 * Pt, y2 * Pt);
         }

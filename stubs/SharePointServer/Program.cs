@@ -704,11 +704,11 @@ static class Program
                 tbl.Rows.Add(long.Parse(A(item, "Id")), 1000, title, A(item, "Author"), long.Parse(A(item, "Size", "0")), url,
                     DateTime.Parse(A(item, "Modified"), Inv), summary, "<HHTitle>" + title + "</HHTitle><HHUrl>" + url + "</HHUrl>", IsLibrary(list));
             }
-        var sw = new StringWriter();
-        ds.WriteXmlSchema(sw);
-        var sw2 = new StringWriter();
-        ds.WriteXml(sw2, XmlWriteMode.DiffGram);
-        return new XElement(SearchNs + "QueryExResponse", new XElement(SearchNs + "QueryExResult", XElement.Parse(sw.ToString()), XElement.Parse(sw2.ToString())));
+        var schema = new StringWriter();
+        ds.WriteXmlSchema(schema);
+        var diffgram = new StringWriter();
+        ds.WriteXml(diffgram, XmlWriteMode.DiffGram);
+        return new XElement(SearchNs + "QueryExResponse", new XElement(SearchNs + "QueryExResult", XElement.Parse(schema.ToString()), XElement.Parse(diffgram.ToString())));
     }
 
     static string Snippet(string text, string word)

@@ -101,15 +101,15 @@ static class Rewrite
         }
         if (w == "BEGIN" && !Regex.IsMatch(W(t, i + 1), "^(TRAN|TRANSACTION|TRY|CATCH)$"))
             return new IfStmt("SELECT 1", Block(m, t, ref i), new());
-        int s = i, caseDepth = 0, depth0 = 0; i++;
+        int s = i, caseDepth = 0, parenDepth = 0; i++;
         string first = w;
         bool insertHasRows = false;
         for (; i < t.Count; i++)
         {
             var x = W(t, i); var prev = W(t, i - 1);
-            if (x == "(") { depth0++; continue; }
-            if (x == ")") { depth0--; continue; }
-            if (depth0 > 0) continue;
+            if (x == "(") { parenDepth++; continue; }
+            if (x == ")") { parenDepth--; continue; }
+            if (parenDepth > 0) continue;
             if (x == ";") break;
             if (x == "CASE") caseDepth++;
             if (x == "END") { if (caseDepth > 0) { caseDepth--; continue; } break; }

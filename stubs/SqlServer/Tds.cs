@@ -88,8 +88,8 @@ class TokenWriter
         Byte(newValue.Length); Bytes(newValue); Byte(oldValue.Length); Bytes(oldValue);
     }
     public void EnvChange(int type, string newValue, string oldValue) =>
-        EnvChange2(type, Encoding.Unicode.GetBytes(newValue), newValue.Length, Encoding.Unicode.GetBytes(oldValue), oldValue.Length);
-    void EnvChange2(int type, byte[] nv, int nChars, byte[] ov, int oChars)
+        EnvChange(type, Encoding.Unicode.GetBytes(newValue), newValue.Length, Encoding.Unicode.GetBytes(oldValue), oldValue.Length);
+    void EnvChange(int type, byte[] nv, int nChars, byte[] ov, int oChars)
     {
         Byte(0xE3); U16(3 + nv.Length + ov.Length); Byte(type);
         Byte(nChars); Bytes(nv); Byte(oChars); Bytes(ov);

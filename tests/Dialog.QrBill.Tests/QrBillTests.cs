@@ -8,7 +8,7 @@ using Dialog.QrBill;
 using Microsoft.VisualBasic;
 using Xunit;
 
-namespace DialogQrBill.Tests
+namespace Dialog.QrBill.Tests
 {
     public class QrBillTests
     {
@@ -34,12 +34,12 @@ namespace DialogQrBill.Tests
             return bill;
         }
 
-        private static dynamic Host() => Interaction.CreateObject("Dialog.QrBill.QrBill");
+        private static dynamic NewQrBill() => Interaction.CreateObject("Dialog.QrBill.QrBill");
 
         [Fact]
         public void Generate_Svg_DrawsPaymentPartWithAmountAndAccount()
         {
-            byte[] svg = Host().Generate(NewBill(GraphicsFormat.SVG));
+            byte[] svg = NewQrBill().Generate(NewBill(GraphicsFormat.SVG));
 
             var root = XDocument.Parse(Encoding.UTF8.GetString(svg)).Root;
             Assert.Equal("svg", root.Name.LocalName);
@@ -57,7 +57,7 @@ namespace DialogQrBill.Tests
         {
             var bill = NewBill(GraphicsFormat.PNG);
             bill.Format.Resolution = 300;
-            byte[] png = Host().Generate(bill);
+            byte[] png = NewQrBill().Generate(bill);
 
             using (var image = new Bitmap(new MemoryStream(png)))
             {
@@ -79,7 +79,7 @@ namespace DialogQrBill.Tests
         {
             var bill = NewBill(GraphicsFormat.PDF);
             bill.Format.OutputSize = OutputSize.A4PortraitSheet;
-            byte[] pdf = Host().Generate(bill);
+            byte[] pdf = NewQrBill().Generate(bill);
 
             var text = Encoding.ASCII.GetString(pdf);
             Assert.StartsWith("%PDF-", text);
@@ -116,7 +116,7 @@ namespace DialogQrBill.Tests
         public void Draw_GivesPngAtResolution()
         {
             var bill = NewBill(GraphicsFormat.SVG);
-            byte[] png = Host().Draw(bill, 210.0, 105.0, 100);
+            byte[] png = NewQrBill().Draw(bill, 210.0, 105.0, 100);
 
             Assert.Equal(GraphicsFormat.PNG, bill.Format.GraphicsFormat);
             using (var image = new Bitmap(new MemoryStream(png)))
@@ -129,7 +129,7 @@ namespace DialogQrBill.Tests
         [Fact]
         public void Validate_ValidBill_IsValidWithoutMessages()
         {
-            ValidationResult result = Host().Validate(NewBill(GraphicsFormat.SVG));
+            ValidationResult result = NewQrBill().Validate(NewBill(GraphicsFormat.SVG));
 
             Assert.True(result.IsValid);
             Assert.False(result.HasMessages);
@@ -176,7 +176,7 @@ namespace DialogQrBill.Tests
         [Fact]
         public void Base64AndSaveBytes_RoundTrip()
         {
-            dynamic qrBill = Host();
+            dynamic qrBill = NewQrBill();
             var bytes = new byte[] { 0, 1, 2, 250, 251, 255 };
             var file = Path.Combine(Path.GetTempPath(), "qrbill-test-" + Guid.NewGuid() + ".bin");
 
