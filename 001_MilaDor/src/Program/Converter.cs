@@ -9,7 +9,7 @@ namespace MilaDor.Program
 {
     public static class Converter
     {
-        private static Converter.sIbanDefStruckt[] backupIbanTestFild;
+        private static Converter.IbanDefinition[] ibanDefinitionen;
 
         public static void ReplaceUnwalidChars(IZahlStelle vZahlStelle)
         {
@@ -159,111 +159,111 @@ namespace MilaDor.Program
 
         public static string GetBankClearingNummer(string vibanNummer, bool nullFormattierung = false)
         {
-            if (Converter.backupIbanTestFild == null)
-                Converter.backupIbanTestFild = new Converter.sIbanDefStruckt[88]
+            if (Converter.ibanDefinitionen == null)
+                Converter.ibanDefinitionen = new Converter.IbanDefinition[88]
                 {
-          new Converter.sIbanDefStruckt() { c = "EG", s = 0, l = 0, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "AL", s = 4, l = 3, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "DZ", s = 0, l = 0, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "AD", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "AO", s = 4, l = 4, t = 25 },
-          new Converter.sIbanDefStruckt() { c = "AZ", s = 4, l = 4, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "BH", s = 4, l = 4, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "BE", s = 4, l = 3, t = 16 },
-          new Converter.sIbanDefStruckt() { c = "BJ", s = 4, l = 5, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "BA", s = 4, l = 3, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "BR", s = 4, l = 8, t = 29 },
-          new Converter.sIbanDefStruckt() { c = "VG", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "BG", s = 4, l = 4, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "BF", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "BI", s = 0, l = 0, t = 16 },
-          new Converter.sIbanDefStruckt() { c = "CR", s = 4, l = 3, t = 21 },
-          new Converter.sIbanDefStruckt() { c = "CI", s = 4, l = 5, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "DK", s = 4, l = 4, t = 18 },
-          new Converter.sIbanDefStruckt() { c = "DE", s = 4, l = 8, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "DO", s = 4, l = 4, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "EE", s = 4, l = 2, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "FO", s = 4, l = 4, t = 18 },
-          new Converter.sIbanDefStruckt() { c = "FI", s = 4, l = 6, t = 18 },
-          new Converter.sIbanDefStruckt() { c = "FR", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "GA", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "GE", s = 4, l = 2, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "GI", s = 4, l = 4, t = 23 },
-          new Converter.sIbanDefStruckt() { c = "GR", s = 4, l = 3, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "GL", s = 4, l = 4, t = 18 },
-          new Converter.sIbanDefStruckt() { c = "GT", s = 4, l = 4, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "IR", s = 0, l = 0, t = 26 },
-          new Converter.sIbanDefStruckt() { c = "IE", s = 4, l = 4, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "IS", s = 4, l = 4, t = 26 },
-          new Converter.sIbanDefStruckt() { c = "IL", s = 4, l = 3, t = 23 },
-          new Converter.sIbanDefStruckt() { c = "IT", s = 5, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "JO", s = 4, l = 4, t = 30 },
-          new Converter.sIbanDefStruckt() { c = "CM", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "CV", s = 4, l = 4, t = 25 },
-          new Converter.sIbanDefStruckt() { c = "KZ", s = 4, l = 3, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "QA", s = 4, l = 4, t = 29 },
-          new Converter.sIbanDefStruckt() { c = "CG", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "XK", s = 4, l = 4, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "HR", s = 4, l = 7, t = 21 },
-          new Converter.sIbanDefStruckt() { c = "KW", s = 4, l = 4, t = 30 },
-          new Converter.sIbanDefStruckt() { c = "LV", s = 4, l = 4, t = 21 },
-          new Converter.sIbanDefStruckt() { c = "LB", s = 4, l = 4, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "LI", s = 4, l = 5, t = 21 },
-          new Converter.sIbanDefStruckt() { c = "LT", s = 4, l = 5, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "LU", s = 4, l = 3, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "MG", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "ML", s = 4, l = 5, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "MT", s = 4, l = 4, t = 31 },
-          new Converter.sIbanDefStruckt() { c = "MR", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "MU", s = 4, l = 6, t = 30 },
-          new Converter.sIbanDefStruckt() { c = "MK", s = 4, l = 3, t = 19 },
-          new Converter.sIbanDefStruckt() { c = "MD", s = 4, l = 2, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "MC", s = 4, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "ME", s = 4, l = 3, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "MZ", s = 4, l = 4, t = 25 },
-          new Converter.sIbanDefStruckt() { c = "NL", s = 4, l = 4, t = 18 },
-          new Converter.sIbanDefStruckt() { c = "NO", s = 4, l = 4, t = 15 },
-          new Converter.sIbanDefStruckt() { c = "AT", s = 4, l = 5, t = 20 },
-          new Converter.sIbanDefStruckt() { c = "TL", s = 4, l = 3, t = 23 },
-          new Converter.sIbanDefStruckt() { c = "PK", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "PS", s = 4, l = 4, t = 29 },
-          new Converter.sIbanDefStruckt() { c = "PL", s = 4, l = 3, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "PT", s = 4, l = 4, t = 25 },
-          new Converter.sIbanDefStruckt() { c = "RO", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "SM", s = 5, l = 5, t = 27 },
-          new Converter.sIbanDefStruckt() { c = "ST", s = 4, l = 4, t = 25 },
-          new Converter.sIbanDefStruckt() { c = "SA", s = 4, l = 2, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "SE", s = 4, l = 3, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "CH", s = 4, l = 5, t = 21 },
-          new Converter.sIbanDefStruckt() { c = "SN", s = 4, l = 5, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "RS", s = 4, l = 3, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "SC", s = 4, l = 8, t = 31 },
-          new Converter.sIbanDefStruckt() { c = "SK", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "SI", s = 4, l = 2, t = 19 },
-          new Converter.sIbanDefStruckt() { c = "ES", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "CZ", s = 4, l = 4, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "TN", s = 4, l = 2, t = 24 },
-          new Converter.sIbanDefStruckt() { c = "TR", s = 4, l = 5, t = 26 },
-          new Converter.sIbanDefStruckt() { c = "UA", s = 4, l = 6, t = 29 },
-          new Converter.sIbanDefStruckt() { c = "HU", s = 4, l = 3, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "AE", s = 4, l = 3, t = 23 },
-          new Converter.sIbanDefStruckt() { c = "GB", s = 4, l = 4, t = 22 },
-          new Converter.sIbanDefStruckt() { c = "CY", s = 4, l = 3, t = 28 },
-          new Converter.sIbanDefStruckt() { c = "CF", s = 4, l = 5, t = 27 }
+          new Converter.IbanDefinition() { LandCode = "EG", ClearingStart = 0, ClearingLaenge = 0, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "AL", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "DZ", ClearingStart = 0, ClearingLaenge = 0, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "AD", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "AO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 25 },
+          new Converter.IbanDefinition() { LandCode = "AZ", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "BH", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "BE", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 16 },
+          new Converter.IbanDefinition() { LandCode = "BJ", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "BA", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "BR", ClearingStart = 4, ClearingLaenge = 8, IbanLaenge = 29 },
+          new Converter.IbanDefinition() { LandCode = "VG", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "BG", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "BF", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "BI", ClearingStart = 0, ClearingLaenge = 0, IbanLaenge = 16 },
+          new Converter.IbanDefinition() { LandCode = "CR", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 21 },
+          new Converter.IbanDefinition() { LandCode = "CI", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "DK", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 18 },
+          new Converter.IbanDefinition() { LandCode = "DE", ClearingStart = 4, ClearingLaenge = 8, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "DO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "EE", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "FO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 18 },
+          new Converter.IbanDefinition() { LandCode = "FI", ClearingStart = 4, ClearingLaenge = 6, IbanLaenge = 18 },
+          new Converter.IbanDefinition() { LandCode = "FR", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "GA", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "GE", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "GI", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 23 },
+          new Converter.IbanDefinition() { LandCode = "GR", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "GL", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 18 },
+          new Converter.IbanDefinition() { LandCode = "GT", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "IR", ClearingStart = 0, ClearingLaenge = 0, IbanLaenge = 26 },
+          new Converter.IbanDefinition() { LandCode = "IE", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "IS", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 26 },
+          new Converter.IbanDefinition() { LandCode = "IL", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 23 },
+          new Converter.IbanDefinition() { LandCode = "IT", ClearingStart = 5, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "JO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 30 },
+          new Converter.IbanDefinition() { LandCode = "CM", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "CV", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 25 },
+          new Converter.IbanDefinition() { LandCode = "KZ", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "QA", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 29 },
+          new Converter.IbanDefinition() { LandCode = "CG", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "XK", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "HR", ClearingStart = 4, ClearingLaenge = 7, IbanLaenge = 21 },
+          new Converter.IbanDefinition() { LandCode = "KW", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 30 },
+          new Converter.IbanDefinition() { LandCode = "LV", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 21 },
+          new Converter.IbanDefinition() { LandCode = "LB", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "LI", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 21 },
+          new Converter.IbanDefinition() { LandCode = "LT", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "LU", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "MG", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "ML", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "MT", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 31 },
+          new Converter.IbanDefinition() { LandCode = "MR", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "MU", ClearingStart = 4, ClearingLaenge = 6, IbanLaenge = 30 },
+          new Converter.IbanDefinition() { LandCode = "MK", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 19 },
+          new Converter.IbanDefinition() { LandCode = "MD", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "MC", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "ME", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "MZ", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 25 },
+          new Converter.IbanDefinition() { LandCode = "NL", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 18 },
+          new Converter.IbanDefinition() { LandCode = "NO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 15 },
+          new Converter.IbanDefinition() { LandCode = "AT", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 20 },
+          new Converter.IbanDefinition() { LandCode = "TL", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 23 },
+          new Converter.IbanDefinition() { LandCode = "PK", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "PS", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 29 },
+          new Converter.IbanDefinition() { LandCode = "PL", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "PT", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 25 },
+          new Converter.IbanDefinition() { LandCode = "RO", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "SM", ClearingStart = 5, ClearingLaenge = 5, IbanLaenge = 27 },
+          new Converter.IbanDefinition() { LandCode = "ST", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 25 },
+          new Converter.IbanDefinition() { LandCode = "SA", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "SE", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "CH", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 21 },
+          new Converter.IbanDefinition() { LandCode = "SN", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "RS", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "SC", ClearingStart = 4, ClearingLaenge = 8, IbanLaenge = 31 },
+          new Converter.IbanDefinition() { LandCode = "SK", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "SI", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 19 },
+          new Converter.IbanDefinition() { LandCode = "ES", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "CZ", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "TN", ClearingStart = 4, ClearingLaenge = 2, IbanLaenge = 24 },
+          new Converter.IbanDefinition() { LandCode = "TR", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 26 },
+          new Converter.IbanDefinition() { LandCode = "UA", ClearingStart = 4, ClearingLaenge = 6, IbanLaenge = 29 },
+          new Converter.IbanDefinition() { LandCode = "HU", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "AE", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 23 },
+          new Converter.IbanDefinition() { LandCode = "GB", ClearingStart = 4, ClearingLaenge = 4, IbanLaenge = 22 },
+          new Converter.IbanDefinition() { LandCode = "CY", ClearingStart = 4, ClearingLaenge = 3, IbanLaenge = 28 },
+          new Converter.IbanDefinition() { LandCode = "CF", ClearingStart = 4, ClearingLaenge = 5, IbanLaenge = 27 }
                 };
             if (string.IsNullOrEmpty(vibanNummer) || vibanNummer.Length < 4)
                 return string.Empty;
-            string str = vibanNummer.Replace(" ", "");
-            string vCountyCode = str.Substring(0, 2);
-            foreach (Converter.sIbanDefStruckt sIbanDefStruckt in Converter.backupIbanTestFild)
+            string iban = vibanNummer.Replace(" ", "");
+            string landCode = iban.Substring(0, 2);
+            foreach (Converter.IbanDefinition ibanDef in Converter.ibanDefinitionen)
             {
-                if (!(vCountyCode != sIbanDefStruckt.c))
+                if (!(landCode != ibanDef.LandCode))
                 {
-                    if (sIbanDefStruckt.l > 0 && str.Length == sIbanDefStruckt.t)
+                    if (ibanDef.ClearingLaenge > 0 && iban.Length == ibanDef.IbanLaenge)
                     {
                         if (nullFormattierung)
-                            return str.Substring(sIbanDefStruckt.s, sIbanDefStruckt.l);
-                        return str.Substring(sIbanDefStruckt.s, sIbanDefStruckt.l).TrimStart('0');
+                            return iban.Substring(ibanDef.ClearingStart, ibanDef.ClearingLaenge);
+                        return iban.Substring(ibanDef.ClearingStart, ibanDef.ClearingLaenge).TrimStart('0');
                     }
                     return string.Empty;
                 }
@@ -301,45 +301,45 @@ namespace MilaDor.Program
 
         public static bool ValidateXMLFile(string fileName, string xsdShema, string abschnitt)
         {
-            int num1 = 0;
-            bool flag1 = false;
-            bool flag2 = false;
+            int anzahlZeilen = 0;
+            bool schemaGefunden = false;
+            bool abschnittGefunden = false;
             try
             {
                 using (StreamReader streamReader = new StreamReader(fileName))
                 {
-                    string str;
-                    while ((str = streamReader.ReadLine()) != null)
+                    string zeile;
+                    while ((zeile = streamReader.ReadLine()) != null)
                     {
-                        if (str.ToLower().Contains("<!"))
-                            ++num1;
+                        if (zeile.ToLower().Contains("<!"))
+                            ++anzahlZeilen;
                         else
                         {
-                            if (str.ToLower().Contains(xsdShema.ToLower()))
+                            if (zeile.ToLower().Contains(xsdShema.ToLower()))
                             {
-                                flag1 = true;
-                                if (str.ToLower().Contains(abschnitt.ToLower()))
+                                schemaGefunden = true;
+                                if (zeile.ToLower().Contains(abschnitt.ToLower()))
                                 {
-                                    flag2 = true;
+                                    abschnittGefunden = true;
                                     break;
                                 }
                             }
-                            if (str.ToLower().Contains(abschnitt.ToLower()))
+                            if (zeile.ToLower().Contains(abschnitt.ToLower()))
                             {
-                                flag2 = true;
-                                if (str.ToLower().Contains(xsdShema.ToLower()))
+                                abschnittGefunden = true;
+                                if (zeile.ToLower().Contains(xsdShema.ToLower()))
                                 {
-                                    flag1 = true;
+                                    schemaGefunden = true;
                                     break;
                                 }
                             }
-                            ++num1;
+                            ++anzahlZeilen;
                         }
-                        if (num1 == 15)
+                        if (anzahlZeilen == 15)
                             break;
                     }
                 }
-                return flag2 & flag1;
+                return abschnittGefunden & schemaGefunden;
             }
             catch (LannetorIsoException ex)
             {
@@ -359,12 +359,12 @@ namespace MilaDor.Program
             return result;
         }
 
-        private struct sIbanDefStruckt
+        private struct IbanDefinition
         {
-            public string c;
-            public int s;
-            public int l;
-            public int t;
+            public string LandCode;
+            public int ClearingStart;
+            public int ClearingLaenge;
+            public int IbanLaenge;
         }
 
         public enum Cam054Version
