@@ -58,16 +58,16 @@ namespace MilaDor.Program
             {
                  XmlSerializer serializer = new XmlSerializer(typeof(Document));
                 _anzahlTransaktionen = 0;
-                _controlSumme = (decimal) 0.0;
-                using (var sw = new MemoryStream())
+                _controlSumme = 0m;
+                using (var memoryStream = new MemoryStream())
                 {
                     var utf8 = new UTF8Encoding(false);
                     var xSettings = new XmlWriterSettings() { Indent = true, Encoding = utf8 };
-                    using (var xw = XmlWriter.Create(sw, xSettings))
+                    using (var xw = XmlWriter.Create(memoryStream, xSettings))
                     {
                         serializer.Serialize(xw, GetDocument());
                     }
-                    return Encoding.UTF8.GetString(sw.ToArray());
+                    return Encoding.UTF8.GetString(memoryStream.ToArray());
                 }
             }
 
@@ -149,41 +149,41 @@ namespace MilaDor.Program
 
             try
             {
-                FibPain001 fibper001DE = new FibPain001(null, null, null, null) {CheckForLohn = true};
-                fibper001DE.SetSalaryCd = Converter.IsSalary(eIsoParameter);
-                fibper001DE.BatchBooking = Converter.IsBatch(eIsoParameter);
-                fibper001DE.DetailAnzeige = Converter.WhatDetail(eIsoParameter);
+                FibPain001 fibPain = new FibPain001(null, null, null, null) {CheckForLohn = true};
+                fibPain.SetSalaryCd = Converter.IsSalary(eIsoParameter);
+                fibPain.BatchBooking = Converter.IsBatch(eIsoParameter);
+                fibPain.DetailAnzeige = Converter.WhatDetail(eIsoParameter);
                 var lohnZahlungen = listOfLohnZahlungenEnm.ToList();
                 lohnZahlungen.ForEach(l => { Converter.ReplaceUnwalidChars(l); });
 
-                fibper001DE._listOfPain = lohnZahlungen;
-                if (fibper001DE._listOfPain.Count == 0)
+                fibPain._listOfPain = lohnZahlungen;
+                if (fibPain._listOfPain.Count == 0)
                 {
                     throw new LannetorIsoException(
                         "Es wurde keine Zahlungsdaten gefunden @FibPain001.GetPain001ForLohn", null, null);
                 }
 
-                DateTime ausfuehrungsdatum = fibper001DE._listOfPain.First().Valuta;
+                DateTime ausfuehrungsdatum = fibPain._listOfPain.First().Valuta;
                 if (lohnZahlungen.Count(ad => ad.Valuta == ausfuehrungsdatum) != lohnZahlungen.Count())
                 {
                     throw new LannetorIsoException(
                         "CH006 Alle Valuta Felder müssen die selben angaben haben. @FibPain001.GetPain001ForLohn",
                         null, lohnZahlungen.First());
                 }
-                fibper001DE._ausfuehrungsdatum = ausfuehrungsdatum;
+                fibPain._ausfuehrungsdatum = ausfuehrungsdatum;
                 Converter.ReplaceUnwalidChars(ZahlStelle);
-                fibper001DE._zahlStelle = (oZahlStelle) ZahlStelle;
-                if (ZahlStelle.IbanKonto == null || fibper001DE._zahlStelle.IbanKonto.Length == 0)
+                fibPain._zahlStelle = (oZahlStelle) ZahlStelle;
+                if (ZahlStelle.IbanKonto == null || fibPain._zahlStelle.IbanKonto.Length == 0)
                 {
                     throw new LannetorIsoException(
                         "CH006 Die gelieferte ZahlStelle verfügt über kein IBAN Konto. @FibPain001.GetPain001ForLohn",
                         null, lohnZahlungen.First());
                 }
-                if (fibper001DE._zahlStelle.IbanKonto.Length == 0)
+                if (fibPain._zahlStelle.IbanKonto.Length == 0)
                 {
                     throw new LannetorIsoException("CH006 Das Iban-Konto des Absenders in der mitgegeben ZahlStelle fehlt. @FibPain001.GetPain001ForLohn" ,null, lohnZahlungen.First());
                 }
-                return fibper001DE.WritePain001();
+                return fibPain.WritePain001();
             }
             catch (LannetorIsoException exception)
             {
@@ -226,8 +226,8 @@ namespace MilaDor.Program
                 _anzahlTransaktionen = 0;
                 pmtInfo[0] = GetZahlStellenInfo(_listOfPain[0]);
 
-                var pmtInfosList = new CreditTransferTransactionInformation10CH[_listOfPain.Count];
-                List<string> notIn = new List<string>()
+                var cdtTrfTxInf = new CreditTransferTransactionInformation10CH[_listOfPain.Count];
+                List<string> zahlungsArtenOhnePmtTpInf = new List<string>()
                 {
                     "Q",
                     "I"
@@ -286,7 +286,7 @@ namespace MilaDor.Program
                     {
                         if (pmtLand == "CH" || pmtLand == "LI")
                         {
-                            if (!notIn.Contains(fibPain001.ZahlungsArt))
+                            if (!zahlungsArtenOhnePmtTpInf.Contains(fibPain001.ZahlungsArt))
                             {
                                 if (fibPain001.ZahlungsArt != "I" || string.IsNullOrEmpty(fibPain001.ReferenzNr))
                                 {
@@ -324,11 +324,11 @@ namespace MilaDor.Program
                         {
                             cdtTrfTx.CdtrAgt = GetCashAccount(fibPain001, pmtLand);
                         }
-                        var cAcct = new CashAccount16CH_Id();
-                        var acctA4 = new AccountIdentification4ChoiceCH();
+                        var cdtrAcct = new CashAccount16CH_Id();
+                        var cdtrAcctId = new AccountIdentification4ChoiceCH();
                         if (fibPain001.Iban.Length != 0)
                         {
-                                acctA4.Item = fibPain001.Iban.ToUpper();
+                                cdtrAcctId.Item = fibPain001.Iban.ToUpper();
                                 
                             
                         }
@@ -339,19 +339,19 @@ namespace MilaDor.Program
                                 {
                                     Id = zahlungsArt == "CH03" ? fibPain001.KontoNr : fibPain001.Teilnehmer
                                 };
-                            acctA4.Item = creditorAccountIdentification1Ch;
+                            cdtrAcctId.Item = creditorAccountIdentification1Ch;
                         }
-                        cAcct.Id = acctA4;
-                        cdtTrfTx.CdtrAcct = cAcct;
+                        cdtrAcct.Id = cdtrAcctId;
+                        cdtTrfTx.CdtrAcct = cdtrAcct;
                     }
                     else
                     {
-                        var cAcct = new CashAccount16CH_Id();
-                        var acctA4 = new AccountIdentification4ChoiceCH();
+                        var cdtrAcct = new CashAccount16CH_Id();
+                        var cdtrAcctId = new AccountIdentification4ChoiceCH();
                         cdtTrfTx.CdtrAgt = GetCashAccount(fibPain001, pmtLand);
-                        acctA4.Item = fibPain001.Iban.ToUpper();
-                        cAcct.Id = acctA4;
-                        cdtTrfTx.CdtrAcct = cAcct;
+                        cdtrAcctId.Item = fibPain001.Iban.ToUpper();
+                        cdtrAcct.Id = cdtrAcctId;
+                        cdtTrfTx.CdtrAcct = cdtrAcct;
                     }
                     var remittanceInformation5CH = new RemittanceInformation5CH();
                     var structured = new StructuredRemittanceInformation7();
@@ -414,14 +414,14 @@ namespace MilaDor.Program
                         }
                     }
 
-                    pmtInfosList[_anzahlTransaktionen] = cdtTrfTx;
+                    cdtTrfTxInf[_anzahlTransaktionen] = cdtTrfTx;
                     _controlSumme += fibPain001.Netto;
                     _anzahlTransaktionen++;
                 }
                 pmtInfo[0].NbOfTxs = Convert.ToString(_anzahlTransaktionen);
                 pmtInfo[0].CtrlSum = Convert.ToDecimal(_controlSumme.ToString("0.##"));
                 pmtInfo[0].CtrlSum = _controlSumme;
-                pmtInfo[0].CdtTrfTxInf = pmtInfosList;
+                pmtInfo[0].CdtTrfTxInf = cdtTrfTxInf;
 
 
                 return pmtInfo;
@@ -446,12 +446,12 @@ namespace MilaDor.Program
                     {
                         clearingSystemIdentification2Choice.Item = "CHBCC";
                         clearingSystemMemberIdentification2.ClrSysId = clearingSystemIdentification2Choice;
-                        var clrSysMmbId1 = fibPain001.BankClearingNr;
-                        if (CheckForLohn && string.IsNullOrEmpty(clrSysMmbId1))
+                        var bankClearingNr = fibPain001.BankClearingNr;
+                        if (CheckForLohn && string.IsNullOrEmpty(bankClearingNr))
                         {
                             throw new LannetorIsoException("@fibPain001.BankClearingNr not Valid", null, fibPain001);
                         }
-                        clearingSystemMemberIdentification2.MmbId = clrSysMmbId1;
+                        clearingSystemMemberIdentification2.MmbId = bankClearingNr;
                         financialInstitutionIdentification7Ch.ClrSysMmbId = clearingSystemMemberIdentification2;
                     }
                 }
@@ -474,37 +474,37 @@ namespace MilaDor.Program
         {
             try
             {
-                int num = 0;
-                bool flag = adresstyp == "S";
+                int anzahlAngaben = 0;
+                bool isStructured = adresstyp == "S";
                 var postalAddress6Ch = new PostalAddress6CH();
-                if (flag)
+                if (isStructured)
                 {
                     if (lannetorIsoFunction.ChkStringLaenge(strasse))
                     {
                         postalAddress6Ch.StrtNm = Converter.ConvertToSwift(strasse);
-                        num++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(hausNummer))
                     {
                         postalAddress6Ch.BldgNb = Converter.ConvertToSwift(hausNummer);
-                        num++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(plz))
                     {
                         postalAddress6Ch.PstCd = Converter.ConvertToSwift(plz);
-                        num++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(ort))
                     {
                         postalAddress6Ch.TwnNm = Converter.ConvertToSwift(ort);
-                        num++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(land))
                     {
                         postalAddress6Ch.Ctry = Converter.ConvertToSwift(land);
-                        num++;
+                        anzahlAngaben++;
                     }
-                    return num != 0 ? postalAddress6Ch : null;
+                    return anzahlAngaben != 0 ? postalAddress6Ch : null;
                 }
                 int lineCount = 1;
                 var adrLine1 = new string[lineCount];
@@ -522,7 +522,7 @@ namespace MilaDor.Program
                         adrLine1[lineCount - 1] = Converter.ValidateValueAndPattern(adr, charPttrn, 70);
                         tmpAdr = adrLine1[lineCount - 1];
                         lineCount++;
-                        num++;
+                        anzahlAngaben++;
                     }
                 }
                 adr = plz + " " + ort;
@@ -532,7 +532,7 @@ namespace MilaDor.Program
                     Array.Resize(ref adrLine1, lineCount);
                     adrLine1[lineCount - 1] = Converter.ValidateValueAndPattern(adr, charPttrn, 35);
                     tmpAdr = tmpAdr + adrLine1[lineCount - 1];
-                    num++;
+                    anzahlAngaben++;
                 }
                 if (lannetorIsoFunction.ChkStringLaenge(land))
                 {
@@ -542,7 +542,7 @@ namespace MilaDor.Program
                 {
                     postalAddress6Ch.AdrLine = adrLine1;
                 }
-                return num != 0 ? postalAddress6Ch : null;
+                return anzahlAngaben != 0 ? postalAddress6Ch : null;
             }
             catch (LannetorIsoException exception)
             {
@@ -565,9 +565,9 @@ namespace MilaDor.Program
                     {
                         InstrPrty = Priority2Code.NORM,
                     };
-                    var categipuupose = new CategoryPurpose1CH_Code();
-                    categipuupose.Cd = "SALA";
-                    paymentTypeInformation19Ch.CtgyPurp = categipuupose;
+                    var ctgyPurp = new CategoryPurpose1CH_Code();
+                    ctgyPurp.Cd = "SALA";
+                    paymentTypeInformation19Ch.CtgyPurp = ctgyPurp;
                     paymentInstructionInformation3Ch.PmtTpInf = paymentTypeInformation19Ch;
                 }
                 paymentInstructionInformation3Ch.BtchBookgSpecified = true;

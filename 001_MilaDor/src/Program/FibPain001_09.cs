@@ -275,7 +275,7 @@ namespace MilaDor.Program
                 _anzahlTransaktionen = 0;
                 pmtInf[0] = GetZahlStellenInfo(_listOfPain[0]);
                 var cdtTrfTxInf = new CreditTransferTransaction34[_listOfPain.Count];
-                var listOfSalaryPaymentType = new List<string>() { "Q", "I" };
+                var zahlungsArtenOhnePmtTpInf = new List<string>() { "Q", "I" };
                 foreach (var fibPain001 in _listOfPain)
                 {
                     var land = "CH";
@@ -291,8 +291,8 @@ namespace MilaDor.Program
                     var validAddrRegex = "([A-Za-z0-9]|[+|\\?|/|\\-|:|\\(|\\)|\\.|,|'|\\p{Zs}])*";
                     if (fibPain001.BelegNrFaktura.Trim().Length != 0)
                     {
-                        var bnr = Converter.ValidateValueAndPattern(fibPain001.BelegNrFaktura, validAddrRegex, 35).Replace(" ", "").Replace("/", "");
-                        pmtId.EndToEndId = bnr;
+                        var endToEndId = Converter.ValidateValueAndPattern(fibPain001.BelegNrFaktura, validAddrRegex, 35).Replace(" ", "").Replace("/", "");
+                        pmtId.EndToEndId = endToEndId;
                     }
                     else
                     {
@@ -320,7 +320,7 @@ namespace MilaDor.Program
                     {
                         if (land == "CH" || land == "LI")
                         {
-                            if (!listOfSalaryPaymentType.Contains(fibPain001.ZahlungsArt))
+                            if (!zahlungsArtenOhnePmtTpInf.Contains(fibPain001.ZahlungsArt))
                             {
                                 if (fibPain001.ZahlungsArt != "I" || string.IsNullOrEmpty(fibPain001.ReferenzNr))
                                 { 
@@ -377,8 +377,8 @@ namespace MilaDor.Program
                     if (lclInstrm == "CH03" && fibPain001.ZahlungsArt == "Q") //CH 03 QR IBAN-Zahlung 3-stufig 
                     {
                         var cdTyp = new CreditorReferenceType2();
-                        var cdCHOice = new CreditorReferenceType1Choice{ Item = "QRR" };
-                        cdTyp.CdOrPrtry = cdCHOice;
+                        var cdOrPrtry = new CreditorReferenceType1Choice{ Item = "QRR" };
+                        cdTyp.CdOrPrtry = cdOrPrtry;
                         cdtrRefInf.Tp = cdTyp;
                         if (!string.IsNullOrEmpty(fibPain001.ReferenzNr))
                         {
@@ -392,8 +392,8 @@ namespace MilaDor.Program
                     {
                         //ISR - 1  Strd (structured)
                         var cdTyp = new CreditorReferenceType2();
-                        var cdCHOice = new CreditorReferenceType1Choice { Item = DocumentType3Code.SCOR };
-                        cdTyp.CdOrPrtry = cdCHOice;
+                        var cdOrPrtry = new CreditorReferenceType1Choice { Item = DocumentType3Code.SCOR };
+                        cdTyp.CdOrPrtry = cdOrPrtry;
                         cdtrRefInf.Tp = cdTyp;
                         if (!string.IsNullOrEmpty(fibPain001.ReferenzNr))
                         {
@@ -482,7 +482,7 @@ namespace MilaDor.Program
         {
             try
             {
-                var ag = 0;
+                var anzahlAngaben = 0;
                 var isStructured = adresstyp == "S";
                 var adresse = new PostalAddress24_pain001_ch_3();
                 if (isStructured)
@@ -490,29 +490,29 @@ namespace MilaDor.Program
                     if (lannetorIsoFunction.ChkStringLaenge(strasse))
                     {
                         adresse.StrtNm = Converter.ConvertToSwift(strasse);
-                        ag++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(hausNummer))
                     {
                         adresse.BldgNb = Converter.ConvertToSwift(hausNummer);
-                        ag++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(plz))
                     {
                         adresse.PstCd = Converter.ConvertToSwift(plz);
-                        ag++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(ort))
                     {
                         adresse.TwnNm = Converter.ConvertToSwift(ort);
-                        ag++;
+                        anzahlAngaben++;
                     }
                     if (lannetorIsoFunction.ChkStringLaenge(land))
                     {
                         adresse.Ctry = Converter.ConvertToSwift(land);
-                        ag++;
+                        anzahlAngaben++;
                     }
-                    return ag == 0 ? null : adresse;
+                    return anzahlAngaben == 0 ? null : adresse;
                 }
                 var adrLineOccurence = 1;
                 var adrLine = new string[adrLineOccurence];
@@ -532,7 +532,7 @@ namespace MilaDor.Program
                         adrLine[adrLineOccurence - 1] = Converter.ValidateValueAndPattern(buffer, validAddrRegex, 70);
                         adrLines = adrLine[adrLineOccurence - 1];
                         adrLineOccurence++;
-                        ag++;
+                        anzahlAngaben++;
                     }
                 }
                 buffer = plz + " " + ort;
@@ -545,7 +545,7 @@ namespace MilaDor.Program
                     Array.Resize(ref adrLine, adrLineOccurence);
                     adrLine[adrLineOccurence - 1] = Converter.ValidateValueAndPattern(buffer, validAddrRegex, 35);
                     adrLines = adrLines + adrLine[adrLineOccurence - 1];
-                    ag++;
+                    anzahlAngaben++;
                 }
                 if (lannetorIsoFunction.ChkStringLaenge(land))
                 {
@@ -555,7 +555,7 @@ namespace MilaDor.Program
                 {
                     adresse.AdrLine = adrLine;
                 }
-                return ag == 0 ? null : adresse;
+                return anzahlAngaben == 0 ? null : adresse;
             }
             catch (LannetorIsoException e)
             {
@@ -579,12 +579,12 @@ namespace MilaDor.Program
 
                 if (SetSalaryCd)
                 {
-                    var temppaymenttypeinformation = new PaymentTypeInformation26_pain001_ch();
-                    temppaymenttypeinformation.InstrPrty = Priority2Code.NORM;
-                    var temppurpose = new CategoryPurpose1Choice_pain001_ch();
-                    temppurpose.Item = "SALA";
-                    temppaymenttypeinformation.CtgyPurp = temppurpose;
-                    pmtInf.PmtTpInf = temppaymenttypeinformation;
+                    var pmtTpInf = new PaymentTypeInformation26_pain001_ch();
+                    pmtTpInf.InstrPrty = Priority2Code.NORM;
+                    var ctgyPurp = new CategoryPurpose1Choice_pain001_ch();
+                    ctgyPurp.Item = "SALA";
+                    pmtTpInf.CtgyPurp = ctgyPurp;
+                    pmtInf.PmtTpInf = pmtTpInf;
                 }
 
                 //batchbooking ist optional 
@@ -680,15 +680,15 @@ namespace MilaDor.Program
             try
             {
                 var dbtrAcct = new CashAccount38_pain001_ch_2();
-                AccountIdentification4Choice hetrogenIdentification = null;
+                AccountIdentification4Choice dbtrAcctId = null;
                 if (_zahlStelle.IbanKonto.Length > 0)
                 {
-                    hetrogenIdentification = new AccountIdentification4Choice {Item = _zahlStelle.IbanKonto.ToUpper()};
+                    dbtrAcctId = new AccountIdentification4Choice {Item = _zahlStelle.IbanKonto.ToUpper()};
 
                 }
                 else //kEINE iBAN
                 {
-                    hetrogenIdentification = new AccountIdentification4Choice
+                    dbtrAcctId = new AccountIdentification4Choice
                     {
                         Item = new GenericAccountIdentification1_pain001_ch{Id = _zahlStelle.LastKonto}
                     };
@@ -713,7 +713,7 @@ namespace MilaDor.Program
                     dbtrAcct.Tp = cashAccountType2;
                 }
 
-                if (hetrogenIdentification != null) dbtrAcct.Id = hetrogenIdentification;
+                if (dbtrAcctId != null) dbtrAcct.Id = dbtrAcctId;
                 return dbtrAcct;
             }
             catch (LannetorIsoException e)
@@ -755,12 +755,12 @@ namespace MilaDor.Program
         {
             try
             {
-                var h = new GroupHeader85_pain001_ch();
+                var grpHdr = new GroupHeader85_pain001_ch();
 
-                var cd = lannetorIsoFunction.GetDatabaseName();
-                if (cd.Length > 7)
+                var dbName = lannetorIsoFunction.GetDatabaseName();
+                if (dbName.Length > 7)
                 {
-                    cd = Converter.ConvertToSwift(cd).Substring(0, 6);
+                    dbName = Converter.ConvertToSwift(dbName).Substring(0, 6);
                 }
 
                 var now = DateTime.Now;
@@ -769,23 +769,23 @@ namespace MilaDor.Program
                     now = lstNow;
                 }
                 //msgID must be unique that's the result of two steps
-                var msgId = "LANNETOR-ISO20022-" + cd + "-" + now.ToString("yyyyMMddHHmmss");
+                var msgId = "LANNETOR-ISO20022-" + dbName + "-" + now.ToString("yyyyMMddHHmmss");
                 while (msgId == lstId)
                 {
                     now = now + TimeSpan.FromSeconds(1);
-                    msgId = "LANNETOR-ISO20022-" + cd + "-" + now.ToString("yyyyMMddHHmmss");
+                    msgId = "LANNETOR-ISO20022-" + dbName + "-" + now.ToString("yyyyMMddHHmmss");
                 }
-                h.MsgId = msgId;
+                grpHdr.MsgId = msgId;
                 lstNow = now;
                 lstId = msgId;
 
-                h.CreDtTm = DateTime.ParseExact(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), "yyyy-MM-dd HH:mm:ss", null);
+                grpHdr.CreDtTm = DateTime.ParseExact(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), "yyyy-MM-dd HH:mm:ss", null);
                
-                h.NbOfTxs = _anzahlTransaktionen.ToString(CultureInfo.InvariantCulture);
-                h.CtrlSumSpecified = true;
-                h.CtrlSum = Decimal.Round(_controlSumme, 2);
-                h.InitgPty = GetInitgPty();
-                return h;
+                grpHdr.NbOfTxs = _anzahlTransaktionen.ToString(CultureInfo.InvariantCulture);
+                grpHdr.CtrlSumSpecified = true;
+                grpHdr.CtrlSum = Decimal.Round(_controlSumme, 2);
+                grpHdr.InitgPty = GetInitgPty();
+                return grpHdr;
             }
             catch (LannetorIsoException e)
             {
@@ -805,17 +805,16 @@ namespace MilaDor.Program
         {
             try
             {
-                var contj = Converter.ConvertToSwift(_zahlStelle.Absender1) + ", " + Converter.ConvertToSwift(_zahlStelle.Absender2) + ", " + Converter.ConvertToSwift(_zahlStelle.AbsenderPlz) + ", " + Converter.ConvertToSwift(_zahlStelle.AbsenderOrt);
+                var initPty = Converter.ConvertToSwift(_zahlStelle.Absender1) + ", " + Converter.ConvertToSwift(_zahlStelle.Absender2) + ", " + Converter.ConvertToSwift(_zahlStelle.AbsenderPlz) + ", " + Converter.ConvertToSwift(_zahlStelle.AbsenderOrt);
                 var initgPty = new PartyIdentification135_pain001_ch
                 {
-                    Nm = (contj.Length > 70) ? contj.Substring(0, 69) : contj
+                    Nm = (initPty.Length > 70) ? initPty.Substring(0, 69) : initPty
                 };
                 var contactInfo = new Contact4
                 {
                     Othr = GetSoftwareInformation()
                 };
-                Contact4 other;
-                initgPty.CtctDtls = other = contactInfo;
+                initgPty.CtctDtls = contactInfo;
                 return initgPty;
             }
             catch (LannetorIsoException e)

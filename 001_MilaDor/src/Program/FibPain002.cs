@@ -42,9 +42,9 @@ namespace MilaDor.Program
                         if (Converter.ValidateXMLFile(datei, "Pain.002", "Document"))
                         {
                             System.IO.FileStream fs = System.IO.File.Open(datei, System.IO.FileMode.Open, System.IO.FileAccess.Read);
-                            XmlSerializer xsSettings = new XmlSerializer(typeof(MilaDor.Pain002.Document));
+                            XmlSerializer serializer = new XmlSerializer(typeof(MilaDor.Pain002.Document));
                             XmlReaderSettings readerSettings = new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null };
-                            var doc = (MilaDor.Pain002.Document)xsSettings.Deserialize(XmlReader.Create(fs, readerSettings));
+                            var doc = (MilaDor.Pain002.Document)serializer.Deserialize(XmlReader.Create(fs, readerSettings));
                             fs.Close();
                             fs.Dispose();
                             if (DateiLesen(doc, datei))
@@ -145,55 +145,55 @@ namespace MilaDor.Program
                         sqlString += ", '" + SqlText(pain002.FinanzinstitutsId) + "' ValidationsId " + System.Environment.NewLine;
 
                         sqlString += ", '" + SqlText(pain002.OrgnGrpInfAnsSts.OriginalMessageId) + "' OrgnMsgId " + System.Environment.NewLine;
-                        var b = pain002.OrgnGrpInfAnsSts.OriginalXsdSchema != null ? pain002.OrgnGrpInfAnsSts.OriginalXsdSchema.Replace("'", "''") : string.Empty;
-                        sqlString += ", '" + b + "' OrgnMsgNmId " + System.Environment.NewLine;
-                        b = pain002.OrgnGrpInfAnsSts.GrpStatus != null ? pain002.OrgnGrpInfAnsSts.GrpStatus.Replace("'", "''") : string.Empty;
-                        sqlString += ", '" + b + "' Status " + System.Environment.NewLine;
+                        var wert = pain002.OrgnGrpInfAnsSts.OriginalXsdSchema != null ? pain002.OrgnGrpInfAnsSts.OriginalXsdSchema.Replace("'", "''") : string.Empty;
+                        sqlString += ", '" + wert + "' OrgnMsgNmId " + System.Environment.NewLine;
+                        wert = pain002.OrgnGrpInfAnsSts.GrpStatus != null ? pain002.OrgnGrpInfAnsSts.GrpStatus.Replace("'", "''") : string.Empty;
+                        sqlString += ", '" + wert + "' Status " + System.Environment.NewLine;
                         sqlString += ", GETDATE() ErfDatum , '" + SqlText(Visum) + "' Visum" + System.Environment.NewLine;
                         if (pain002.OrgnGrpInfAnsSts.ListOfPmtInfs != null)
                         {
-                            b = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].OriginalPmtInfId != null ? pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].OriginalPmtInfId.Replace("'", "''") : string.Empty;
+                            wert = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].OriginalPmtInfId != null ? pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].OriginalPmtInfId.Replace("'", "''") : string.Empty;
                         }
                         else
                         {
-                            b = string.Empty;
+                            wert = string.Empty;
                         }
-                        sqlString += " , '" + b + "' OrgnPmtInfId" + System.Environment.NewLine;
+                        sqlString += " , '" + wert + "' OrgnPmtInfId" + System.Environment.NewLine;
                         if (pain002.OrgnGrpInfAnsSts.ListOfPmtInfs != null)
                         {
                             if (pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatus != null)
                             {
-                                b = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatus.Replace("'", "''");
+                                wert = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatus.Replace("'", "''");
                             }
                             else if (pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Length > 0)
                             {
-                                b = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Replace("'", "''");
+                                wert = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Replace("'", "''");
                             }
                         }
                         else if (pain002.OrgnGrpInfAnsSts.GrpStatusInformation != null)
                         {
-                            b = pain002.OrgnGrpInfAnsSts.GrpStatusInformation.Replace("'", "''");
+                            wert = pain002.OrgnGrpInfAnsSts.GrpStatusInformation.Replace("'", "''");
                         }
                         else
                         {
-                            b = string.Empty;
+                            wert = string.Empty;
                         }
-                        sqlString += " , '" + b + "' PmtInfSts" + System.Environment.NewLine;
+                        sqlString += " , '" + wert + "' PmtInfSts" + System.Environment.NewLine;
 
                         if (pain002.OrgnGrpInfAnsSts.GrpZusatzInformation != null)
                         {
-                            b = pain002.OrgnGrpInfAnsSts.GrpZusatzInformation.Replace("'", "''");
+                            wert = pain002.OrgnGrpInfAnsSts.GrpZusatzInformation.Replace("'", "''");
                         }
                         else if (pain002.OrgnGrpInfAnsSts.ListOfPmtInfs != null)
                         {
-                            b = SqlText(pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfZusatzInformation);
+                            wert = SqlText(pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfZusatzInformation);
                         }
                         else
                         {
-                            b = string.Empty;
+                            wert = string.Empty;
 
                         }
-                        sqlString += " , '" + b + "' ZusatzInfo" + System.Environment.NewLine;
+                        sqlString += " , '" + wert + "' ZusatzInfo" + System.Environment.NewLine;
 
 
                         sqlString += " WHERE NOT EXISTS(SELECT k.TbGmxPain2Kopf_ID FROM TbGmxPain2Kopf k WHERE k.OrgnMsgId='" + SqlText(pain002.OrgnGrpInfAnsSts.OriginalMessageId) + "' " + System.Environment.NewLine;
@@ -212,36 +212,36 @@ namespace MilaDor.Program
                                 sqlString = "INSERT INTO dbo.TbGmxPain2InfAndSts (TbGmxPain2Kopf_ID, StatusId, OrgnTableId, OrgnBelegNr, TxStatus, StatusReasonCd, StatusReasonTxt, OrgnReferenz, " + System.Environment.NewLine;
                                 sqlString += "                                            ZusatzInfo, ErfDatum, Visum )" + System.Environment.NewLine;
                                 sqlString += " SELECT " + newKopfId.ToString() + " TbGmxPain2Kopf_ID " + System.Environment.NewLine;
-                                b = tx.TxStatusId != null ? tx.TxStatusId : string.Empty;
-                                sqlString += " , '" + SqlText(b) + "' StatusId " + System.Environment.NewLine;
-                                b = tx.OriginalTxInfId != null ? tx.OriginalTxInfId : string.Empty;
-                                sqlString += " , '" + SqlText(b) + "' OrgnTableId " + System.Environment.NewLine;
-                                b = tx.OriginalEnd2EndId != null ? tx.OriginalEnd2EndId : string.Empty;
-                                sqlString += " , '" + b.Replace("'", "''") + "' OrgnBelegNr " + System.Environment.NewLine;
-                                b = tx.TxStatus != null ? tx.TxStatus : string.Empty;
-                                sqlString += " , '" + SqlText(b) + "' TxStatus" + System.Environment.NewLine;
+                                wert = tx.TxStatusId != null ? tx.TxStatusId : string.Empty;
+                                sqlString += " , '" + SqlText(wert) + "' StatusId " + System.Environment.NewLine;
+                                wert = tx.OriginalTxInfId != null ? tx.OriginalTxInfId : string.Empty;
+                                sqlString += " , '" + SqlText(wert) + "' OrgnTableId " + System.Environment.NewLine;
+                                wert = tx.OriginalEnd2EndId != null ? tx.OriginalEnd2EndId : string.Empty;
+                                sqlString += " , '" + wert.Replace("'", "''") + "' OrgnBelegNr " + System.Environment.NewLine;
+                                wert = tx.TxStatus != null ? tx.TxStatus : string.Empty;
+                                sqlString += " , '" + SqlText(wert) + "' TxStatus" + System.Environment.NewLine;
                                 if (tx.TxStatusInformationReason != null)
                                 {
-                                    b = tx.TxStatusInformationReason.Replace("'", "''");
+                                    wert = tx.TxStatusInformationReason.Replace("'", "''");
                                 }
                                 else
                                 {
                                     if (!string.IsNullOrEmpty(pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason))
                                     {
-                                        b = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Replace("'", "''");
+                                        wert = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Replace("'", "''");
                                     }
                                     else
                                     {
-                                        b = string.Empty;
+                                        wert = string.Empty;
                                     }
                                 }
-                                sqlString += " , '" + b + "' StatusReasonCd" + System.Environment.NewLine;
-                                b = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
-                                sqlString += " , '" + b + "' StatusReasonTxt" + System.Environment.NewLine;
-                                b = tx.TxOriginalTxReference != null ? tx.TxOriginalTxReference.Replace("'", "''") : "";
-                                sqlString += " , '" + b + "' OrgnReferenz" + System.Environment.NewLine;
-                                b = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
-                                sqlString += " , '" + b + "' ZusatzInformationen " + System.Environment.NewLine;
+                                sqlString += " , '" + wert + "' StatusReasonCd" + System.Environment.NewLine;
+                                wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
+                                sqlString += " , '" + wert + "' StatusReasonTxt" + System.Environment.NewLine;
+                                wert = tx.TxOriginalTxReference != null ? tx.TxOriginalTxReference.Replace("'", "''") : "";
+                                sqlString += " , '" + wert + "' OrgnReferenz" + System.Environment.NewLine;
+                                wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
+                                sqlString += " , '" + wert + "' ZusatzInformationen " + System.Environment.NewLine;
                                 sqlString += ", GETDATE() ErfDatum , '" + SqlText(Visum) + "' Visum" + System.Environment.NewLine;
                                 sqlString += " WHERE NOT EXISTS(SELECT s.TbGmxPain2InfAndSts_ID FROM TbGmxPain2InfAndSts s WHERE OrgnTableId='" + SqlText(tx.OriginalTxInfId) + "')" + System.Environment.NewLine;
                                 sqlManager.ExecuteCommand(sqlString);
@@ -376,12 +376,12 @@ namespace MilaDor.Program
 
                         if (info.StsRsnInf[0].AddtlInf != null && info.StsRsnInf[0].AddtlInf.Length > 0)
                         {
-                            StringBuilder str = new StringBuilder();
+                            StringBuilder zusatzInfo = new StringBuilder();
                             foreach (var item in info.StsRsnInf[0].AddtlInf)
                             {
-                                str.Append(item + ";");
+                                zusatzInfo.Append(item + ";");
                             }
-                            paymInf.PmtInfZusatzInformation = str.ToString();
+                            paymInf.PmtInfZusatzInformation = zusatzInfo.ToString();
                         }
                     }
 
@@ -459,22 +459,22 @@ namespace MilaDor.Program
                     MilaDor.Pain002.StatusReasonInformation8CH[] r = new MilaDor.Pain002.StatusReasonInformation8CH[] { rInf };
                     if (r[0].AddtlInf != null)
                     {
-                        StringBuilder str = new StringBuilder();
+                        StringBuilder zusatzInfo = new StringBuilder();
                         foreach (var item in r[0].AddtlInf)
                         {
-                            str.Append(item + ";");
+                            zusatzInfo.Append(item + ";");
                         }
 
-                        painTx.TxZusatzInformation = str.ToString();
+                        painTx.TxZusatzInformation = zusatzInfo.ToString();
                     }
                     painTx.TxStatusInformationReason = r[0].Rsn.Item;
 
                     if (tx.OrgnlTxRef != null)
                     {
-                        RemittanceInformation5 r5 = tx.OrgnlTxRef.RmtInf;
-                        if (r5 != null)
+                        RemittanceInformation5 rmtInf = tx.OrgnlTxRef.RmtInf;
+                        if (rmtInf != null)
                         {
-                            CreditorReferenceInformation2 crInfo = r5.Strd[0].CdtrRefInf;
+                            CreditorReferenceInformation2 crInfo = rmtInf.Strd[0].CdtrRefInf;
                             painTx.TxOriginalTxReference = crInfo.Ref;
                         }
                     }
@@ -555,12 +555,12 @@ namespace MilaDor.Program
 
                         if (originalMessage.StsRsnInf.Length > 0 && originalMessage.StsRsnInf[0].AddtlInf != null && originalMessage.StsRsnInf[0].AddtlInf.Length > 0)
                         {
-                            StringBuilder str = new StringBuilder();
+                            StringBuilder zusatzInfo = new StringBuilder();
                             foreach (var item in originalMessage.StsRsnInf[0].AddtlInf)
                             {
-                                str.Append(item + ";");
+                                zusatzInfo.Append(item + ";");
                             }
-                            iPain002GroupInf.GrpZusatzInformation = str.ToString();
+                            iPain002GroupInf.GrpZusatzInformation = zusatzInfo.ToString();
                         }
                     }
                 }

@@ -145,8 +145,7 @@ namespace MilaDor.Program
                 #endregion
 
                 // PmtInf
-                PaymentInstructionInformation4_CH_pain008[] InfAvis = GetPmtInfo();
-                CstmrDrctDbtInitn.PmtInf = InfAvis;
+                CstmrDrctDbtInitn.PmtInf = GetPmtInfo();
 
                 // GroupHeader
                 CstmrDrctDbtInitn.GrpHdr = GetXmlHeader();
@@ -314,7 +313,7 @@ namespace MilaDor.Program
         {
             try
             {
-                DirectDebitTransactionInformation9_CH_pain008 sct = new DirectDebitTransactionInformation9_CH_pain008();
+                DirectDebitTransactionInformation9_CH_pain008 drctDbtTxInf = new DirectDebitTransactionInformation9_CH_pain008();
                 string pattern = "([A-Za-z0-9]|[+|\\?|/|\\-|:|\\(|\\)|\\.|,|'|\\p{Zs}])*";//<xs:pattern value="([A-Za-z0-9]|[+|\?|/|\-|:|\(|\)|\.|,|']|\p{Zs})*"/>
 
                 PaymentIdentification1_CH_pain008 PmtId = new PaymentIdentification1_CH_pain008
@@ -323,7 +322,7 @@ namespace MilaDor.Program
                     EndToEndId = Converter.ValidateValueAndPattern(fibPain008.BelegNrFaktura, pattern, 35)
                 };
 
-                sct.PmtId = PmtId;
+                drctDbtTxInf.PmtId = PmtId;
 
                 ActiveOrHistoricCurrencyAndAmount InstdAmt = new ActiveOrHistoricCurrencyAndAmount
                 {
@@ -331,14 +330,14 @@ namespace MilaDor.Program
                     Value = fibPain008.Netto
                 };
 
-                sct.InstdAmt = InstdAmt;
+                drctDbtTxInf.InstdAmt = InstdAmt;
 
-                sct.DbtrAgt = GetDbtrAgt(fibPain008);
-                sct.Dbtr = GetDebitorenDetails(fibPain008);
-                sct.DbtrAcct = GetDbtrAccount(fibPain008);
-                sct.RmtInf = GetRechnungsDetails(fibPain008);
+                drctDbtTxInf.DbtrAgt = GetDbtrAgt(fibPain008);
+                drctDbtTxInf.Dbtr = GetDebitorenDetails(fibPain008);
+                drctDbtTxInf.DbtrAcct = GetDbtrAccount(fibPain008);
+                drctDbtTxInf.RmtInf = GetRechnungsDetails(fibPain008);
 
-                return sct;
+                return drctDbtTxInf;
             }
             catch (LannetorIsoException ex)
             {
@@ -507,7 +506,7 @@ namespace MilaDor.Program
             try
             {
                 string pattern = "([a-zA-Z0-9\\.,;:'\\+\\-/\\(\\)?\\*\\[\\]\\{\\}\\\\`´~ ]|[!\"#%&<>÷=@_$£]|[àáâäçèéêëìíîïñòóôöùúûüýßÀÁÂÄÇÈÉÊËÌÍÎÏÒÓÔÖÙÚÛÜÑ])*";//<xs:pattern value="([a-zA-Z0-9\.,;:'\+\-/\(\)?\*\[\]\{\}\\`´~ ]|[!&quot;#%&amp;&lt;&gt;÷=@_$£]|[àáâäçèéêëìíîïñòóôöùúûüýßÀÁÂÄÇÈÉÊËÌÍÎÏÒÓÔÖÙÚÛÜÑ])*"/>
-                PartyIdentification32_CH_pain008 tmp = new PartyIdentification32_CH_pain008
+                PartyIdentification32_CH_pain008 dbtr = new PartyIdentification32_CH_pain008
                 {
                     Nm = Converter.ValidateValueAndPattern(pain001.KreditorName, pattern, 70)
                 };
@@ -548,9 +547,9 @@ namespace MilaDor.Program
                     pstlAdr.AdrLine = adrLine;
                 }
 
-                tmp.PstlAdr = pstlAdr;
+                dbtr.PstlAdr = pstlAdr;
 
-                return tmp;
+                return dbtr;
             }
             catch (LannetorIsoException ex)
             {
@@ -730,12 +729,12 @@ namespace MilaDor.Program
             try
             {
                 string pattern = "([a-zA-Z0-9\\.,;:'\\+\\-/\\(\\)?\\*\\[\\]\\{\\}\\\\`´~ ]|[!\"#%&<>÷=@_$£]|[àáâäçèéêëìíîïñòóôöùúûüýßÀÁÂÄÇÈÉÊËÌÍÎÏÒÓÔÖÙÚÛÜÑ])*";//<xs:pattern value="([a-zA-Z0-9\.,;:'\+\-/\(\)?\*\[\]\{\}\\`´~ ]|[!&quot;#%&amp;&lt;&gt;÷=@_$£]|[àáâäçèéêëìíîïñòóôöùúûüýßÀÁÂÄÇÈÉÊËÌÍÎÏÒÓÔÖÙÚÛÜÑ])*"/>
-                PartyIdentification32_CH_pain008 tmp = new PartyIdentification32_CH_pain008
+                PartyIdentification32_CH_pain008 cdtr = new PartyIdentification32_CH_pain008
                 {
                     Nm = Converter.ValidateValueAndPattern(Converter.GetAbsender(ZahlStelle.Absender1), pattern, 140)
                 };
 
-                return tmp;
+                return cdtr;
             }
             catch (LannetorIsoException ex)
             {
