@@ -146,20 +146,20 @@ namespace MilaDor.Program {
                 Gebueheren = 0;
                 Taxen = 0;
 
-                var oohStatus = false;
+                var isEsrZahlung = false;
                 foreach (ReportEntry4 reportEntry in notification.Ntry)
                 {
                    
                     //Storno 
                     isStorno = reportEntry.CdtDbtInd.ToString() == "DBIT";
 
-                    oohStatus = this.GetStatus(reportEntry.BkTxCd) == 99;
+                    isEsrZahlung = this.GetStatus(reportEntry.BkTxCd) == 99;
 
                     foreach (EntryDetails3 entryDetail in reportEntry.NtryDtls)
                     {
                         foreach (EntryTransaction4 txdetail in entryDetail.TxDtls)
                         {
-                           if (oohStatus)
+                           if (isEsrZahlung)
                             {
                                 oDebEsrZahlung transact = new oDebEsrZahlung();
                                 retValue += this.GetDataForEsr(txdetail, reportEntry, ref transact, isStorno, cashAccount);
@@ -227,7 +227,7 @@ namespace MilaDor.Program {
 
                 transact.BuchText = this.GetEsrZahlungsart(isStorno);
                 
-                transact.RecordArt = 2;
+                transact.RecordArt = (int)Converter.ZahlungsImportRecordArt.FileRecord;
                 //Kurze Teilnehmenummer holen
                 transact.TeilnehmerNr = this.GetKurzTeilnehmerNr(reportEntry.NtryRef, cashAccount);
        
@@ -406,11 +406,11 @@ namespace MilaDor.Program {
                 if (txdetail.Refs.InstrId != null)
                 {
                     transact.DebPostenId = 0;
-                    var xx = txdetail.Refs.InstrId.IndexOf('-');
-                    if (xx > 0)
+                    var pos = txdetail.Refs.InstrId.IndexOf('-');
+                    if (pos > 0)
                     {
-                        transact.TransLaufNr = txdetail.Refs.InstrId.Substring(xx + 1);
-                        transact.DebPostenId = Converter.TryParseToInt(txdetail.Refs.InstrId.Substring(3, xx - 3));
+                        transact.TransLaufNr = txdetail.Refs.InstrId.Substring(pos + 1);
+                        transact.DebPostenId = Converter.TryParseToInt(txdetail.Refs.InstrId.Substring(3, pos - 3));
                     }
                     else
                     {
@@ -510,21 +510,21 @@ namespace MilaDor.Program {
                     }
                 }
 
-                var cashAccount = txdetail.RltdPties;
-                if (cashAccount != null)
+                var rltdPties = txdetail.RltdPties;
+                if (rltdPties != null)
                 {
-                    if (cashAccount.Dbtr != null)
+                    if (rltdPties.Dbtr != null)
                     {
-                        var nm = cashAccount.Dbtr.Nm;
+                        var nm = rltdPties.Dbtr.Nm;
                         if (nm != null && nm.Length > 30)
                         {
                             nm = nm.Substring(0, 30);
                         }
                         transact.Name = nm;
 
-                        if (cashAccount.DbtrAcct != null)
+                        if (rltdPties.DbtrAcct != null)
                         {
-                            transact.IbanKonto =cashAccount.DbtrAcct.Id.Item.ToString();
+                            transact.IbanKonto =rltdPties.DbtrAcct.Id.Item.ToString();
                         }
                     }
                 }

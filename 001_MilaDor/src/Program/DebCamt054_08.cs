@@ -129,20 +129,20 @@ namespace MilaDor.Program
                 string retValue = string.Empty;
                 Gebueheren = 0M;
                 Taxen = 0M;
-                bool isBadzahlung = false;
+                bool isEsrZahlung = false;
 
                 foreach (ReportEntry10 reportEntry in notification.Ntry)
                 {
                     isStorno = reportEntry.CdtDbtInd.ToString() == "DBIT"; // dann Storno
 
-                    isBadzahlung = GetStatus(reportEntry.BkTxCd) == 99;
+                    isEsrZahlung = GetStatus(reportEntry.BkTxCd) == 99;
 
 
                     foreach (EntryDetails9 entryDetail in reportEntry.NtryDtls)
                     {
                         foreach (EntryTransaction10 txdetail in entryDetail.TxDtls)
                         {
-                            if (isBadzahlung)
+                            if (isEsrZahlung)
                             {
                                 MilaDor.Program.oDebEsrZahlung transact = new MilaDor.Program.oDebEsrZahlung();
                                 retValue += GetDataForEsr(txdetail, reportEntry, ref transact, isStorno, cashAccount);
@@ -202,7 +202,7 @@ namespace MilaDor.Program
                     transact.Betrag = transact.Betrag * -1;
 
                 transact.BuchText = GetEsrZahlungsart(isStorno);
-                transact.RecordArt = 2;
+                transact.RecordArt = (int)Converter.ZahlungsImportRecordArt.FileRecord;
 
                 transact.TeilnehmerNr = GetKurzTeilnehmerNr(reportEntry.NtryRef, cashAccount);
                 transact.VerabeitungsDatum = GetValutaForLsv(reportEntry.BookgDt.Item, reportEntry, txdetail);
@@ -351,12 +351,12 @@ namespace MilaDor.Program
             {
                 transact.Status = GetStatus(txdetail.BkTxCd);
 
-                string message = "00" + AuftragNr;
+                string fileNumber = "00" + AuftragNr;
                  
 
                 string retValue = "CAMT054 Verarbeitung der der Transaktion : " + (txdetail.Refs?.AcctSvcrRef != null ? txdetail.Refs?.AcctSvcrRef : "-1") + Environment.NewLine;
 
-                transact.AuftragsNr = message.Substring(message.Length - 2, 2);
+                transact.AuftragsNr = fileNumber.Substring(fileNumber.Length - 2, 2);
                 transact.Betrag = GetBetrag(txdetail);
 
                 if (isStorno) 
@@ -461,21 +461,21 @@ namespace MilaDor.Program
                     }
                 }
 
-                TransactionParties6 coupons = txdetail.RltdPties;
-                if (coupons != null)
+                TransactionParties6 rltdPties = txdetail.RltdPties;
+                if (rltdPties != null)
                 {
-                    if (coupons.Dbtr != null)
+                    if (rltdPties.Dbtr != null)
                     {
-                        string name = ((PartyIdentification135)coupons.Dbtr.Item).Nm ??"";
+                        string name = ((PartyIdentification135)rltdPties.Dbtr.Item).Nm ??"";
                         if (name.Length > 30)
                         {
                             name = name.Substring(0, 30);
                         }
                         transact.Name = name;
 
-                        if (coupons.DbtrAcct != null)
+                        if (rltdPties.DbtrAcct != null)
                         {
-                            transact.IbanKonto = coupons.DbtrAcct.Id.Item.ToString();
+                            transact.IbanKonto = rltdPties.DbtrAcct.Id.Item.ToString();
                         }
                     }
                 }
