@@ -38,18 +38,18 @@ namespace MilaDor.Program
                 //Lade Zahlungsvorschlag
                 string tableName = "Tbl";
                 DataSet ds = _sqlManager.CreateSqlDataset(GetZahlungsVorschlagQueryString(serieId, buchhaltungId), tableName);
-                var fibPain001 = new List<IFibPain001>();
+                var listOfPain = new List<IFibPain001>();
                 foreach (DataRow row in ds.Tables[tableName].Rows)
                 {
                     _pain001 = new oPain001();
                     FillPain001Fibu(row);
-                    fibPain001.Add(_pain001);
+                    listOfPain.Add(_pain001);
                     _pain001 = null;//das Spiel beginn von neue
                 }
 
                 //Lade Zahlstelle
                 SetCurrentZahlStelle(ZahlstellenId);
-                return fibPain001;
+                return listOfPain;
             }
             catch (LannetorIsoException ex)
             {
@@ -70,18 +70,18 @@ namespace MilaDor.Program
                 //Lade Zahlungsvorschlag
                 const string tableName = "Tbl";
                 var ds = _sqlManager.CreateSqlDataset(GetDebRueckZahlungsQueryString(rueckzahlungId), tableName);
-                var fibPain001 = new List<IFibPain001>();
+                var listOfPain = new List<IFibPain001>();
                 foreach (DataRow row in ds.Tables[tableName].Rows)
                 {
                     _pain001 = new oPain001();
                     FillPain001Debitor(row);
-                    fibPain001.Add(_pain001);
+                    listOfPain.Add(_pain001);
                     _pain001 = null; //das Spiel beginn von neue
                 }
 
                 //Lade Zahlstelle
-                if (fibPain001.Count > 0) SetCurrentZahlStelle(fibPain001[0].ZahlStelle);
-                return fibPain001;
+                if (listOfPain.Count > 0) SetCurrentZahlStelle(listOfPain[0].ZahlStelle);
+                return listOfPain;
             }
             catch (LannetorIsoException ex)
             {
@@ -375,18 +375,18 @@ namespace MilaDor.Program
             return value;
         }
 
-        private void GetAnschriftEndbeguenstigsterAndSubstitute(oPain001 _pain001)
+        private void GetAnschriftEndbeguenstigsterAndSubstitute(oPain001 pain001)
         {
             //Angaben Endbeguenstigter in der Mitteilung
-            _pain001.Mitteilung4 = " Urspruengliche Rechnung an " + _pain001.KreditorName;
+            pain001.Mitteilung4 = " Urspruengliche Rechnung an " + pain001.KreditorName;
 
-            _pain001.KreditorName = CheckAndRemoveString(_pain001.EndBeguenstigterAdr1, 70);
-            _pain001.KreditorStrasse = CheckAndRemoveString(_pain001.EndBeguenstigterAdr2, 70);
-            _pain001.KreditorHausNr = _pain001.EndBeguenstigterAdr3;
-            _pain001.KreditorPlz = CheckAndRemoveString(_pain001.EndBeguenstigterAdr4, 16);
-            _pain001.KreditorOrt = CheckAndRemoveString(_pain001.EndBeguenstigterOrt, 35);
-            _pain001.KreditorLand = _pain001.EndBeguenstigterLand;
-            _pain001.Iban = _pain001.EndBeguenstigterBankKtoNr;
+            pain001.KreditorName = CheckAndRemoveString(pain001.EndBeguenstigterAdr1, 70);
+            pain001.KreditorStrasse = CheckAndRemoveString(pain001.EndBeguenstigterAdr2, 70);
+            pain001.KreditorHausNr = pain001.EndBeguenstigterAdr3;
+            pain001.KreditorPlz = CheckAndRemoveString(pain001.EndBeguenstigterAdr4, 16);
+            pain001.KreditorOrt = CheckAndRemoveString(pain001.EndBeguenstigterOrt, 35);
+            pain001.KreditorLand = pain001.EndBeguenstigterLand;
+            pain001.Iban = pain001.EndBeguenstigterBankKtoNr;
         }
 
         /// <summary>
@@ -624,17 +624,17 @@ namespace MilaDor.Program
                 //Load Direct Debit Transactions
                 const string tableName = "Tbl";
                 var ds = _sqlManager.CreateSqlDataset(GetPain008QueryString(auftragnummer, faelligkeitsdatum), tableName);
-                var fibPain008 = new List<IFibPain008>();
+                var listOfPain = new List<IFibPain008>();
                 foreach (DataRow row in ds.Tables[tableName].Rows)
                 {
                     var item = new oPain008();
                     FillPain008(row, item);
-                    fibPain008.Add(item);
+                    listOfPain.Add(item);
                     item = null;//das Spiel beginn von neue
                 }
 
-                if (fibPain008.Count > 0) SetCurrentZahlStelle(fibPain008[0].ZahlStelle);
-                return fibPain008;
+                if (listOfPain.Count > 0) SetCurrentZahlStelle(listOfPain[0].ZahlStelle);
+                return listOfPain;
             }
             catch (LannetorIsoException ex)
             {
@@ -648,42 +648,42 @@ namespace MilaDor.Program
         /// Fill PAIN008
         /// </summary>
         /// <param name="row"></param>
-        private void FillPain008(DataRow row, oPain008 _pain008)
+        private void FillPain008(DataRow row, oPain008 pain008)
         {
             try
             {
-                _pain008.ZahlungId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "ZahlungId"));
-                _pain008.PostenId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbDebPosten_ID"));
-                _pain008.AdrPersonId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbAdrPerson_ID"));
-                _pain008.ZahlStelle = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbGmxZahlStellen_id"));
-                _pain008.Mitteilung1 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung1"));
-                _pain008.Mitteilung2 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung2"));
-                _pain008.Mitteilung3 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung3"));
-                _pain008.Mitteilung4 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung4"));
-                _pain008.BelegNrFaktura = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "FAKTNR"));
-                _pain008.Valuta = Convert.ToDateTime(_sqlManager.GetFieldValue(row, "Valuta"));
-                _pain008.BelegDatum = Convert.ToDateTime(_sqlManager.GetFieldValue(row, "FAKTDAT"));
-                _pain008.Netto = decimal.Round(Convert.ToDecimal(_sqlManager.GetFieldValue(row, "Netto")), 2);
+                pain008.ZahlungId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "ZahlungId"));
+                pain008.PostenId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbDebPosten_ID"));
+                pain008.AdrPersonId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbAdrPerson_ID"));
+                pain008.ZahlStelle = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "TbGmxZahlStellen_id"));
+                pain008.Mitteilung1 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung1"));
+                pain008.Mitteilung2 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung2"));
+                pain008.Mitteilung3 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung3"));
+                pain008.Mitteilung4 = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Mitteilung4"));
+                pain008.BelegNrFaktura = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "FAKTNR"));
+                pain008.Valuta = Convert.ToDateTime(_sqlManager.GetFieldValue(row, "Valuta"));
+                pain008.BelegDatum = Convert.ToDateTime(_sqlManager.GetFieldValue(row, "FAKTDAT"));
+                pain008.Netto = decimal.Round(Convert.ToDecimal(_sqlManager.GetFieldValue(row, "Netto")), 2);
                 //Kontoinformation die by LSV/DD von Schweizer Post bekommen wurde 
-                _pain008.KontoNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "PostKontoNr"));
-                _pain008.Iban = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "IBANKonto"));
-                _pain008.BankClearingNr = _sqlManager.GetFieldValue(row, "BclNr").Trim();
-                if (string.IsNullOrEmpty(_pain008.BankClearingNr))
-                    _pain008.BankClearingNr = Converter.HelpSetGetBankClearingNummer(_pain008, false);
-                if (_pain008.BankClearingNr == "9000") _pain008.BankClearingNr = "09000"; //Comes without 09000
-                _pain008.Waehrungscode = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Waehrungscode"));
-                _pain008.Bic = _sqlManager.GetFieldValue(row, "BIC").ToUpper();
-                _pain008.Source = "DEB";
-                _pain008.KreditorName = (Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Name")) + " " + Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Vorname"))).TrimEnd();
-                _pain008.KreditorName = CheckAndRemoveString(_pain008.KreditorName, 70);
-                _pain008.KreditorStrasse = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Strasse")), 70);
-                _pain008.KreditorHausNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "HausNr"));
-                _pain008.KreditorPlz = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Plz")), 16);
-                _pain008.KreditorOrt = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Ort")), 35);
-                _pain008.KreditorLand = "CH";
-                _pain008.LaufId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "AuftragsNr"));
-                _pain008.ReferenzNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "RefZeileK"));
-                _pain008.LaufNr = _sqlManager.GetFieldValue(row, "TransLaufNr");
+                pain008.KontoNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "PostKontoNr"));
+                pain008.Iban = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "IBANKonto"));
+                pain008.BankClearingNr = _sqlManager.GetFieldValue(row, "BclNr").Trim();
+                if (string.IsNullOrEmpty(pain008.BankClearingNr))
+                    pain008.BankClearingNr = Converter.HelpSetGetBankClearingNummer(pain008, false);
+                if (pain008.BankClearingNr == "9000") pain008.BankClearingNr = "09000"; //Comes without 09000
+                pain008.Waehrungscode = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Waehrungscode"));
+                pain008.Bic = _sqlManager.GetFieldValue(row, "BIC").ToUpper();
+                pain008.Source = "DEB";
+                pain008.KreditorName = (Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Name")) + " " + Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Vorname"))).TrimEnd();
+                pain008.KreditorName = CheckAndRemoveString(pain008.KreditorName, 70);
+                pain008.KreditorStrasse = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Strasse")), 70);
+                pain008.KreditorHausNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "HausNr"));
+                pain008.KreditorPlz = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Plz")), 16);
+                pain008.KreditorOrt = CheckAndRemoveString(Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "Ort")), 35);
+                pain008.KreditorLand = "CH";
+                pain008.LaufId = Converter.TryParseToInt(_sqlManager.GetFieldValue(row, "AuftragsNr"));
+                pain008.ReferenzNr = Converter.ConvertToSwift(_sqlManager.GetFieldValue(row, "RefZeileK"));
+                pain008.LaufNr = _sqlManager.GetFieldValue(row, "TransLaufNr");
             }
             catch (LannetorIsoException ex)
             {

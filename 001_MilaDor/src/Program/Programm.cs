@@ -116,7 +116,6 @@ namespace MilaDor.Program
         private string GetPain001_03_ForFibuKreditor(int buchhaltungId, int fibserieId, DateTime ausfuehrungsdatum,
             int ZahlStelle)
         {
-            string message;
             try
             {
                 _fibPain001 = new FibPain001(Datasource, Database, UserName, Password);
@@ -128,12 +127,11 @@ namespace MilaDor.Program
                     _fibPain001.DetailAnzeige = DetailAnzeige;
                 }
 
-                message = _fibPain001.GetPain001ForFibuKreditor(buchhaltungId, fibserieId, ausfuehrungsdatum, ZahlStelle);
-                return message;
+                return _fibPain001.GetPain001ForFibuKreditor(buchhaltungId, fibserieId, ausfuehrungsdatum, ZahlStelle);
             }
-            catch (LannetorIsoException idex)
+            catch (LannetorIsoException ex)
             {
-                OnError(new ErrorMessageArgs(idex.Meldung));
+                OnError(new ErrorMessageArgs(ex.Meldung));
                 return string.Empty;
             }
         }
@@ -142,7 +140,6 @@ namespace MilaDor.Program
         private string GetPain001_09_ForFibuKreditor(int buchhaltungId, int fibserieId, DateTime ausfuehrungsdatum,
             int ZahlStelle)
         {
-            string message;
             try
             {
                 _fibPain001_09 = new FibPain001_09(Datasource, Database, UserName, Password);
@@ -154,12 +151,11 @@ namespace MilaDor.Program
                     _fibPain001_09.DetailAnzeige = DetailAnzeige;
                 }
 
-                message = _fibPain001_09.GetPain001ForFibuKreditor(buchhaltungId, fibserieId, ausfuehrungsdatum, ZahlStelle);
-                return message;
+                return _fibPain001_09.GetPain001ForFibuKreditor(buchhaltungId, fibserieId, ausfuehrungsdatum, ZahlStelle);
             }
-            catch (LannetorIsoException idex)
+            catch (LannetorIsoException ex)
             {
-                OnError(new ErrorMessageArgs(idex.Meldung));
+                OnError(new ErrorMessageArgs(ex.Meldung));
                 return string.Empty;
             }
         }
@@ -167,7 +163,6 @@ namespace MilaDor.Program
 
         private string GetPain001_03_ForDebitor(int rueckzahlungId)
         {
-            string message;
             try
             {
                 _fibPain001 = new FibPain001(Datasource, Database, UserName, Password);
@@ -179,19 +174,17 @@ namespace MilaDor.Program
                     _fibPain001.DetailAnzeige = DetailAnzeige;
                 }
 
-                message = _fibPain001.GetPain001ForDebitor(rueckzahlungId);
-                return message;
+                return _fibPain001.GetPain001ForDebitor(rueckzahlungId);
             }
-            catch (LannetorIsoException idex)
+            catch (LannetorIsoException ex)
             {
-                OnError(new ErrorMessageArgs(idex.Meldung));
+                OnError(new ErrorMessageArgs(ex.Meldung));
                 return string.Empty;
             }
         }
 
         private string GetPain001_09_ForDebitor(int rueckzahlungId)
         {
-            string message;
             try
             {
                 _fibPain001_09 = new FibPain001_09(Datasource, Database, UserName, Password);
@@ -203,12 +196,11 @@ namespace MilaDor.Program
                     _fibPain001_09.DetailAnzeige = DetailAnzeige;
                 }
 
-                message = _fibPain001_09.GetPain001ForDebitor(rueckzahlungId);
-                return message;
+                return _fibPain001_09.GetPain001ForDebitor(rueckzahlungId);
             }
-            catch (LannetorIsoException idex)
+            catch (LannetorIsoException ex)
             {
-                OnError(new ErrorMessageArgs(idex.Meldung));
+                OnError(new ErrorMessageArgs(ex.Meldung));
                 return string.Empty;
             }
         }
@@ -228,16 +220,14 @@ namespace MilaDor.Program
             }
             try
             {
-                var message = string.Empty;
                 _fibPain008 = new FibPain008(Datasource, Database, UserName, Password);
                 _currentArt = Converter.ArtOfPain.Pain008;
 
-                message = _fibPain008.GetPain008(auftragsnummer, faelligkeitsdatum, vertragsnummer);
-                return message;
+                return _fibPain008.GetPain008(auftragsnummer, faelligkeitsdatum, vertragsnummer);
             }
-            catch (LannetorIsoException idex)
+            catch (LannetorIsoException ex)
             {
-                OnError(new ErrorMessageArgs(idex.Meldung));
+                OnError(new ErrorMessageArgs(ex.Meldung));
                 return string.Empty;
             }
 

@@ -168,7 +168,7 @@ namespace MilaDor.Program
                     new SqlCommand("UPDATE " + tableName + " SET " + fieldname + "=@blob WHERE "+tableName+"_Id=" + tableid.ToString(),
                     Connection);
                 command.Parameters.AddWithValue("@blob", fileSerializedData);
-                var rs = command.ExecuteNonQuery();
+                command.ExecuteNonQuery();
             }
             catch (LannetorIsoException ex)
             {
