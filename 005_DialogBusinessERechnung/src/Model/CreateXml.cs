@@ -345,8 +345,8 @@ namespace Dialog.Business.ERechnung.Model
 		}
 		public AppendixType GetXmlAppendixType(string strPdfPath)
 		{
-			var path = new PdFtoBase64();
-			return GetXmlAppendixTypeByBase64String(path.GetBase64FromPdf(strPdfPath));
+			var pdfToBase64 = new PdFtoBase64();
+			return GetXmlAppendixTypeByBase64String(pdfToBase64.GetBase64FromPdf(strPdfPath));
 		}
 		public AppendixType GetXmlAppendixTypeByBase64String(string base64)
 		{
@@ -407,8 +407,7 @@ namespace Dialog.Business.ERechnung.Model
 			};
 
 			//Für den Upload wird der Zeichensatz auf Ascii heruntergesetzt.
-			var xmlEnvelopeEx = xmlEnvelope;
-			xmlEnvelopeEx = CharactersetDowngrader.DowngradeEnvelopeToAscii(xmlEnvelopeEx);
+			var xmlEnvelopeEx = CharactersetDowngrader.DowngradeEnvelopeToAscii(xmlEnvelope);
 
 
 

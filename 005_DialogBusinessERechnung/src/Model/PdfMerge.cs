@@ -14,7 +14,7 @@ namespace Dialog.Business.ERechnung.Model
 
 		public static string MergePdfWithBeilage(string pdfpathfaktura, string pdfpathbeilage, out bool orginaleBeilageIstPdf )
 		{
-			PdfDocument outputDocument;
+			PdfDocument inputDocumentBeilage;
 			PdfDocument outputFinalDocument = new PdfDocument();
 			orginaleBeilageIstPdf = false;
 
@@ -40,16 +40,16 @@ namespace Dialog.Business.ERechnung.Model
 			if( Path.GetExtension(pdfpathbeilage).ToLowerInvariant() == ".pdf" )
 			{
 				orginaleBeilageIstPdf = true;
-				outputDocument = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
+				inputDocumentBeilage = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
 			}
 			else
 			{
 				pdfpathbeilage = ConvertToPdf( pdfpathbeilage );
-				outputDocument = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
+				inputDocumentBeilage = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
 			}
 
 			CopyPages(inputDocumentFaktura, outputFinalDocument);
-			CopyPages(outputDocument, outputFinalDocument);
+			CopyPages(inputDocumentBeilage, outputFinalDocument);
 
 			outputFinalDocument.Save(pdfpathfaktura);
 

@@ -153,9 +153,9 @@ namespace Dialog.Business.ERechnung.Model
         {
             if (Inst.ConOpen())
             {
-                var pcSet = Inst.CreateSqlDataset($"SELECT {field} FROM {table} WHERE {where}", table);
+                var dataSet = Inst.CreateSqlDataset($"SELECT {field} FROM {table} WHERE {where}", table);
 
-                foreach (DataRow row in pcSet.Tables[table].Rows)
+                foreach (DataRow row in dataSet.Tables[table].Rows)
                 {
                     return Inst.GetFieldValue(row, field);
                 }
@@ -252,15 +252,15 @@ namespace Dialog.Business.ERechnung.Model
 
             string input = $"0\\PERSADRBLOSTEeBILL\\\\{tbAdrPersonId}\\{defaultMandantMode}\\\\\\";
             Cmd.Parameters.Add(new SqlParameter("@sFunctions", SqlDbType.NVarChar, -1) { Value = input });
-            var par = new SqlParameter("@sRet", SqlDbType.NVarChar, -1) { Direction = ParameterDirection.Output };
-            Cmd.Parameters.Add(par);
+            var retParameter = new SqlParameter("@sRet", SqlDbType.NVarChar, -1) { Direction = ParameterDirection.Output };
+            Cmd.Parameters.Add(retParameter);
 
             if (ConOpen())
             {
                 try
                 {
                     Cmd.ExecuteNonQuery();
-                    value = par.Value?.ToString();
+                    value = retParameter.Value?.ToString();
                 }
                 catch (Exception e)
                 {

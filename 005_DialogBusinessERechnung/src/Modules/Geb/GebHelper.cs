@@ -32,28 +32,28 @@ namespace Dialog.Business.ERechnung.Modules.Geb
 
         public static void WriteStringToTxt(string input, string logPath, out string output)
         {
-            string path1 = logPath + "Registrierdaten-ERechnung.txt";
+            string strRegistrierdatenPath = logPath + "Registrierdaten-ERechnung.txt";
             List<string> stringList = new List<string>();
             output = input;
-            if (File.Exists(path1))
+            if (File.Exists(strRegistrierdatenPath))
             {
-                StreamReader streamReader = new StreamReader(path1);
-                string end = streamReader.ReadToEnd();
+                StreamReader streamReader = new StreamReader(strRegistrierdatenPath);
+                string existingContent = streamReader.ReadToEnd();
                 streamReader.Close();
                 if (input.Length > 154)
-                    output = end + "\r" + input;
+                    output = existingContent + "\r" + input;
                 else
-                    output = end;
-                File.Delete(path1);
+                    output = existingContent;
+                File.Delete(strRegistrierdatenPath);
                 stringList.Add(output);
-                File.WriteAllLines(path1, stringList, Encoding.ASCII);
-                RemoveEmptyLines(path1);
+                File.WriteAllLines(strRegistrierdatenPath, stringList, Encoding.ASCII);
+                RemoveEmptyLines(strRegistrierdatenPath);
             }
             else
             {
                 stringList.Add(input);
-                File.WriteAllLines(path1, stringList, Encoding.ASCII);
-                RemoveEmptyLines(path1);
+                File.WriteAllLines(strRegistrierdatenPath, stringList, Encoding.ASCII);
+                RemoveEmptyLines(strRegistrierdatenPath);
             }
         }
 

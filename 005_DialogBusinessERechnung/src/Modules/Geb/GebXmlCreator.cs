@@ -108,98 +108,96 @@ namespace Dialog.Business.ERechnung.Modules.Geb
         {
             decimal decTotalWithOutTax;
             decimal decTotalTaxAmount;
-            decimal decRadio;
-            decimal feeForm;
-            decRadio = 0;
+            decimal decTotalInclusiveTax;
+            decimal decPricePerUnitExclusiveTax;
+            decTotalInclusiveTax = 0;
             decTotalWithOutTax = 0;
             decTotalTaxAmount = 0;
 
             string strSql = string.Format("Select * from TbFakFaktPos where TbFakFakt_ID ={0} AND Zeilenart in ('1', '4', '6', '8', '11', '9')", dblFaktFaktId);
             DataSet ds = SQLManager.Inst.CreateSqlDataset(strSql, "FakFaktPos");
-            TaxDetailType tmpTaxDetails;
+            TaxDetailType newTaxDetail;
             System.Collections.Generic.List<TaxDetailType> taxDetails = new System.Collections.Generic.List<TaxDetailType>();
             int p = 0;
-            foreach (DataRow xr in ds.Tables["FakFaktPos"].Rows)
+            foreach (DataRow rowFakFaktPos in ds.Tables["FakFaktPos"].Rows)
             {
                 decimal decTaxAmount;
                 decTaxAmount = 0;
                 decimal decRatio;
                 decRatio = 0;
-                int mwstBerechnungsArt = Convert.ToInt16(SQLManager.Inst.GetFieldValue(xr, "MwstBerechnungsart"));
+                int mwstBerechnungsArt = Convert.ToInt16(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MwstBerechnungsart"));
                 decimal decTotalValue;
-                if (SQLManager.Inst.GetFieldValue(xr, "Zeilenart") == "9")
-                    decTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Betrag")), 2) * -1;
+                if (SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Zeilenart") == "9")
+                    decTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Betrag")), 2) * -1;
                 else
-                    decTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Betrag")), 2);
-                if (xr["MWST_Betrag"] != DBNull.Value)
+                    decTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Betrag")), 2);
+                if (rowFakFaktPos["MWST_Betrag"] != DBNull.Value)
                 {
-                    if (xr["MWST_Betrag"].ToString() != "0.0000")
+                    if (rowFakFaktPos["MWST_Betrag"].ToString() != "0.0000")
                     {
                         if (mwstBerechnungsArt == 1)
-                            decTotalValue += Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Betrag")), 2);
-                        decTaxAmount = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Betrag")), 2);
-                        decRatio = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Ansatz")), 2);
+                            decTotalValue += Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Betrag")), 2);
+                        decTaxAmount = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Betrag")), 2);
+                        decRatio = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Ansatz")), 2);
                     }
                 }
                 decimal decLineTotalValue;
                 if (mwstBerechnungsArt > 0)
-                    decLineTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Betrag")), 2);
+                    decLineTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Betrag")), 2);
                 else
-                    decLineTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Betrag")), 2) - Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Betrag")), 2);
-                if (SQLManager.Inst.GetFieldValue(xr, "Zeilenart") == "9")
+                    decLineTotalValue = Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Betrag")), 2) - Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Betrag")), 2);
+                if (SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Zeilenart") == "9")
                     decLineTotalValue *= -1;
 
                 string sqlRechenartcheck = String.Format("SELECT Count(*) AS Count FROM TbFakFaktPos a INNER JOIN TbFakGrundtarif b ON a.TarifNr = b.TARIFNR INNER JOIN TbFakRechenart c ON b.TbFakRechenart_ID = c.TbFakRechenart_ID WHERE c.BEZ in ('Betrag', 'Wert')AND a.TbFakFaktPos_ID = {0}",
-                    SQLManager.Inst.GetFieldValue(xr, "TbFakFaktPos_ID"));
+                    SQLManager.Inst.GetFieldValue(rowFakFaktPos, "TbFakFaktPos_ID"));
                 DataSet checkRechenart = SQLManager.Inst.CreateSqlDataset(sqlRechenartcheck, "Count");
                 decimal decQuantity;
-                decimal decPricePerUnitExclusiveTax;
-                if (Convert.ToInt16(SQLManager.Inst.GetFieldValue(checkRechenart.Tables["Count"].Rows[0], "Count")) > 0 || SQLManager.Inst.GetFieldValue(xr, "Zeilenart") == "4")
+                decimal decPricePerUnit;
+                if (Convert.ToInt16(SQLManager.Inst.GetFieldValue(checkRechenart.Tables["Count"].Rows[0], "Count")) > 0 || SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Zeilenart") == "4")
                 {
                     decQuantity = 1;
-                    decPricePerUnitExclusiveTax = Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Betrag"));
+                    decPricePerUnit = Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Betrag"));
                 }
                 else
                 {
-                    decQuantity = xr["Menge"] != DBNull.Value ? Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Menge")), 2) : 0;
-                    decPricePerUnitExclusiveTax = SQLManager.Inst.GetFieldValue(xr, "Ansatz") == "" ? 0 : Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "Ansatz"));
+                    decQuantity = rowFakFaktPos["Menge"] != DBNull.Value ? Math.Round(Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Menge")), 2) : 0;
+                    decPricePerUnit = SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Ansatz") == "" ? 0 : Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Ansatz"));
                 }
                 switch (mwstBerechnungsArt)
                 {
                     case 0:
-                        feeForm = decPricePerUnitExclusiveTax / (Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Ansatz")) / 100 + 1);
-                        decPricePerUnitExclusiveTax = feeForm + feeForm / 100 * Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Ansatz"));
+                        decPricePerUnitExclusiveTax = decPricePerUnit / (Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Ansatz")) / 100 + 1);
+                        decPricePerUnit = decPricePerUnitExclusiveTax + decPricePerUnitExclusiveTax / 100 * Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Ansatz"));
                         break;
                     case 1:
-                        feeForm = decPricePerUnitExclusiveTax;
-                        decPricePerUnitExclusiveTax = feeForm + feeForm / 100 * Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Ansatz"));
+                        decPricePerUnitExclusiveTax = decPricePerUnit;
+                        decPricePerUnit = decPricePerUnitExclusiveTax + decPricePerUnitExclusiveTax / 100 * Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Ansatz"));
                         break;
                     case 2:
-                        decPricePerUnitExclusiveTax = Convert.ToDecimal(SQLManager.Inst.GetFieldValue(xr, "MWST_Betrag"));
-                        feeForm = 0;
+                        decPricePerUnit = Convert.ToDecimal(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "MWST_Betrag"));
+                        decPricePerUnitExclusiveTax = 0;
                         decLineTotalValue = 0;
                         break;
                     default:
-                        decPricePerUnitExclusiveTax = decPricePerUnitExclusiveTax;
-                        feeForm = 0;
+                        decPricePerUnitExclusiveTax = 0;
                         decLineTotalValue = 0;
                         break;
                 }
                 //Roundings
-                feeForm = (Math.Round(feeForm * 20, MidpointRounding.AwayFromZero)) * (decimal)0.05;
                 decPricePerUnitExclusiveTax = (Math.Round(decPricePerUnitExclusiveTax * 20, MidpointRounding.AwayFromZero)) * (decimal)0.05;
-                lineItemType[p] = new LineItemType();
-                lineItemType[p] = cxml.GetXmlBillLineItems(SQLManager.Inst.GetFieldValue(xr, "Zeile"), null, null, SQLManager.Inst.GetFieldValue(xr, "Positionstext"), decQuantity, decLineTotalValue, decTotalValue, decTaxAmount, decRatio, decPricePerUnitExclusiveTax, feeForm);
+                decPricePerUnit = (Math.Round(decPricePerUnit * 20, MidpointRounding.AwayFromZero)) * (decimal)0.05;
+                lineItemType[p] = cxml.GetXmlBillLineItems(SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Zeile"), null, null, SQLManager.Inst.GetFieldValue(rowFakFaktPos, "Positionstext"), decQuantity, decLineTotalValue, decTotalValue, decTaxAmount, decRatio, decPricePerUnit, decPricePerUnitExclusiveTax);
                 decTotalWithOutTax += decLineTotalValue;
-                decRadio += decTotalValue;
+                decTotalInclusiveTax += decTotalValue;
                 decTotalTaxAmount += decTaxAmount;
                 int i = 0;
                 int flag = 0;
                 if (taxDetails.Count > 0)
                 {
-                    foreach (TaxDetailType tmp in taxDetails)
+                    foreach (TaxDetailType taxDetail in taxDetails)
                     {
-                        if (tmp.Rate == decRatio)
+                        if (taxDetail.Rate == decRatio)
                         {
                             flag = 1;
                             break;
@@ -215,18 +213,18 @@ namespace Dialog.Business.ERechnung.Modules.Geb
                 }
                 else
                 {
-                    tmpTaxDetails = new TaxDetailType
+                    newTaxDetail = new TaxDetailType
                     {
                         Rate = decRatio,
                         Amount = decTaxAmount,
                         BaseAmountInclusiveTax = decTotalValue,
                         BaseAmountExclusiveTax = decLineTotalValue
                     };
-                    taxDetails.Add(tmpTaxDetails);
+                    taxDetails.Add(newTaxDetail);
                 }
                 p++;
             }
-            return cxml.GetXmlSummaryType(decRadio, decTotalWithOutTax, decTotalTaxAmount, taxDetails);
+            return cxml.GetXmlSummaryType(decTotalInclusiveTax, decTotalWithOutTax, decTotalTaxAmount, taxDetails);
         }
     }
 

@@ -59,8 +59,7 @@ inner join TbFakFaktSetup f on p.TbFakFaktSetup_ID = f.TbFakFaktSetup_ID
 where p.STEUERPOSTEN = 1" +
              $@" and p.steuerobjekt = {steuerObjekt}";
 
-            var ds = SQLManager.Inst.CreateSqlDataset(sqlSte, "FAKTURA");
-            return ds;
+            return SQLManager.Inst.CreateSqlDataset(sqlSte, "FAKTURA");
         }
 
         public static string GetFileBase64(int fileId, string connectionString)
@@ -77,12 +76,12 @@ where p.STEUERPOSTEN = 1" +
                               $@" and TbGMXFile_ID = {fileId}";
             }
 
-            var connectionStringCo = SQLManager.Inst.Con.ConnectionString;
+            var previousConnectionString = SQLManager.Inst.Con.ConnectionString;
             SQLManager.Inst.ConSet(connectionString);
             SQLManager.Inst.ConOpen();
             var ds = SQLManager.Inst.CreateSqlDataset(sqlFile, "FILE");
             SQLManager.Inst.ConClose();
-            SQLManager.Inst.ConSet(connectionStringCo);
+            SQLManager.Inst.ConSet(previousConnectionString);
             SQLManager.Inst.ConOpen();
             return ds.Tables["FILE"].Rows.Cast<DataRow>().Select(dataRow => SQLManager.Inst.GetFieldValue(dataRow, "base64String")).FirstOrDefault();
         }
@@ -103,12 +102,12 @@ where p.STEUERPOSTEN = 1" +
                 using (MemoryStream stream = new MemoryStream())
                 {
                     outputDocument.Save(stream, false);
-                    byte[] bt = new byte[stream.Length];
+                    byte[] bytes = new byte[stream.Length];
                     stream.Seek(0, SeekOrigin.Begin);
                     stream.Flush();
-                    stream.Read(bt, 0, (int)stream.Length);
-                    PdfDocument demoFile = PdfReader.Open(stream, PdfDocumentOpenMode.Import);
-                    return Convert.ToBase64String(bt);
+                    stream.Read(bytes, 0, (int)stream.Length);
+                    PdfDocument testDocument = PdfReader.Open(stream, PdfDocumentOpenMode.Import);
+                    return Convert.ToBase64String(bytes);
                 }
             }
         }
@@ -163,7 +162,7 @@ where p.STEUERPOSTEN = 1" +
         public static string GetTansactionIdFromXml(string xmlFile)
         {
             XDocument xmlFileContent = XDocument.Load(xmlFile);
-            var transactionIds = xmlFileContent.Descendants("TransactionID").Select(t => t);
+            var transactionIds = xmlFileContent.Descendants("TransactionID");
 
             return transactionIds.FirstOrDefault()?.Value;
 

@@ -136,7 +136,6 @@ namespace Dialog.Business.ERechnung.Modules.Ste
             };
 
             var amount = (decimal) steuerRechnung.Betrag;
-            var fixAmount = (decimal) steuerRechnung.Betrag;
             if (amount <= 0)
             {
                 billHeader.PaymentInformation.PaymentType = BillHeaderTypePaymentInformationPaymentType.CREDIT;
@@ -155,7 +154,7 @@ namespace Dialog.Business.ERechnung.Modules.Ste
 
             var xmlLineItems = new[]
             {
-                createXml.GetXmlBillLineItems("1", null, null, steuerRechnung.Betreff, 1, amount, fixAmount, 0, 0, 0, 0),
+                createXml.GetXmlBillLineItems("1", null, null, steuerRechnung.Betreff, 1, amount, amount, 0, 0, 0, 0),
             };
             var summaryType = createXml.GetXmlSummaryType(amount, amount, 0);
 
@@ -208,14 +207,14 @@ namespace Dialog.Business.ERechnung.Modules.Ste
                 instalments.Add(instalment);
             }
 
-            var raten1 = new BillHeaderTypePaymentInformationInstalments()
+            var instalmentsGroup = new BillHeaderTypePaymentInformationInstalments()
             {
                 Instalment = instalments.ToArray(),
             };
 
             var listOfRaten = new List<BillHeaderTypePaymentInformationInstalments>()
             {
-                raten1
+                instalmentsGroup
             };
 
             return listOfRaten.ToArray();
