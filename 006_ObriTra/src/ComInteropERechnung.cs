@@ -34,16 +34,15 @@ namespace ObriTra
        
         public string GetBase64(string strPath)
         {
-            PdFtoBase64 ptb = new PdFtoBase64();
-            return ptb.GetBase64FromPdf(strPath);
+            PdFtoBase64 oPdfToBase64 = new PdFtoBase64();
+            return oPdfToBase64.GetBase64FromPdf(strPath);
         }
 
         public string CreateXmlFileGeb(string strTbFibSerieId, string strPdfPath, string strBillerId, double dblFaktFaktId)
         {
             try
             {
-                string t = GebXmlCreator.CreateXmlFileInner(strTbFibSerieId, strPdfPath, strBillerId,dblFaktFaktId);
-                return t;
+                return GebXmlCreator.CreateXmlFileInner(strTbFibSerieId, strPdfPath, strBillerId,dblFaktFaktId);
             }
             catch (Exception ex)
             {
@@ -175,50 +174,50 @@ namespace ObriTra
         }
         public static void ErrorHandlingPost(string errorCode, string transactionId, string reasonText)
         {
-            string t = " ";
+            string strFehlertext = " ";
             string status = "NOK";
             switch (errorCode)
             {
                 case "13":
-                    t = t + "Das dazugehörige PDF der Rechnung wurde noch nicht eingeliefert";
+                    strFehlertext = strFehlertext + "Das dazugehörige PDF der Rechnung wurde noch nicht eingeliefert";
                     break;
                 case "01":
-                    t = t + "ESRReferenceNr Prüfung ist fehlgeschlagen (Syntax).";
+                    strFehlertext = strFehlertext + "ESRReferenceNr Prüfung ist fehlgeschlagen (Syntax).";
                     break;
                 case "02":
-                    t = t + "EbillAccountID existiert nicht!";
+                    strFehlertext = strFehlertext + "EbillAccountID existiert nicht!";
                     break;
                 case "03":
-                    t = t + "EBillAccountID ist formell falsch (Syntax).";
+                    strFehlertext = strFehlertext + "EBillAccountID ist formell falsch (Syntax).";
                     break;
                 case "04":
-                    t = t + "EBillAccountID ist gelöscht und akzeptiert keine E-Rechnungen mehr.";
+                    strFehlertext = strFehlertext + "EBillAccountID ist gelöscht und akzeptiert keine E-Rechnungen mehr.";
                     break;
                 case "05":
-                    t = t + "Die Rechnung kann nicht überschrieben werden, da sie bereits signiert oder weitergeleitet ist.";
+                    strFehlertext = strFehlertext + "Die Rechnung kann nicht überschrieben werden, da sie bereits signiert oder weitergeleitet ist.";
                     break;
                 case "06":
-                    t = t + "Rechnungssteller ist nicht signiert.";
+                    strFehlertext = strFehlertext + "Rechnungssteller ist nicht signiert.";
                     break;
                 case "07":
-                    t = t + "Die BillerID ist gelöscht.";
+                    strFehlertext = strFehlertext + "Die BillerID ist gelöscht.";
                     break;
                 case "103":
-                    t = t + "Ungültig aufgrund Stammdateneintrag (SIX Paynet).";
+                    strFehlertext = strFehlertext + "Ungültig aufgrund Stammdateneintrag (SIX Paynet).";
                     break;
                 case "25":
-                    t = t + "Der Rechnungsempfänger hat die Rechnung abgelehnt.";
+                    strFehlertext = strFehlertext + "Der Rechnungsempfänger hat die Rechnung abgelehnt.";
                     status = "OK";
                     break;
                 default:
-                    t = t + reasonText;
+                    strFehlertext = strFehlertext + reasonText;
                     break;
             }
-            t = t.Replace("'","\"");
+            strFehlertext = strFehlertext.Replace("'","\"");
 
-            string sql = "ReasonCode = '" + EscapeSql(errorCode) + "', StatusPost = '" + status + "', ReasonText ='" + t + "'";
+            string sql = "ReasonCode = '" + EscapeSql(errorCode) + "', StatusPost = '" + status + "', ReasonText ='" + strFehlertext + "'";
             SQLManager.Inst.Update("TbFakERechnungHistory", sql, "TbFakFakt_ID =" + SQLManager.Inst.GetFieldValue("TbFakFakt", "TbFakFakt_ID", "FaktNr = '" + EscapeSql(transactionId) + "'"));
-            MessageBox.Show("Die Rechnung:" + transactionId + " konnte nicht von der Post verarbeitet werden." + Environment.NewLine + "Fehler:" + t);
+            MessageBox.Show("Die Rechnung:" + transactionId + " konnte nicht von der Post verarbeitet werden." + Environment.NewLine + "Fehler:" + strFehlertext);
         }
 
         private static string EscapeSql(string value)

@@ -29,16 +29,16 @@ namespace ObriTra
         {
             //Declares an array with 10 lines
             String[] eBillBenutzer = new String[10];
-            string registration = (words[0] ?? string.Empty).Replace("'", "''");
+            string eBillAccountId = (words[0] ?? string.Empty).Replace("'", "''");
 
-            DataSet dataset = SQLManager.Inst.CreateSqlDataset("Select * From TbKatPersonPendentEBillAccount where EBillAccountID ='" + registration + "'",
+            DataSet dataset = SQLManager.Inst.CreateSqlDataset("Select * From TbKatPersonPendentEBillAccount where EBillAccountID ='" + eBillAccountId + "'",
             "TbEreEBillKonfiguration");
             DataTable data = dataset.Tables["TbEreEBillKonfiguration"];
 
             foreach (DataRow row in data.Rows)
             {
-                var eBillId = SQLManager.Inst.GetFieldValue(row, "TbEreEBillKonfiguration_ID");
-                this.eBillKonfigurationId = Convert.ToDecimal(eBillId == "" ? 0 : Convert.ToDecimal(eBillId));
+                var konfigurationId = SQLManager.Inst.GetFieldValue(row, "TbEreEBillKonfiguration_ID");
+                this.eBillKonfigurationId = konfigurationId == "" ? 0 : Convert.ToDecimal(konfigurationId);
                 if (this.eBillKonfigurationId <= 0)
                 {
                     MessageBox.Show("Für die Registrierung mit der eBill-Account-ID: '" + words[0] + "' wurde keine zugewiesene Konfiguration gefunden. Bitte kontaktieren sie den Support");

@@ -95,7 +95,6 @@ namespace ObriTra
                 words[8] = "";
                 words[9] = customerRegistration.Email;
                 words[10] = "";
-                words[11] = "";
                 words[11] = customerRegistration
                     .CustomerSubscriptionFormField?
                     .FirstOrDefault(x => x.TechnicalID == "INVOICENBR")?
@@ -227,8 +226,7 @@ namespace ObriTra
 
                 #region getHausNr
 
-                string strTempA = words[4];
-                foreach (char t in strTempA)
+                foreach (char t in words[4])
                 {
                     if (Char.IsNumber(t))
                     {
@@ -329,15 +327,15 @@ namespace ObriTra
                 {
                     h = 0;
 
-                    string preName1 = words[1];
-                    string preName2 = words[1];
+                    string namePart1 = words[1];
+                    string namePart2 = words[1];
 
                     foreach (char t in words[1])
                     {
                         if (t.ToString(CultureInfo.InvariantCulture) == "-" || t.ToString(CultureInfo.InvariantCulture) == " ")
                         {
-                            preName1 = words[1].Substring(0, h);
-                            preName2 = words[1].Substring(h + 1);
+                            namePart1 = words[1].Substring(0, h);
+                            namePart2 = words[1].Substring(h + 1);
                             break;
                         }
                         h += 1;
@@ -354,7 +352,7 @@ namespace ObriTra
                                     "inner join TBADRADRESS as c on b.TBADRADRESS_ID = c.TBADRADRESS_ID " +
                                     "where b.ADRESSART = 'MAIN' and a.NAME in ('{0}', '{1}') and a.VORNAME like '{2}' and c.STRASSE = '{3}' and c.PLZ = '{4}' " +
                                     "group by a.TBADRPERSON_ID",
-                                    EscapeSql(preName1), EscapeSql(preName2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(words[6]));
+                                    EscapeSql(namePart1), EscapeSql(namePart2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(words[6]));
                         }
                         else
                         {
@@ -365,7 +363,7 @@ namespace ObriTra
                                     "inner join TBADRADRESS as c on b.TBADRADRESS_ID = c.TBADRADRESS_ID " +
                                     "where b.ADRESSART = 'MAIN' and a.NAME in ('{0}', '{1}') and a.VORNAME like '{2}' and c.STRASSE = '{3}' and c.HAUSNR = '{4}' and c.PLZ = '{5}' " +
                                     "group by a.TBADRPERSON_ID",
-                                    EscapeSql(preName1), EscapeSql(preName2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(hausNr), EscapeSql(words[6]));
+                                    EscapeSql(namePart1), EscapeSql(namePart2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(hausNr), EscapeSql(words[6]));
                         }
                     }
                     else
@@ -377,7 +375,7 @@ namespace ObriTra
                                 "inner join TBADRADRESS as c on b.TBADRADRESS_ID = c.TBADRADRESS_ID " +
                                 "where b.ADRESSART = 'MAIN' and a.NAME in ('{0}', '{1}') and a.VORNAME like '{2}' and c.STRASSE = '{3}' and c.HAUSNR = '{4}' and c.HAUSNRZUSATZ = '{5}' and c.PLZ = '{6}' " +
                                 "group by a.TBADRPERSON_ID",
-                                EscapeSql(preName1), EscapeSql(preName2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(hausNr), EscapeSql(hausNrZs), EscapeSql(words[6]));
+                                EscapeSql(namePart1), EscapeSql(namePart2), EscapeSql(nameVornameAdd), EscapeSql(strasse), EscapeSql(hausNr), EscapeSql(hausNrZs), EscapeSql(words[6]));
                     }
 
                     _sqlDataSetAdrPerson = SQLManager.Inst.CreateSqlDataset(sqlCommand, "AdrPerson");
@@ -479,11 +477,11 @@ namespace ObriTra
 
         private bool CheckTableTbSteObjekt(string faktNr, string strERechnungTest, string name, string vorname, string adresse, string line, string[] words, decimal eBillKonfigurationId)
         {
-            string steObjekt = SQLManager.Inst.CreateSqlDataset("select count(*) Anzahl from TbSysFSY where Shortname = 'STE'", "TbSysFSY")
+            string anzahlSteModul = SQLManager.Inst.CreateSqlDataset("select count(*) Anzahl from TbSysFSY where Shortname = 'STE'", "TbSysFSY")
                                 .Tables["TbSysFSY"].Rows.Cast<DataRow>().Select(
                                     (DataRow dataRow) => SQLManager.Inst.GetFieldValue(dataRow, "Anzahl")).FirstOrDefault();
 
-            if (steObjekt == "0")
+            if (anzahlSteModul == "0")
                 return false;
 
             _sqlDataSetAdrPerson =
@@ -584,47 +582,47 @@ namespace ObriTra
 
             string whereClausel = @"WHERE b.Gueltigbis is null AND b.adressart = 'MAIN'";
 
-            DataSet _sqlDataSet;
+            DataSet sqlDataSet;
             if (sqlname != "")
             {
                 whereClausel += @"AND a.Name LIKE '%" + EscapeSql(sqlname) + "%' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                resultSet = sqlDataSet;
             }
             if (sqlvorname != "")
             {
                 whereClausel += @"AND a.Vorname LIKE '%" + EscapeSql(sqlvorname) + "%' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                if (_sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
-                    resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                if (sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
+                    resultSet = sqlDataSet;
             }
             if (sqlstrasse != "")
             {
                 whereClausel += @"AND c.Strasse LIKE '%" + EscapeSql(sqlstrasse) + "%' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                if (_sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
-                    resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                if (sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
+                    resultSet = sqlDataSet;
             }
             if (sqlhausnr != "")
             {
                 whereClausel += @"AND c.HausNr LIKE '%" + EscapeSql(sqlhausnr) + "%' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                if (_sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
-                    resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                if (sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
+                    resultSet = sqlDataSet;
             }
             if (sqlplz != "")
             {
                 whereClausel += @"AND c.PLZ = '" + EscapeSql(sqlplz) + "' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                if (_sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
-                    resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                if (sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
+                    resultSet = sqlDataSet;
             }
             if (sqlort != "")
             {
                 whereClausel += @"AND c.Ort = '" + EscapeSql(sqlort) + "' ";
-                _sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
-                if (_sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
-                    resultSet = _sqlDataSet;
+                sqlDataSet = SQLManager.Inst.CreateSqlDataset(sqlCommand + whereClausel, "sqlDataSet");
+                if (sqlDataSet.Tables["sqlDataSet"].Rows.Count >= 1)
+                    resultSet = sqlDataSet;
             }
 
             DataTable sqlResult = resultSet.Tables["sqlDataSet"];
@@ -685,7 +683,7 @@ namespace ObriTra
                 RefreshEmail(words);
 
                 if (SQLManager.Inst.Update("TbAdrPerson"
-                                           , string.Format("EBillAccountID = NULL")
+                                           , "EBillAccountID = NULL"
                                            , string.Format("EBillAccountID ='{0}'", EscapeSql(words[0]))))
                 {
                     SQLManager.Inst.ExecuteSql(string.Format("DELETE FROM TbEreAdrPersonEBillKonfiguration WHERE TbAdrPerson_ID = {0} AND TbEreEBillKonfiguration_ID = {1}", tbAdrPersonId, eBillKonfigurationId));

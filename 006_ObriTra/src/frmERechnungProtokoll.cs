@@ -23,19 +23,19 @@ namespace ObriTra
             InitializeComponent();
 
             // SQL zum holen der Rechnungsnummer
-            string strSQL1 = "SELECT FaktNr FROM TbFakFakt WHERE TbFakFakt_ID = " + vdFaktID;
-            DataSet ds1 = SQLManager.Inst.CreateSqlDataset(strSQL1, "FaktNr");
+            string strSqlFaktNr = "SELECT FaktNr FROM TbFakFakt WHERE TbFakFakt_ID = " + vdFaktID;
+            DataSet dsFaktNr = SQLManager.Inst.CreateSqlDataset(strSqlFaktNr, "FaktNr");
 
-            frm.Text = "Protokoll zu Rechnung " + SQLManager.Inst.GetFieldValue(ds1.Tables["FaktNr"].Rows[0], "FaktNr");
+            frm.Text = "Protokoll zu Rechnung " + SQLManager.Inst.GetFieldValue(dsFaktNr.Tables["FaktNr"].Rows[0], "FaktNr");
 
 
             // SQL zum holen der Protokolldaten
-            string strSQL2 = "SELECT ErfDatum As Datum, Aktion, Status, Visum FROM TbFakERechnungProtokoll WHERE TbFakFakt_ID = " + vdFaktID + " ORDER BY ErfDatum";
-            DataSet ds2 = SQLManager.Inst.CreateSqlDataset(strSQL2, "Protokoll");
+            string strSqlProtokoll = "SELECT ErfDatum As Datum, Aktion, Status, Visum FROM TbFakERechnungProtokoll WHERE TbFakFakt_ID = " + vdFaktID + " ORDER BY ErfDatum";
+            DataSet dsProtokoll = SQLManager.Inst.CreateSqlDataset(strSqlProtokoll, "Protokoll");
 
             frm.dGvERechnungProtokoll.AutoGenerateColumns = true;
             frm.dGvERechnungProtokoll.ReadOnly = true;
-            frm.dGvERechnungProtokoll.DataSource = ds2.Tables["Protokoll"];
+            frm.dGvERechnungProtokoll.DataSource = dsProtokoll.Tables["Protokoll"];
             frm.dGvERechnungProtokoll.Columns["Datum"].Width = 100;
             frm.dGvERechnungProtokoll.Columns["Aktion"].Width = 200;
             frm.dGvERechnungProtokoll.Columns["Status"].Width = 40;
