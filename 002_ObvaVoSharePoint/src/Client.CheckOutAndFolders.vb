@@ -95,11 +95,11 @@ Partial Public Class Client
             Me.userStateToLifetime(taskId) = asyncOp
         End SyncLock
 
-        Dim dummy As New UndoCheckOutEventHandler(AddressOf UndoCheckOutWorker)
+        Dim workerDelegate As New UndoCheckOutEventHandler(AddressOf UndoCheckOutWorker)
         ' Runs the worker on a thread pool thread and returns at once. The worker queues requests
         ' and calls ExecuteQuery on the passed ClientContext, so two operations running on one
         ' context at the same time mix their pending requests.
-        dummy.BeginInvoke(ClientContext, List, ID, asyncOp, Nothing, Nothing)
+        workerDelegate.BeginInvoke(ClientContext, List, ID, asyncOp, Nothing, Nothing)
     End Sub
 
     ''' <summary>
@@ -412,13 +412,12 @@ Partial Public Class Client
     Public Shared Function FindFolder(ByVal ClientContext As ClientContext, ByVal List As String,
                                       ByVal FolderName As String, ByRef exception As System.Exception) As Boolean
         Try
-            Dim oTmpEx As System.Exception = Nothing
 
             Dim sUrl As String = ""
             ' The leading slash makes the URL server-relative.
             sUrl = "/" & List & "/" & FolderName
-            Dim [oF] As Folder = ClientContext.Web.GetFolderByServerRelativeUrl(sUrl)
-            ClientContext.Load([oF])
+            Dim oFolder As Folder = ClientContext.Web.GetFolderByServerRelativeUrl(sUrl)
+            ClientContext.Load(oFolder)
             Try
                 ClientContext.ExecuteQuery()
                 Return True

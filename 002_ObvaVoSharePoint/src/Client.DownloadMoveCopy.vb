@@ -134,11 +134,11 @@ Partial Public Class Client
 
                     ' This any part can be used to obtain the destination document
                     If destinationDocumentName = "" Then
-                        Dim Reference As New SaveFile()
-                        Reference.destinationDocumentName = oListItem.File.Name
-                        Reference.extension = oListItem.FieldValues("File_x0020_Type").ToString
+                        Dim saver As New SaveFile()
+                        saver.destinationDocumentName = oListItem.File.Name
+                        saver.extension = oListItem.FieldValues("File_x0020_Type").ToString
 
-                        Dim myThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Reference.ChooseDestination))
+                        Dim myThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf saver.ChooseDestination))
                         ' The worker may be a thread-pool thread, which is MTA, while Windows
                         ' Forms UI needs a single-threaded apartment. That is why this work
                         ' gets its own STA thread.
@@ -154,7 +154,7 @@ Partial Public Class Client
                         End While
                         myThread.Join()
 
-                        destinationDocumentName = Reference.destinationDocumentName
+                        destinationDocumentName = saver.destinationDocumentName
                         ' An empty name after the dialog counts as a user cancel. The
                         ' exception is caught below, so the caller gets False with canceled
                         ' True and exception set.
@@ -202,7 +202,7 @@ Partial Public Class Client
                             If dSpan.TotalMilliseconds > 2000 And Not started Then
                                 started = True
                                 progress = New CopyFile
-                                progressThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf progress.d))
+                                progressThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf progress.ShowDialog))
                                 progressThread.SetApartmentState(ApartmentState.STA)
                                 ' Background thread, so an open progress window cannot keep
                                 ' the process alive.
@@ -221,7 +221,7 @@ Partial Public Class Client
                                 ' Progress fields are refreshed on each 20-page check once the
                                 ' window is open. fileSize is passed as the byte count in text
                                 ' form.
-                                progress.destinationDocumentName = CType(New IO.FileInfo(destinationDocumentName).Name, String)
+                                progress.destinationDocumentName = New IO.FileInfo(destinationDocumentName).Name
                                 progress.fileSize = CType(fileSizeBytes, String)
                                 progress.ticksElapsed = elapsed
                                 progress.ticksEstimated = estimated
@@ -278,10 +278,6 @@ Partial Public Class Client
     ''' 3 Stunden " and the minutes are dropped.
     ''' </summary>
     Private Shared Function TicksToFriendlyString(ByVal TimeSpan As TimeSpan) As String
-        Dim myDays As Integer = 0
-        Dim myHours As Integer = 0
-        Dim myMinutes As Integer = 0
-        Dim mySeconds As Long = 0
         Dim strOutput As String = ""
         If TimeSpan.Days > 0 Then
             strOutput = " " & TimeSpan.Days & " Tage "
@@ -565,7 +561,6 @@ Partial Public Class Client
                                        ByRef exception As Exception) As Microsoft.SharePoint.Client.FieldChoice
         Try
             Dim vList As List = ClientContext.Web.Lists.GetByTitle(List)
-            Dim vFields As FieldCollection = vList.Fields
             ' The field may be given by internal name or by display title.
             Dim vField As Field = vList.Fields.GetByInternalNameOrTitle(Field)
             ' CastTo gives a typed proxy without checking the type. The real type is only

@@ -54,7 +54,6 @@ Partial Public Class Client
                         <Out()> ByRef exception As Exception) As FieldLookup
         Try
             Dim voList As List = ClientContext.Web.Lists.GetByTitle(List)
-            Dim coFields As FieldCollection = voList.Fields
             Dim oField As Field = voList.Fields.GetByInternalNameOrTitle(Field)
             ' CastTo only retypes the client-side proxy and sends nothing to the server. Whether
             ' the field really is a lookup is known only after ExecuteQuery, which is why

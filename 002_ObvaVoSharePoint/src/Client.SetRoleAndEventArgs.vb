@@ -589,7 +589,7 @@ Partial Public Class Client
 
     Private Class CopyFile
 
-        Public WithEvents moCopyFile As New CopyDialog
+        Public WithEvents moCopyDialog As New CopyDialog
         Property sourceDocumentName As String
         Property ticksElapsed As Long
         ''' <summary>
@@ -601,9 +601,9 @@ Partial Public Class Client
                 moTicksEstimated = value
                 ' BeginInvoke marshals the update onto the dialog's own thread, because these
                 ' setters are called from the copying thread. It needs the dialog handle to exist,
-                ' which is only true once d has shown the dialog.
+                ' which is only true once ShowDialog has shown the dialog.
                 Try
-                    moCopyFile.BeginInvoke(New Action(Of Boolean)(AddressOf m_Progress), True)
+                    moCopyDialog.BeginInvoke(New Action(Of Boolean)(AddressOf m_Progress), True)
                 Catch ex As Exception
 
                 End Try
@@ -611,7 +611,7 @@ Partial Public Class Client
         End Property
         ReadOnly Property Canceled As Boolean
             Get
-                Return moCopyFile.Canceled
+                Return moCopyDialog.Canceled
             End Get
         End Property
         Private moTicksEstimated As Long
@@ -620,10 +620,10 @@ Partial Public Class Client
         ''' ShowDialog blocks until the dialog closes, so this must run on its own thread while
         ''' another thread reports progress. Any error is swallowed.
         ''' </summary>
-        Public Sub d()
+        Public Sub ShowDialog()
             Try
 
-                moCopyFile.ShowDialog(ObvaVo.SharePoint.CopyDialog.CopyDialogType.Download, sourceDocumentName, "")
+                moCopyDialog.ShowDialog(ObvaVo.SharePoint.CopyDialog.CopyDialogType.Download, sourceDocumentName, "")
 
             Catch ex As Exception
 
@@ -632,7 +632,7 @@ Partial Public Class Client
 
         Public Sub CloseForm()
             Try
-                moCopyFile.BeginInvoke(New Action(Of Boolean)(AddressOf m_CloseForm), True)
+                moCopyDialog.BeginInvoke(New Action(Of Boolean)(AddressOf m_CloseForm), True)
             Catch ex As Exception
 
             End Try
@@ -641,7 +641,7 @@ Partial Public Class Client
         WriteOnly Property timeRemaining As String
             Set(value As String)
                 Try
-                    moCopyFile.BeginInvoke(New Action(Of String)(AddressOf m_SetTime), value)
+                    moCopyDialog.BeginInvoke(New Action(Of String)(AddressOf m_SetTime), value)
                 Catch ex As Exception
 
                 End Try
@@ -651,7 +651,7 @@ Partial Public Class Client
         WriteOnly Property destinationDocumentName As String
             Set(value As String)
                 Try
-                    moCopyFile.BeginInvoke(New Action(Of String)(AddressOf m_SetDocumentName), value)
+                    moCopyDialog.BeginInvoke(New Action(Of String)(AddressOf m_SetDocumentName), value)
                 Catch ex As Exception
 
                 End Try
@@ -661,7 +661,7 @@ Partial Public Class Client
         WriteOnly Property fileSize As String
             Set(value As String)
                 Try
-                    moCopyFile.BeginInvoke(New Action(Of String)(AddressOf m_SetFileSize), value)
+                    moCopyDialog.BeginInvoke(New Action(Of String)(AddressOf m_SetFileSize), value)
                 Catch ex As Exception
 
                 End Try
@@ -670,8 +670,8 @@ Partial Public Class Client
 
         Private Sub m_Progress(ByVal Empty As Boolean)
             Try
-                moCopyFile.pro.Minimum = 0
-                moCopyFile.pro.Maximum = Integer.MaxValue
+                moCopyDialog.pro.Minimum = 0
+                moCopyDialog.pro.Maximum = Integer.MaxValue
 
                 ' Scales elapsed ticks onto the full Integer range. For example, 250 of 1000
                 ' estimated ticks gives a factor of about 2147483.6 and a value of about
@@ -679,7 +679,7 @@ Partial Public Class Client
                 ' above the estimate, makes CInt overflow. That exception is swallowed and the bar
                 ' keeps its previous value.
                 Dim factor As Double = Integer.MaxValue / moTicksEstimated
-                moCopyFile.pro.Value = CInt(factor * ticksElapsed)
+                moCopyDialog.pro.Value = CInt(factor * ticksElapsed)
 
             Catch ex As Exception
 
@@ -689,9 +689,9 @@ Partial Public Class Client
         Private Sub m_SetTime(ByVal Time As String)
             Try
                 ' Assigns only on change, so repeated identical times do not repaint the label.
-                If moCopyFile.lblTime.Text = Time Then
+                If moCopyDialog.lblTime.Text = Time Then
                 Else
-                    moCopyFile.lblTime.Text = Time
+                    moCopyDialog.lblTime.Text = Time
                 End If
             Catch ex As Exception
 
@@ -701,7 +701,7 @@ Partial Public Class Client
 
         Private Sub m_SetDocumentName(ByVal Name As String)
             Try
-                moCopyFile.lblFrom.Text = Name
+                moCopyDialog.lblFrom.Text = Name
             Catch ex As Exception
 
             End Try
@@ -714,7 +714,7 @@ Partial Public Class Client
                 ' culture, and "0" shows as "1 KB". Non-numeric text or values beyond Integer
                 ' throw, and the title is then left unchanged.
                 Size = Format(CInt(Size) \ 1024 + 1, "#,##0 KB")
-                moCopyFile.lblTitle.Text = "Herunterladen einer Datei (" + Size + ")"
+                moCopyDialog.lblTitle.Text = "Herunterladen einer Datei (" + Size + ")"
             Catch ex As Exception
 
             End Try
@@ -722,7 +722,7 @@ Partial Public Class Client
 
         Private Sub m_CloseForm(ByVal Close As Boolean)
             Try
-                moCopyFile.CloseForm()
+                moCopyDialog.CloseForm()
 
             Catch ex As Exception
 

@@ -433,7 +433,7 @@ Partial Public Class Client
                ByRef listItem As Microsoft.SharePoint.Client.ListItem, ByRef canceled As Boolean, ByRef exception As System.Exception) As Boolean
 
 
-        Dim s As System.IO.FileStream = Nothing
+        Dim oStream As System.IO.FileStream = Nothing
         Try
             If SrcDokumentName = "" Then
                 Dim opener As New OpenFile
@@ -459,7 +459,7 @@ Partial Public Class Client
                 Throw New System.Exception("Die angegebene Datei ist nicht vorhanden.")
             End If
             'Zunächst die Datei öffnen
-            s = New System.IO.FileStream(fi.FullName, System.IO.FileMode.Open)
+            oStream = New System.IO.FileStream(fi.FullName, System.IO.FileMode.Open)
             If DstDokumentName = "" Then
                 DstDokumentName = fi.Name
             End If
@@ -511,31 +511,31 @@ Partial Public Class Client
             uploader.srcDocumentName = SrcDokumentName
             uploader.list = List
             uploader.ClientContext = ClientContext
-            uploader.StreamReader = s
+            uploader.SourceStream = oStream
             uploader.fileSize = fi.Length
             ' A background thread does not keep the process alive. This thread keeps pumping
             ' messages while the upload runs.
-            Dim th As New System.Threading.Thread(AddressOf uploader.f)
-            th.SetApartmentState(System.Threading.ApartmentState.STA)
-            th.IsBackground = True
-            th.Start()
+            Dim uploadThread As New System.Threading.Thread(AddressOf uploader.Upload)
+            uploadThread.SetApartmentState(System.Threading.ApartmentState.STA)
+            uploadThread.IsBackground = True
+            uploadThread.Start()
 
             Dim showed As Boolean = False
             Dim sw As New Stopwatch
             sw.Start()
-            Dim thf As System.Threading.Thread = Nothing
+            Dim dialogThread As System.Threading.Thread = Nothing
 
-            While th.IsAlive
+            While uploadThread.IsAlive
                 System.Threading.Thread.Sleep(200)
                 System.Windows.Forms.Application.DoEvents()
                 ' The dialog appears only when the upload is still running after 2000 ms, so quick
                 ' uploads never show it. With the 200 ms poll it opens at 2000 to about 2200 ms.
                 If sw.ElapsedMilliseconds > 2000 And Not showed And Not SuppressFileCopyDialog Then
                     showed = True
-                    thf = New System.Threading.Thread(AddressOf uploader.ShowDialog)
-                    thf.SetApartmentState(System.Threading.ApartmentState.STA)
-                    thf.IsBackground = True
-                    thf.Start()
+                    dialogThread = New System.Threading.Thread(AddressOf uploader.ShowDialog)
+                    dialogThread.SetApartmentState(System.Threading.ApartmentState.STA)
+                    dialogThread.IsBackground = True
+                    dialogThread.Start()
                 End If
                 If showed Then
                     ' Cancel in the dialog returns at once with canceled True.
@@ -545,10 +545,10 @@ Partial Public Class Client
                     End If
                 End If
             End While
-            th.Join()
+            uploadThread.Join()
             If showed Then
                 uploader.CloseForm()
-                thf.Abort()
+                dialogThread.Abort()
                 System.Windows.Forms.Application.DoEvents()
             End If
             Try
@@ -557,7 +557,7 @@ Partial Public Class Client
                 Debug.Print(ex.Message)
             End Try
             ' Closed here and again in Finally. FileStream.Close tolerates the second call.
-            s.Close()
+            oStream.Close()
             If Not uploader.Exception Is Nothing Then
                 Throw uploader.Exception
             End If
@@ -582,8 +582,8 @@ Partial Public Class Client
             Return False
         Finally
             Try
-                If Not s Is Nothing Then
-                    s.Close()
+                If Not oStream Is Nothing Then
+                    oStream.Close()
                 End If
             Catch ex As Exception
                 'do nothing

@@ -16,17 +16,17 @@ Partial Public Class Client
         Public Property fileSize As String
         Public Property list As String
         Public Property ClientContext As ClientContext
-        Public Property StreamReader As System.IO.FileStream
+        Public Property SourceStream As System.IO.FileStream
         Public Property Exception As Exception
         Public Property Overwrite As Boolean = False
 
-        Public WithEvents moCopyFile As CopyDialog = New CopyDialog
+        Public WithEvents moCopyDialog As CopyDialog = New CopyDialog
         Private mbFileExistsError As Boolean = False
 #Region "Canceled"
 
         Public ReadOnly Property Canceled As Boolean
             Get
-                Return moCopyFile.Canceled
+                Return moCopyDialog.Canceled
             End Get
         End Property
 
@@ -38,7 +38,7 @@ Partial Public Class Client
         ''' Uploads the file. A failure is stored in Exception instead of being thrown, so
         ''' callers must check that property afterwards.
         ''' </summary>
-        Public Sub f()
+        Public Sub Upload()
             Dim lbOverwrite As Boolean = Overwrite
 upload:
 
@@ -46,7 +46,7 @@ upload:
                 ' The list name is used as the first path segment under the server root. For
                 ' example, list "Docs" and name "a.pdf" give "/Docs/a.pdf".
                 Dim vsServerRelativeUrl As String = "/" + List + "/" + dstDocumentName
-                Microsoft.SharePoint.Client.File.SaveBinaryDirect(ClientContext, vsServerRelativeUrl, StreamReader, lbOverwrite)
+                Microsoft.SharePoint.Client.File.SaveBinaryDirect(ClientContext, vsServerRelativeUrl, SourceStream, lbOverwrite)
 
             Catch ex As Exception
 
@@ -66,7 +66,7 @@ upload:
                                 ' Rewinds the stream so the retry sends the file from its
                                 ' first byte rather than from where the failed attempt left
                                 ' off.
-                                StreamReader.Position = 0
+                                SourceStream.Position = 0
                                 mbFileExistsError = False
                                 ' The retry runs with overwrite on. If the same error comes
                                 ' back, the user is asked again, and this repeats for as long
@@ -100,7 +100,7 @@ upload:
                 ' separators. For example, 1500 gives "2 KB", 0 gives "1 KB" and 5000000 gives
                 ' "4,883 KB". Text that is not numeric, or that exceeds Integer.MaxValue,
                 ' makes CInt throw, and then no dialog is shown.
-                If Not mbFileExistsError Then moCopyFile.ShowDialog(CopyDialog.CopyDialogType.Upload, dstDocumentName, Format(CInt(fileSize) \ 1024 + 1, "#,##0 KB"))
+                If Not mbFileExistsError Then moCopyDialog.ShowDialog(CopyDialog.CopyDialogType.Upload, dstDocumentName, Format(CInt(fileSize) \ 1024 + 1, "#,##0 KB"))
             Catch ex As Exception
 
             End Try
@@ -110,7 +110,7 @@ upload:
                 ' BeginInvoke runs the close on the dialog's UI thread and returns without
                 ' waiting. If the dialog has no window handle yet it throws, and the call is
                 ' dropped.
-                moCopyFile.BeginInvoke(New Action(Of Boolean)(AddressOf m_CloseForm), True)
+                moCopyDialog.BeginInvoke(New Action(Of Boolean)(AddressOf m_CloseForm), True)
             Catch ex As Exception
             End Try
         End Sub
@@ -119,7 +119,7 @@ upload:
                 Try
                     ' Same marshalling as CloseForm, so an update made before the dialog
                     ' exists is lost.
-                    moCopyFile.BeginInvoke(New Action(Of String)(AddressOf m_SetTime), value)
+                    moCopyDialog.BeginInvoke(New Action(Of String)(AddressOf m_SetTime), value)
                 Catch ex As Exception
                 End Try
             End Set
@@ -127,7 +127,7 @@ upload:
         Public WriteOnly Property destinationDocumentName As String
             Set(value As String)
                 Try
-                    moCopyFile.BeginInvoke(New Action(Of String)(AddressOf m_SetDocumentName), value)
+                    moCopyDialog.BeginInvoke(New Action(Of String)(AddressOf m_SetDocumentName), value)
                 Catch ex As Exception
                 End Try
             End Set
@@ -139,20 +139,20 @@ upload:
             Try
                 ' Assigns only on change, so repeated identical updates do not repaint the
                 ' label.
-                If moCopyFile.lblTime.Text <> Time Then moCopyFile.lblTime.Text = Time
+                If moCopyDialog.lblTime.Text <> Time Then moCopyDialog.lblTime.Text = Time
             Catch ex As Exception
             End Try
         End Sub
         Private Sub m_SetDocumentName(Name As String)
             Try
-                moCopyFile.lblFrom.Text = Name
+                moCopyDialog.lblFrom.Text = Name
             Catch ex As Exception
             End Try
         End Sub
         Private Sub m_CloseForm(Close As Boolean)
             Try
-                moCopyFile.Invisible()
-                moCopyFile.CloseForm()
+                moCopyDialog.Invisible()
+                moCopyDialog.CloseForm()
             Catch ex As Exception
             End Try
         End Sub
