@@ -96,31 +96,31 @@ Friend Class ListViewColumnSorter
                 End Try
 
             Case enumSortType.DateSort
-                Dim intNum1 As Date
-                Dim intNum2 As Date
+                Dim date1 As Date
+                Dim date2 As Date
 
                 Try
-                    intNum1 = Date.MinValue
+                    date1 = Date.MinValue
                     ' An empty cell becomes Date.MinValue, so blank dates sort first when
                     ' ascending.
                     If varListItem1.SubItems(ColumnToSort).Text = "" Then
-                        intNum1 = Date.MinValue
+                        date1 = Date.MinValue
                     Else
                         ' Convert.ToDateTime parses with the current culture, so a cell must use
                         ' that culture's date format to compare by date.
-                        intNum1 = Convert.ToDateTime(varListItem1.SubItems(ColumnToSort).Text)
+                        date1 = Convert.ToDateTime(varListItem1.SubItems(ColumnToSort).Text)
                     End If
 
-                    intNum2 = Date.MinValue
+                    date2 = Date.MinValue
                     If varListItem2.SubItems(ColumnToSort).Text = "" Then
-                        intNum2 = Date.MinValue
+                        date2 = Date.MinValue
                     Else
-                        intNum2 = Convert.ToDateTime(varListItem2.SubItems(ColumnToSort).Text)
+                        date2 = Convert.ToDateTime(varListItem2.SubItems(ColumnToSort).Text)
                     End If
-                    If intNum1 = intNum2 Then
+                    If date1 = date2 Then
                         compareResult = 0
                     Else
-                        If intNum1 > intNum2 Then
+                        If date1 > date2 Then
                             compareResult = 1
                         Else
                             compareResult = -1

@@ -38,7 +38,7 @@ Public Class SharePointChoiceCollection
   ''' </summary>
   Public Sub New(ByVal FieldChoice As FieldChoice)
     Try
-      For Each choice As String In (CType(FieldChoice, Microsoft.SharePoint.Client.FieldMultiChoice)).Choices
+      For Each choice As String In FieldChoice.Choices
         Add(choice, choice)
       Next
     Catch ex As System.Exception
@@ -46,10 +46,6 @@ Public Class SharePointChoiceCollection
   End Sub
 
   Public Sub Add(ByRef Item As String, Optional ByRef Key As String = Nothing, Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)
-    Dim SafeKey As String = Nothing
-    If Key IsNot Nothing Then
-      SafeKey = Key
-    End If
     ' COM passes Missing for omitted arguments, so it is turned into Nothing before it reaches
     ' Collection.Add.
     If TypeOf Before Is System.Reflection.Missing Then
@@ -58,7 +54,7 @@ Public Class SharePointChoiceCollection
     If TypeOf After Is System.Reflection.Missing Then
       After = Nothing
     End If
-    m_Collection.Add(Item, SafeKey, Before, After)
+    m_Collection.Add(Item, Key, Before, After)
   End Sub
 
   Public Function Count() As Integer

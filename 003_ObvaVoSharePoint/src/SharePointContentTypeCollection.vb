@@ -37,10 +37,6 @@ ToolboxBitmap(GetType(SharePointContentTypeCollection))> Public Class SharePoint
     ''' </summary>
     Sub Add(ByRef Item As SharePointContentType, Optional ByRef Key As String = Nothing, _
         Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)
-        Dim Key2 As String = Nothing
-        If Not Key Is Nothing Then
-            Key2 = Key
-        End If
         ' COM callers that omit an optional argument pass Missing. It is turned into Nothing
         ' so Collection.Add treats it as absent rather than as a position or key.
         If TypeOf Before Is System.Reflection.Missing Then
@@ -49,7 +45,7 @@ ToolboxBitmap(GetType(SharePointContentTypeCollection))> Public Class SharePoint
         If TypeOf After Is System.Reflection.Missing Then
             After = Nothing
         End If
-        m_Collection.Add(Item, Key2, Before, After)
+        m_Collection.Add(Item, Key, Before, After)
     End Sub
     Function Count() As Integer
         Count = m_Collection.Count()

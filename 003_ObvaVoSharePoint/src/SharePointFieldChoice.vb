@@ -56,11 +56,11 @@ ToolboxBitmap(GetType(SharePointFieldChoice))> Public Class SharePointFieldChoic
     ''' </summary>
     Public ReadOnly Property Choices() As String()
         Get
-            ' FieldChoice derives from FieldMultiChoice in the client object model, so the
-            ' cast succeeds for any set value. With no choice object set, reading Choices
+            ' FieldChoice derives from FieldMultiChoice in the client object model, which
+            ' declares Choices. With no choice object set, reading Choices
             ' throws NullReferenceException. The choices must also have been loaded through
             ' the client context.
-            Return CType(_FieldChoice, Microsoft.SharePoint.Client.FieldMultiChoice).Choices
+            Return _FieldChoice.Choices
         End Get
     End Property
 

@@ -67,10 +67,6 @@ ToolboxBitmap(GetType(SharePointFieldCollection))> Public Class SharePointFieldC
     ''' <param name="Key">The key. Set it to "Title" to address a value in the collection by FieldValuesAsTextByTitle</param>
     Sub Add(ByRef Item As SharePointField, Optional ByRef Key As String = Nothing, _
         Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)
-        Dim Key2 As String = Nothing
-        If Not Key Is Nothing Then
-            Key2 = Key
-        End If
         ' COM callers that omit an optional argument pass Missing. It becomes Nothing so
         ' Collection.Add treats it as absent.
         If TypeOf Before Is System.Reflection.Missing Then
@@ -79,7 +75,7 @@ ToolboxBitmap(GetType(SharePointFieldCollection))> Public Class SharePointFieldC
         If TypeOf After Is System.Reflection.Missing Then
             After = Nothing
         End If
-        m_Collection.Add(Item, Key2, Before, After)
+        m_Collection.Add(Item, Key, Before, After)
     End Sub
 
     ''' <summary>

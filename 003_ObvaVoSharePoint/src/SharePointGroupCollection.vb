@@ -57,13 +57,11 @@ Public Class SharePointGroupCollection
     End Sub
 
     Public Sub Add(ByRef Item As SharePointGroup, Optional ByRef Key As String = Nothing, Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)
-        Dim loKey As String = Nothing
-        If Key IsNot Nothing Then loKey = Key
         ' A COM caller that omits an optional argument passes Missing. Replacing it with Nothing
         ' makes Collection.Add treat the argument as absent.
         If TypeOf Before Is System.Reflection.Missing Then Before = Nothing
         If TypeOf After Is System.Reflection.Missing Then After = Nothing
-        m_Collection.Add(Item, loKey, Before, After)
+        m_Collection.Add(Item, Key, Before, After)
     End Sub
 
     Public Function Count() As Integer

@@ -38,14 +38,12 @@ Public Class SharePointListItemCollection
                             Optional ByRef Key As String = Nothing, _
                             Optional ByRef Before As Object = Nothing, _
                             Optional ByRef After As Object = Nothing)
-        Dim NKey As String = Nothing
-        If Key IsNot Nothing Then NKey = Key
         ' COM callers that leave out an optional argument pass Reflection.Missing. Turning it into
         ' Nothing lets Collection.Add treat it as not given. Giving both Before and After still
         ' throws.
         If TypeOf Before Is Reflection.Missing Then Before = Nothing
         If TypeOf After Is Reflection.Missing Then After = Nothing
-        m_Collection.Add(Item, NKey, Before, After)
+        m_Collection.Add(Item, Key, Before, After)
     End Sub
 
     Public Function Count() As Integer

@@ -532,11 +532,11 @@ Public Class SharePointTaxonomy
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         ' 7 is WM_SETFOCUS. The host may give focus to the window without the usual WinForms enter
         ' notification, so Enter is raised here.
-        If m.Msg = 7 Then
+        If m.Msg = CInt(WinFormsMessages.WM_SETFOCUS) Then
             OnEnter(New EventArgs)
-        ElseIf m.Msg = &H210 AndAlso (m.WParam.ToInt32() = &H201 OrElse m.WParam.ToInt32() = &H204) AndAlso Not ContainsFocus Then
+        ElseIf m.Msg = CInt(WinFormsMessages.WM_PARENTNOTIFY) AndAlso (m.WParam.ToInt32() = CInt(WinFormsMessages.WM_LBUTTONDOWN) OrElse m.WParam.ToInt32() = CInt(WinFormsMessages.WM_RBUTTONDOWN)) AndAlso Not ContainsFocus Then
             OnEnter(New EventArgs)
-        ElseIf m.Msg = 2 AndAlso Not IsDisposed AndAlso Not Disposing Then
+        ElseIf m.Msg = CInt(WinFormsMessages.WM_DESTROY) AndAlso Not IsDisposed AndAlso Not Disposing Then
             Call Dispose()
         End If
         ' The base handler always runs, including for the messages handled above.

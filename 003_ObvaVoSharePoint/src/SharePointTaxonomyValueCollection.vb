@@ -64,8 +64,6 @@ Public Class SharePointTaxonomyValueCollection
     Private m_Collection As New Collection
 
     Public Sub Add(ByRef Item As SharePointTaxonomyValue, Optional ByRef Key As String = Nothing, Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)
-        Dim stKey As String = Nothing
-        If (Not (Key Is Nothing)) Then stKey = Key
         ' Late-bound COM callers pass Missing for omitted arguments, but Collection.Add treats
         ' only Nothing as absent.
         If (TypeOf Before Is System.Reflection.Missing) Then
@@ -74,7 +72,7 @@ Public Class SharePointTaxonomyValueCollection
         If (TypeOf After Is System.Reflection.Missing) Then
             After = Nothing
         End If
-        m_Collection.Add(Item, stKey, Before, After)
+        m_Collection.Add(Item, Key, Before, After)
     End Sub
     Public Function Count() As Integer
         Return m_Collection.Count

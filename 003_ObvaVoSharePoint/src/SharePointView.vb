@@ -250,12 +250,12 @@ Partial Public Class SharePointView
         If e.Action = DragAction.Drop Then
             If mbCanDrop Then
                 Cursor = Cursors.WaitCursor
-                Dim bSecurityError As Boolean = False
+                Dim bCanceled As Boolean = False
                 Dim sActualMessage As String = ""
-                If moSharePointClient.DownloadDocumentSync(List, SelectedId, msTempFile, bSecurityError, sActualMessage) = True Then
+                If moSharePointClient.DownloadDocumentSync(List, SelectedId, msTempFile, bCanceled, sActualMessage) = True Then
 
                 Else
-                    If bSecurityError Then
+                    If bCanceled Then
                         ' On a security error the drop is cancelled, so the target never receives
                         ' a path to a file that was never written.
                         e.Action = DragAction.Cancel
@@ -353,7 +353,7 @@ Partial Public Class SharePointView
             End If
 
             Dim oFieldCollection As SharePointFieldCollection = Nothing
-            Dim bSecurityError As Boolean = False
+            Dim bCanceled As Boolean = False
             Dim lnDocId As Integer = 0
 
             'Dest file name
@@ -379,7 +379,7 @@ Partial Public Class SharePointView
 
             ' The row is only refreshed when the upload returned fields. An id of 0 is ignored by
             ' m_RefreshListItem.
-            If Client.UploadDocumentSync(List, oSourceFile.FullName, msFileName, False, False, False, lnDocId, oFieldCollection, bSecurityError, msError) = True Then
+            If Client.UploadDocumentSync(List, oSourceFile.FullName, msFileName, False, False, False, lnDocId, oFieldCollection, bCanceled, msError) = True Then
 
                 If Not oFieldCollection Is Nothing Then
                     m_RefreshListItem(List, lnDocId)
@@ -387,11 +387,11 @@ Partial Public Class SharePointView
                 End If
             Else
 
-                If msError <> "" And bSecurityError = False Then
+                If msError <> "" And bCanceled = False Then
 
                 End If
 
-                If bSecurityError Then
+                If bCanceled Then
                     ' die Datei ist eingecheckt und es wurde keine Überschreibberechtigung eingeräumt
 
                 End If
@@ -1117,12 +1117,12 @@ Partial Public Class SharePointView
                 m_InitListView()
 
                 'Mögliche Inhalte der Liste "Number;DateTime;Text;Text"
-                Dim CStrListe() As String = msColumns.Split(";"c)
+                Dim asColumns() As String = msColumns.Split(";"c)
 
                 ' Columns keep the order of the names in msColumns. A name is matched
                 ' case-insensitively against the field's InternalName, and a name with no matching
                 ' field is skipped without error.
-                For Each sColumn As String In CStrListe
+                For Each sColumn As String In asColumns
                     Dim fld As Field = Nothing
 
                     Try
@@ -1314,9 +1314,9 @@ Partial Public Class SharePointView
 
                 Case "Herunterladen".ToLower   ' Download
                     Try
-                        Dim bSecurityError As Boolean = False
+                        Dim bCanceled As Boolean = False
                         Dim sActualMessage As String = ""
-                        If moSharePointClient.DownloadDocumentSync(List, SelectedId, "", bSecurityError, sActualMessage) = True Then
+                        If moSharePointClient.DownloadDocumentSync(List, SelectedId, "", bCanceled, sActualMessage) = True Then
 
                         Else
                             If sActualMessage <> "" Then
@@ -1817,8 +1817,8 @@ Partial Public Class SharePointView
                             ' this. The header click handler depends on it too, because it sorts
                             ' the column numerically.
                             If (lvwColumns.Tag Is Nothing = False AndAlso CType(lvwColumns.Tag, SharePointColumnHeaderTag).Format <> "") = False Then
-                                Dim noTag As SharePointColumnHeaderTag = New SharePointColumnHeaderTag("FileSize", "#,##0 KB")
-                                lvwColumns.Tag = noTag
+                                Dim oFileSizeTag As SharePointColumnHeaderTag = New SharePointColumnHeaderTag("FileSize", "#,##0 KB")
+                                lvwColumns.Tag = oFileSizeTag
 
                             End If
 

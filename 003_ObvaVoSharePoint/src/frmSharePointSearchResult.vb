@@ -131,16 +131,16 @@ Public Class frmSharePointSearchResult
 
                     Dim lsPropsTrim As String = Trim(dr("HitHighlightedProperties").ToString)
 
-                    Dim lsArrayString1() As String = lsPropsTrim.Split(New [String]() {"<HHUrl>"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim lsUrlParts() As String = lsPropsTrim.Split(New [String]() {"<HHUrl>"}, StringSplitOptions.RemoveEmptyEntries)
 
                     ' Takes the last <HHUrl> segment and keeps the text before </HHUrl>. If the
                     ' properties are empty, the index is -1 and throws, and the listing stops with
                     ' the rows added so far.
-                    Dim sProp As String = lsArrayString1(lsArrayString1.Length - 1)
+                    Dim sProp As String = lsUrlParts(lsUrlParts.Length - 1)
 
-                    Dim lsArrayString2() As String = sProp.Split(New [String]() {"</HHUrl>"}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim lsUrlEndParts() As String = sProp.Split(New [String]() {"</HHUrl>"}, StringSplitOptions.RemoveEmptyEntries)
 
-                    sProp = lsArrayString2(0)
+                    sProp = lsUrlEndParts(0)
 
                     item = lvw.Items.Add(sProp)
                     item.Tag = dr("Path").ToString
@@ -182,7 +182,7 @@ Public Class frmSharePointSearchResult
         End If
     End Sub
 
-    Private Sub Test_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
+    Private Sub frmSharePointSearchResult_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
 
         Try
             ' Before the first listing there is no column, and the exception is swallowed.

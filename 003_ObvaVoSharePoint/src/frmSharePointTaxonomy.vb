@@ -48,7 +48,7 @@ Public Class frmSharePointTaxonomy
         txtFilter.Focus()
     End Sub
 
-    Private Sub SharePointTaxonomy_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSharePointTaxonomy_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         tvw.ItemHeight = 20
         tvw.Font = New System.Drawing.Font("Segoe UI", 8.25)
         tvw.HideSelection = False

@@ -174,7 +174,7 @@ Public Class frmSharePointVersions
 
   End Sub
 
-  Private Sub SharePointVersions_VisibleChanged(sender As System.Object, e As EventArgs) Handles Me.VisibleChanged
+  Private Sub frmSharePointVersions_VisibleChanged(sender As System.Object, e As EventArgs) Handles Me.VisibleChanged
 
   End Sub
 
