@@ -390,7 +390,12 @@ Partial Public Class Client
                         Return True
                     Catch exTmp As System.Exception
                         exception = exTmp
+                        Return False
                     End Try
+                Else
+                    ' GetList returns Nothing for an unknown or inaccessible list and names the error.
+                    exception = oEx
+                    Return False
                 End If
 
             Else

@@ -181,6 +181,9 @@ Public Class ClientJobTests
         ' an existing folder counts as success, without an error
         Assert.True(Client.CreateFolderSync(Ctx(), DocLib, folder, ex))
         Assert.Null(ex)
+        ' a missing library is an error, not a success
+        Assert.False(Client.CreateFolderSync(Ctx(), "Fehlt", folder, ex))
+        Assert.NotNull(ex)
     End Sub
 
     <Fact>
