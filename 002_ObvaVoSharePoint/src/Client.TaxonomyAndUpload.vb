@@ -280,7 +280,7 @@ Partial Public Class Client
 #End Region
 
     Public Sub UploadSimpleTest(ByVal ClientContext As Microsoft.SharePoint.Client.ClientContext, ByVal List As String, ByVal SrcDokumentName As String, ByVal DstDokumentName As String)
-        Dim s As System.IO.FileStream
+        Dim s As System.IO.FileStream = Nothing
         Try
 
             If SrcDokumentName = "" Then
@@ -315,6 +315,10 @@ Partial Public Class Client
             Microsoft.SharePoint.Client.File.SaveBinaryDirect(ClientContext, "/" + List + "/" + fi.Name, s, True)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message, "Error", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+        Finally
+            If Not s Is Nothing Then
+                s.Close()
+            End If
         End Try
     End Sub
 
@@ -392,11 +396,9 @@ Partial Public Class Client
 
     Private Sub UploadDocumentCompletionMethod(ByVal success As Boolean, ByVal list As String, ByVal id As Integer, ByVal destinationFileName As String, ByVal exc As Exception, ByVal canceled As Boolean, ByVal asyncOp As System.ComponentModel.AsyncOperation)
         'Synchronize access to IDictionary object   
-        If Not canceled Then
-            SyncLock userStateToLifetime.SyncRoot
-                userStateToLifetime.Remove(asyncOp.UserSuppliedState)
-            End SyncLock
-        End If
+        SyncLock userStateToLifetime.SyncRoot
+            userStateToLifetime.Remove(asyncOp.UserSuppliedState)
+        End SyncLock
 
         Dim e As New UploadDocumentCompletedEventArgs(success, list, id, destinationFileName, exc, canceled, asyncOp.UserSuppliedState)
         asyncOp.PostOperationCompleted(OnUploadDocumentCompletedDelegate, e)
