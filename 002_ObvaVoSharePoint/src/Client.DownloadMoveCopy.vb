@@ -49,13 +49,10 @@ Partial Public Class Client
     End Sub
 
     Private Sub DownloadDocumentCompletionMethod(ByVal success As Boolean, ByVal list As String, ByVal id As Integer, ByVal destinationDocumentName As String, ByVal canceled As Boolean, ByVal exc As System.Exception, ByVal asyncOp As AsyncOperation)
-        ' Only non-canceled completions remove the task id; a canceled download leaves its
-        ' entry in the dictionary.
-        If (Not canceled) Then
-            SyncLock Me.userStateToLifetime.SyncRoot
-                Me.userStateToLifetime.Remove(asyncOp.UserSuppliedState)
-            End SyncLock
-        End If
+        ' Every completion, canceled or not, removes the task id from the dictionary.
+        SyncLock Me.userStateToLifetime.SyncRoot
+            Me.userStateToLifetime.Remove(asyncOp.UserSuppliedState)
+        End SyncLock
 
         ' Invoke the event handler on the calling thread. 
         Dim e As DownloadDocumentCompletedEventArgs = _
@@ -94,6 +91,8 @@ Partial Public Class Client
 
         Dim reader As BinaryReader = Nothing
         Dim writer As FileStream = Nothing
+        Dim started As Boolean = False
+        Dim progress As CopyFile = Nothing
         Try
             Dim oList As List = clientContext.Web.Lists.GetByTitle(list)
 
@@ -117,9 +116,7 @@ Partial Public Class Client
                     Dim elapsed As Long = 0
                     Dim estimated As Long = 0
                     Dim remaining As Long = 0
-                    Dim started As Boolean = False
                     Dim progressThread As System.Threading.Thread = Nothing
-                    Dim progress As CopyFile = Nothing
                     Try
                         fileSizeBytes = oListItem.FieldValues("File_x0020_Size")
                         ' Page count is the byte size divided by the 2048-byte read size plus
@@ -188,7 +185,7 @@ Partial Public Class Client
                         ' check happen only here, so a cancel takes effect at the next such
                         ' boundary.
                         If pagenr Mod 20 = 0 Then
-                            elapsed = myStopWatch.ElapsedTicks
+                            elapsed = myStopWatch.Elapsed.Ticks
                             ' Projected total time scales the elapsed time by pages read so
                             ' far, for example 1,000,000 ticks after 40 of 400 pages gives
                             ' 10,000,000 estimated and 9,000,000 remaining. With a page count
@@ -233,6 +230,7 @@ Partial Public Class Client
                         Try
                             packetContent = reader.ReadBytes(2048)
                         Catch ex As Exception
+                            Throw
                         End Try
 
                         pagenr += 1
@@ -256,6 +254,9 @@ Partial Public Class Client
                 End If
             Catch ex As Exception
                 exception = ex
+                If started Then
+                    progress.CloseForm()
+                End If
                 Return False
             End Try
         Catch ex1 As Exception
@@ -575,7 +576,7 @@ Partial Public Class Client
                 If vFieldChoice.FieldTypeKind = FieldType.Choice Then
                     Return vFieldChoice
                 Else
-                    exception = New Exception("Das Feld " & vField.InternalName & " ist kein Auswahlfeld [FieldChoice]")
+                    exception = New Exception("Das Feld " & Field & " ist kein Auswahlfeld [FieldChoice]")
                     Return Nothing
                 End If
             Catch ex As Exception
