@@ -68,7 +68,7 @@ Partial Public Class Client
                 If (voFieldLookup.FieldTypeKind = FieldType.Lookup) Then
                     Return voFieldLookup
                 End If
-                exception = New Exception("Das Feld " & oField.InternalName & " ist kein Nachschlagefeld [FieldLookup]")
+                exception = New Exception("Das Feld " & voFieldLookup.InternalName & " ist kein Nachschlagefeld [FieldLookup]")
                 Return Nothing
             Catch ex As Exception
                 exception = ex
