@@ -73,7 +73,7 @@ upload:
                                 ' as they answer Yes.
                                 GoTo upload
                             Else
-                                ex = Nothing
+                                ' The original error is kept and stored below.
                             End If
                         End If
                     End If
@@ -244,12 +244,14 @@ Public Class Helpers
             Try
                 ' Binds to the domain of the current machine. Off a domain this throws, and
                 ' the account name is returned unchanged.
-                Dim Context As PrincipalContext = New PrincipalContext(ContextType.Domain)
+                Using Context As PrincipalContext = New PrincipalContext(ContextType.Domain)
 
-                ' FindByIdentity returns Nothing for an unknown account. The following line
-                ' then throws, and the account name is returned.
-                Dim User As UserPrincipal = UserPrincipal.FindByIdentity(Context, IdentityType.SamAccountName, UserName)
-                Return User.DisplayName
+                    ' FindByIdentity returns Nothing for an unknown account. The following line
+                    ' then throws, and the account name is returned.
+                    Using User As UserPrincipal = UserPrincipal.FindByIdentity(Context, IdentityType.SamAccountName, UserName)
+                        Return User.DisplayName
+                    End Using
+                End Using
             Catch ex As Exception
                 Return UserName
             End Try
