@@ -24,10 +24,11 @@ Partial Friend Class CopyDialog
 #Region " Declarations "
     Public Property Canceled() As Boolean = False
     Private moCopyDialogType As CopyDialogType
+    Private mbClosedByCloseForm As Boolean = False
 #End Region
 
     ''' <summary>
-    ''' Only an application exit leaves Canceled false. Every other close reason, including the
+    ''' Only an application exit or CloseForm leaves Canceled false. Every other close, including the
     ''' title bar button, marks the transfer as canceled.
     ''' </summary>
     Private Sub CopyDialog_FormClosing(ByVal sender As Object, _
@@ -37,7 +38,11 @@ Partial Friend Class CopyDialog
             Case CloseReason.ApplicationExitCall
                 Canceled = False
             Case Else
-                Canceled = True
+                If mbClosedByCloseForm Then
+                    mbClosedByCloseForm = False
+                Else
+                    Canceled = True
+                End If
         End Select
     End Sub
 
@@ -116,6 +121,7 @@ Partial Friend Class CopyDialog
             Me.Invoke(d)
         Else
             Me.Canceled = False
+            mbClosedByCloseForm = True
             Me.Close()
         End If
     End Sub
