@@ -92,7 +92,7 @@ Namespace TaxonomyWS
         Public Event GetKeywordTermsByGuidsCompleted As GetKeywordTermsByGuidsCompletedEventHandler
         
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://schemas.microsoft.com/sharepoint/taxonomy/soap/GetTermSets", RequestNamespace:="http://schemas.microsoft.com/sharepoint/taxonomy/soap/", ResponseNamespace:="http://schemas.microsoft.com/sharepoint/taxonomy/soap/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function GetTermSets(ByVal sharedServiceIds As String, ByVal termSetIds As String, ByVal lcid As Integer, ByVal clientTimeStamps As String, ByVal clientVersions As String, ByRef serverTermSetTimeStampXml As String) As String
+        Public Function GetTermSets(ByVal sharedServiceIds As String, ByVal termSetIds As String, ByVal lcid As Integer, ByVal clientTimeStamps As String, ByVal clientVersions As String, <System.Runtime.InteropServices.OutAttribute()> ByRef serverTermSetTimeStampXml As String) As String
             ' The argument array must follow the operation's parameter order. The reply holds the
             ' return value at index 0 and the ByRef output at index 1.
             Dim results() As Object = Me.Invoke("GetTermSets", New Object() {sharedServiceIds, termSetIds, lcid, clientTimeStamps, clientVersions})
