@@ -33,15 +33,20 @@ Public Class SharePointChoiceCollection
   End Sub
 
   ''' <summary>
-  ''' Each choice is its own key. A duplicate or a null field throws, the error is caught, and the
-  ''' remaining choices are dropped.
+  ''' Each choice is its own key. A choice whose key is already taken (keys ignore letter case) is
+  ''' added without a key. A null field or choices that are not loaded throw to the caller.
   ''' </summary>
   Public Sub New(ByVal FieldChoice As FieldChoice)
     Try
       For Each choice As String In FieldChoice.Choices
-        Add(choice, choice)
+        If m_Collection.Contains(choice) Then
+          Add(choice)
+        Else
+          Add(choice, choice)
+        End If
       Next
     Catch ex As System.Exception
+      Throw
     End Try
   End Sub
 
