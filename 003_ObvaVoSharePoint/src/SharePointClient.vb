@@ -533,6 +533,8 @@ Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Public Class SharePo
             RaiseEvent GetListItemsCompleted(True, ConvertListItemsToListItemsCollection(e.listItems), "")
         Else
             RaiseEvent GetListItemsAsListItemCollectionCompleted(Nothing, e.Error.Message)
+
+            RaiseEvent GetListItemsCompleted(False, Nothing, e.Error.Message)
         End If
     End Sub
 
@@ -962,7 +964,19 @@ Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Public Class SharePo
     ''' </summary>
     Public Shared Function ImageFromUrl(ByVal URL As String) As Image
         Try
-            Return Image.FromStream(HttpWebRequest.Create(URL).GetResponse().GetResponseStream())
+            Dim ms As New MemoryStream()
+            Using resp As WebResponse = HttpWebRequest.Create(URL).GetResponse()
+                Using s As System.IO.Stream = resp.GetResponseStream()
+                    Dim buf(8191) As Byte
+                    Dim n As Integer = s.Read(buf, 0, buf.Length)
+                    Do While n > 0
+                        ms.Write(buf, 0, n)
+                        n = s.Read(buf, 0, buf.Length)
+                    Loop
+                End Using
+            End Using
+            ms.Position = 0
+            Return Image.FromStream(ms)
         Catch ex As Exception
             Return Nothing
         End Try

@@ -106,6 +106,11 @@ Public Class ClientJobTests
     Public Sub Jobs_OnAMissingListOrItem_ReportTheError()
         Assert.Null(sp.GetListItemsSync("Fehlt", "<View/>", err))
         Assert.NotEqual("", err)
+        Dim reported As String = Nothing
+        AddHandler sp.GetListItemsCompleted, Sub(ok, items, msg) reported = ok & " " & msg
+        sp.GetListItemsAsync("Fehlt", "<View/>")
+        WaitFor(Function() reported IsNot Nothing)
+        Assert.StartsWith("False ", reported)
         Assert.False(sp.CheckOutSync(Library, 987654, err))
         Assert.NotEqual("", err)
         sp.Url = "http://127.0.0.1:1"
