@@ -100,7 +100,7 @@ End Class
 
     Inherits TypeConverter
     Public Overrides Function CanConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal sourceType As System.Type) As Boolean
-        If sourceType.Equals(GetType(SharePointList)) Then
+        If sourceType.Equals(GetType(Microsoft.SharePoint.Client.ContentType)) Then
             Return True
         End If
         Return MyBase.CanConvertFrom(context, sourceType)
