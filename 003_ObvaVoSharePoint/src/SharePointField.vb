@@ -254,9 +254,15 @@ End Class
 
     Public Overrides Function ConvertTo(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As System.Type) As System.Object
         Try
-            ' Only InternalName and Value are carried into the array, in collection order.
-            ' Title, Description and CanBeDeleted are dropped.
-            If TypeOf (value) Is SharePointFieldCollection Then
+            If TypeOf (value) Is SharePointFieldCollection AndAlso (destinationType Is GetType(SharePointField()) OrElse destinationType.FullName = "ObvaVo.SharePoint.SharePointField+_SharePointField[]") Then
+                Dim items As New List(Of SharePointField)
+                For Each sf As SharePointField In CType(value, SharePointFieldCollection)
+                    items.Add(sf)
+                Next
+                Return items.ToArray
+            ElseIf TypeOf (value) Is SharePointFieldCollection AndAlso destinationType Is GetType(FieldValue()) Then
+                ' For a FieldValue array, only InternalName and Value are carried into the array,
+                ' in collection order. Title, Description and CanBeDeleted are dropped.
                 Dim fields As New List(Of FieldValue)
                 For Each sf As SharePointField In CType(value, SharePointFieldCollection)
                     fields.Add(New FieldValue(sf.InternalName, sf.Value))
