@@ -49,14 +49,13 @@ ToolboxBitmap(GetType(SharePointFieldCollection))> Public Class SharePointFieldC
     ''' </summary>
     Sub New(ByVal Fields As SharePointFieldCollection)
         ' Every field is keyed again by its InternalName. If two share a name, Add throws and
-        ' the catch ends the copy. From five fields whose third repeats the first's name, only
-        ' two are copied. A Nothing source gives an empty collection.
+        ' the catch passes that error on to the caller. A Nothing source also throws.
         Try
             For Each fld As SharePointField In Fields
                 Add(fld, fld.InternalName)
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
