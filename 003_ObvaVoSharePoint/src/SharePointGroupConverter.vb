@@ -16,7 +16,7 @@ Public Class SharePointGroupConverter
     End Function
 
     Public Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-        If destinationType.Equals(GetType(Microsoft.SharePoint.Client.Group())) Then
+        If destinationType.Equals(GetType(Microsoft.SharePoint.Client.Group)) Then
             Return True
         End If
         Return MyBase.CanConvertTo(context, destinationType)
