@@ -10,16 +10,17 @@ Public Module SharePointHelpers
     ''' </summary>
     Public Function DownLoadFile(ByVal URL As String, ByRef Credentials As System.Net.ICredentials) As FileInfo
         Try
-            ' The extension is the text after the last dot, cut at the first "&". For example,
+            ' The extension is the text after the last dot, cut at the first "?" or "&". For example,
             ' "f.aspx?id=a.docx&x=1" gives "docx".
             Dim Ext As String = StrReverse(Split(StrReverse(URL), ".")(0))
+            If Ext.Contains("?") Then Ext = Split(Ext, "?")(0)
             If Ext.Contains("&") Then Ext = Split(Ext, "&")(0)
             ' GetTempFileName creates an empty file, which the stream then fills.
             Dim Result As New FileInfo(Path.GetTempFileName)
             Dim fs As New FileStream(Result.FullName, FileMode.OpenOrCreate)
+            Dim webResponse As System.Net.WebResponse = Nothing
             Try
                 Dim webRequest As System.Net.WebRequest
-                Dim webResponse As System.Net.WebResponse
                 webRequest = System.Net.WebRequest.Create(New Uri(URL))
                 webRequest.Credentials = Credentials
                 webResponse = webRequest.GetResponse
@@ -40,9 +41,13 @@ Public Module SharePointHelpers
             Catch ex As Exception
                 ' Setting Result to Nothing makes Finally skip the rename and the caller receive
                 ' Nothing.
+                fs.Close()
+                Dim TempFile As FileInfo = Result
                 Result = Nothing
+                TempFile.Delete()
             Finally
                 ' The stream must be closed before MoveTo, because an open file cannot be moved.
+                If webResponse IsNot Nothing Then webResponse.Close()
                 fs.Close()
                 If Result IsNot Nothing Then
                     Result.MoveTo(Result.FullName & "." & Ext)
@@ -153,11 +158,12 @@ Public Module SharePointHelpers
                 If oDirIcon.Exists Then
                     For Each ofiFile As FileInfo In oDirIcon.GetFiles("IC*.gif")
                         Try
-                            Dim oImgIcon As System.Drawing.Bitmap = New Bitmap(ofiFile.FullName)
-                            oImgIcon = CType(ResizedImage(oImgIcon, SmallItemHeight), Bitmap)
+                            Dim oImgFile As System.Drawing.Bitmap = New Bitmap(ofiFile.FullName)
+                            Dim oImgIcon As System.Drawing.Bitmap = CType(ResizedImage(oImgFile, SmallItemHeight), Bitmap)
+                            If oImgIcon IsNot oImgFile Then oImgFile.Dispose()
                             ImgLst.Images.Add(ofiFile.Name, oImgIcon)
                             If SetOverlayIcons Then
-                                If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & ofiFile.Name, OverlayImage(oImgIcon, oCheckOutOverlay))
+                                If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & ofiFile.Name, OverlayImage(New Bitmap(oImgIcon), oCheckOutOverlay))
                             End If
                         Catch ex1 As Exception
 
@@ -174,7 +180,7 @@ Public Module SharePointHelpers
                     oImgIcon = CType(ResizedImage(oImgIcon, SmallItemHeight), Bitmap)
                     ImgLst.Images.Add("ICGEN.GIF", oImgIcon)
                     If SetOverlayIcons Then
-                        If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & "ICGEN.GIF", OverlayImage(oImgIcon, oCheckOutOverlay))
+                        If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & "ICGEN.GIF", OverlayImage(New Bitmap(oImgIcon), oCheckOutOverlay))
                     End If
                 End If
             Catch ex As Exception
@@ -192,19 +198,20 @@ Public Module SharePointHelpers
         ResizedImage = OriginalImage
         Try
             Dim NewImage As New Bitmap(Size, Size)
-            Dim TargetCanvas As Graphics = Graphics.FromImage(NewImage)
+            Using TargetCanvas As Graphics = Graphics.FromImage(NewImage)
 
-            'fill the background white
-            TargetCanvas.FillRectangle(New SolidBrush(Color.White), 0, 0, Size, Size)
+                'fill the background white
+                TargetCanvas.FillRectangle(Brushes.White, 0, 0, Size, Size)
 
 
-            'calculate a new position for the image
-            Dim PosX As Integer = (Size - OriginalImage.Width) / 2
-            ' "/" yields a Double, which is rounded to even when stored as Integer. A 15-pixel
-            ' image on a 20 canvas gives (20-15)/2 = 2.5, which becomes 2.
-            Dim PosY As Integer = (Size - OriginalImage.Height) / 2
+                'calculate a new position for the image
+                Dim PosX As Integer = (Size - OriginalImage.Width) / 2
+                ' "/" yields a Double, which is rounded to even when stored as Integer. A 15-pixel
+                ' image on a 20 canvas gives (20-15)/2 = 2.5, which becomes 2.
+                Dim PosY As Integer = (Size - OriginalImage.Height) / 2
 
-            TargetCanvas.DrawImageUnscaled(OriginalImage, PosX, PosY)
+                TargetCanvas.DrawImageUnscaled(OriginalImage, PosX, PosY)
+            End Using
             ResizedImage = NewImage
         Catch ex As Exception
         End Try
@@ -216,13 +223,14 @@ Public Module SharePointHelpers
     Private Function OverlayImage(ByRef BaseImg As Bitmap, ByRef OverlayImg As Bitmap) As Image
         OverlayImage = BaseImg
         Try
-            Dim TargetCanvas As Graphics = Graphics.FromImage(BaseImg)
+            Using TargetCanvas As Graphics = Graphics.FromImage(BaseImg)
 
-            'calculate a new position for the image
-            Dim PosX As Integer = (BaseImg.Width - 12) / 2 + 7
-            Dim PosY As Integer = (BaseImg.Height - 12) / 2 + 7
+                'calculate a new position for the image
+                Dim PosX As Integer = (BaseImg.Width - 12) / 2 + 7
+                Dim PosY As Integer = (BaseImg.Height - 12) / 2 + 7
 
-            TargetCanvas.DrawImageUnscaled(OverlayImg, PosX, PosY)
+                TargetCanvas.DrawImageUnscaled(OverlayImg, PosX, PosY)
+            End Using
             OverlayImage = BaseImg
         Catch ex As Exception
         End Try
