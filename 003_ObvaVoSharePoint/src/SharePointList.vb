@@ -171,7 +171,7 @@ Public Class SharePointListConverter
     Inherits TypeConverter
 
     Public Overrides Function CanConvertFrom(ByVal context As ITypeDescriptorContext, ByVal sourceType As Type) As Boolean
-        If sourceType.Equals(GetType(SharePointList)) Then Return True
+        If sourceType.Equals(GetType(Microsoft.SharePoint.Client.List)) Then Return True
         Return MyBase.CanConvertFrom(context, sourceType)
     End Function
 
