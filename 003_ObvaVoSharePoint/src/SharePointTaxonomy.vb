@@ -177,7 +177,9 @@ Public Class SharePointTaxonomy
                 SspId = e.sspId
                 TermStoreId = e.termSetId
                 RaiseEvent TaxonomyIdentificationCompleted(True, e.sspId, e.termSetId, "")
-                moTaxonomyNodes = New SharePointTaxonomyValueCollection(ObvaVo.SharePoint.Client.GetTaxonomyNodeSync(moSharePointClient.ClientContext, Me.SspId, Me.TermStoreId, e.Error))
+                Dim nodeError As Exception = Nothing
+                moTaxonomyNodes = New SharePointTaxonomyValueCollection(ObvaVo.SharePoint.Client.GetTaxonomyNodeSync(moSharePointClient.ClientContext, Me.SspId, Me.TermStoreId, nodeError))
+                If Not (nodeError Is Nothing) Then Throw nodeError
             Else
                 Throw e.Error
             End If
@@ -202,6 +204,7 @@ Public Class SharePointTaxonomy
                 If TermStoreId = "" Then Throw New Exception("Für das Objekt ist keine TermStoreId festgelegt.")
                 Dim Error1 As Exception = Nothing
                 moTaxonomyNodes = New SharePointTaxonomyValueCollection(ObvaVo.SharePoint.Client.GetTaxonomyNodeSync(moSharePointClient.ClientContext, Me.SspId, Me.TermStoreId, Error1))
+                If Not (Error1 Is Nothing) Then Throw Error1
             ElseIf TaxonomyControlType = TaxonomyType.Lookup Then
                 Throw New Exception("Die Methode GetTaxonomyNode is nur für den TaxonomyType.Taxonomy gültig.")
             Else
@@ -271,6 +274,10 @@ Public Class SharePointTaxonomy
 
 #Region "Lookup"
     ''' <summary>
+    ''' Name of the lookup field whose value is shown for each item.
+    ''' </summary>
+    Private msLookupField As String = "Title"
+    ''' <summary>
     ''' Step one of the lookup path. The field definition gives the target list and field, and the
     ''' items are fetched next.
     ''' </summary>
@@ -278,6 +285,7 @@ Public Class SharePointTaxonomy
         Try
             If Not e.Error Is Nothing Then Throw e.Error
             Dim oFieldLookup As FieldLookup = e.fieldLookup
+            msLookupField = oFieldLookup.LookupField
             Dim oCamlQuery = New CamlQuery()
             ' In SharePoint CAML, Scope RecursiveAll also returns items inside folders, and
             ' FSObjType <> 1 drops the folder entries themselves.
@@ -298,7 +306,7 @@ Public Class SharePointTaxonomy
             Dim newtreenode As TreeNode = Nothing
             For Each item As ListItem In e.listItems
                 ' The root node is named after the list of the first item. If that title cannot be
-                ' read, a fixed caption is used instead. With no items, no root node is created.
+                ' read, a fixed caption is used instead. With no items, the fixed caption is used.
                 If newtreenode Is Nothing Then
                     Try
                         newtreenode = New TreeNode(item.ParentList.Title)
@@ -306,12 +314,13 @@ Public Class SharePointTaxonomy
                         newtreenode = New TreeNode("Nachschlagewert")
                     End Try
                 End If
-                Dim tree As New TreeNode(item.FieldValues("Title").ToString())
-                ' The item ID is kept in Tag and reported as selectedID. The Title text is the
-                ' value shown in the tree.
+                Dim tree As New TreeNode(Convert.ToString(item.FieldValues(msLookupField)))
+                ' The item ID is kept in Tag and reported as selectedID. The lookup field text is
+                ' the value shown in the tree.
                 tree.Tag = item.FieldValues("ID")
                 newtreenode.Nodes.Add(tree)
             Next
+            If newtreenode Is Nothing Then newtreenode = New TreeNode("Nachschlagewert")
             Dim frm = New frmSharePointTaxonomy()
             ' Hauptnode Hinzufügen
             frm.tvw.Nodes.Add(newtreenode)
@@ -370,7 +379,7 @@ Public Class SharePointTaxonomy
             End If
         Catch ex As Exception
             Call m_DisplayError(ex)
-            RaiseEvent SelectCompleted(False, "", "", ex.Message)
+            RaiseEvent SelectCompleted(True, "", "", ex.Message)
         End Try
     End Sub
 

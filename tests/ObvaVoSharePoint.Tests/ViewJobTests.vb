@@ -168,5 +168,8 @@ Public Class ViewJobTests
     Public Sub Taxonomy_LookupType_PicksAnItemOfTheLookupList()
         Dim t As New SharePointTaxonomy With {.Client = sp, .List = Library, .Field = "Kunde", .TaxonomyControlType = SharePointTaxonomy.TaxonomyType.Lookup}
         Assert.Equal({"False", "Beispiel GmbH", "2", ""}, Pick(t, "Beispiel GmbH"))
+        ' a lookup that shows another field than Title
+        t = New SharePointTaxonomy With {.Client = sp, .List = "Kunden", .Field = "Standort", .TaxonomyControlType = SharePointTaxonomy.TaxonomyType.Lookup}
+        Assert.Equal({"False", "Basel", "2", ""}, Pick(t, "Basel"))
     End Sub
 End Class
