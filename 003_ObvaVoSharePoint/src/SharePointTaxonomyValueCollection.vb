@@ -51,8 +51,14 @@ Public Class SharePointTaxonomyValueCollection
             With TaxonomyNode
                 For Each node As Windows.Forms.TreeNode In .Nodes
                     ' Keying by Tag lets Item find a term by its ID. A repeated ID makes
-                    ' Collection.Add throw.
-                    Me.Add(New SharePointTaxonomyValue(node), node.Tag.ToString, Nothing, Nothing)
+                    ' Collection.Add throw, so that term, like one with no Tag, is added without a key.
+                    Dim stKey As String = Nothing
+                    If (Not (node.Tag Is Nothing)) Then stKey = node.Tag.ToString
+                    Try
+                        Me.Add(New SharePointTaxonomyValue(node), stKey, Nothing, Nothing)
+                    Catch ex As ArgumentException
+                        Me.Add(New SharePointTaxonomyValue(node), Nothing, Nothing, Nothing)
+                    End Try
                     AddTaxonomyNodes(node)
                 Next
             End With
