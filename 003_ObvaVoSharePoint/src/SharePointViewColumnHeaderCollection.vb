@@ -56,8 +56,29 @@ Public Class SharePointViewColumnHeaderCollection
         ' The list receives a new header built from Item's current values. Later changes to Item
         ' do not reach the list.
         moColumnHeader = DirectCast((New SharePointViewColumnHeaderConverter()).ConvertTo(Item, GetType(System.Windows.Forms.ColumnHeader)), System.Windows.Forms.ColumnHeader)
-        Me.moColumnHeaders.Add(moColumnHeader)
+        If Key IsNot Nothing AndAlso Key.Length > 0 Then moColumnHeader.Name = Key
+        ' COM passes Missing for omitted arguments, so it is turned into Nothing first.
+        If TypeOf Before Is System.Reflection.Missing Then
+            Before = Nothing
+        End If
+        If TypeOf After Is System.Reflection.Missing Then
+            After = Nothing
+        End If
+        If Before IsNot Nothing Then
+            Me.moColumnHeaders.Insert(ColumnIndex(Before), moColumnHeader)
+        ElseIf After IsNot Nothing Then
+            Me.moColumnHeaders.Insert(ColumnIndex(After) + 1, moColumnHeader)
+        Else
+            Me.moColumnHeaders.Add(moColumnHeader)
+        End If
     End Sub
+
+    Private Function ColumnIndex(ByVal Position As Object) As Integer
+        If (TypeOf Position Is String) Then
+            Return Me.moColumnHeaders.IndexOfKey(Position.ToString)
+        End If
+        Return CInt(Position)
+    End Function
 
     Public Function Count() As Integer
         Count = Me.moColumnHeaders.Count()
@@ -140,7 +161,7 @@ Public Class SharePointViewColumnHeaderCollection
             Get
                 Try
                     Return DirectCast((New SharePointViewColumnHeaderConverter()).ConvertTo(moColumnHeaders(position), GetType(SharePointViewColumnHeader)), SharePointViewColumnHeader)
-                Catch ex As IndexOutOfRangeException
+                Catch ex As ArgumentOutOfRangeException
                     Throw New InvalidOperationException
                 End Try
             End Get
