@@ -79,7 +79,7 @@ Public Class SharePointWebConverter
 
 
     Public Overloads Overrides Function CanConvertFrom(ByVal context As ITypeDescriptorContext, ByVal sourceType As Type) As Boolean
-        If sourceType.Equals(GetType(SharePointWeb)) Then
+        If GetType(Web).IsAssignableFrom(sourceType) Then
             Return True
         End If
         Return MyBase.CanConvertFrom(context, sourceType)
