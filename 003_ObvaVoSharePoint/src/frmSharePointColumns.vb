@@ -68,8 +68,10 @@ Public Class frmSharePointColumns
             Me.Cursor = Cursors.Default
             ' Error
             If e.Error Is Nothing Then
-                ' On error the cursor is still reset, but the list stays empty.
                 m_FillColumns(e.fields)
+            Else
+                ' On error the cursor is still reset, the error is shown and the list stays empty.
+                MessageBox.Show(e.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
         End Try
@@ -250,7 +252,7 @@ Public Class frmSharePointColumns
                 ' Change width
                 olvwColumn.Width = CType(txtWidth.Text, Integer)
                 ' Change index
-                olvwColumn.DisplayIndex = item.Index
+                olvwColumn.DisplayIndex = Math.Min(item.Index, moColums.Count - 1)
             Else
                 ' Column not visible and in view -> delete column
                 moSharePointView.ColumnHeaders.Remove(olvwColumn.Index)
@@ -347,7 +349,10 @@ Public Class frmSharePointColumns
     ' </summary>
     Private Sub txtFormat_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFormat.Validated
         ' Applies the edited value to the selected item's column when focus leaves the box.
-        If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Try
+            If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Catch ex As Exception
+        End Try
     End Sub
 
     ' <summary>
@@ -380,14 +385,20 @@ Public Class frmSharePointColumns
     ' Change column width
     ' </summary>
     Private Sub txtWidth_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtWidth.Validated
-        If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Try
+            If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Catch ex As Exception
+        End Try
     End Sub
 
     ' <summary>
     ' Change column align
     ' </summary>
     Private Sub cboAlign_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboAlign.Validated
-        If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Try
+            If mbFillColumn = False Then m_CreateColumn(lvw.SelectedItems(0))
+        Catch ex As Exception
+        End Try
     End Sub
 
     ' <summary>
@@ -413,7 +424,7 @@ Public Class frmSharePointColumns
         mbFillColumn = True
         ' The flag stops the insert and remove below from raising ItemChecked. The view column's
         ' DisplayIndex changes only when m_CreateColumn next runs for this item.
-        If lvw.SelectedIndices(0) <> 0 Then
+        If lvw.SelectedIndices.Count > 0 AndAlso lvw.SelectedIndices(0) <> 0 Then
             ' Get the selected Item.
             Dim lvi As ListViewItem = lvw.SelectedItems(0).Clone
             ' The clone goes above, and the original shifts down one place. For example, for an
@@ -423,9 +434,9 @@ Public Class frmSharePointColumns
             lvw.SelectedItems(0).Remove()
             lvi.SubItems(2).Text = lvi.Index.ToString
             lvi.Selected = True
-            ' End Handle
-            mbFillColumn = False
         End If
+        ' End Handle
+        mbFillColumn = False
     End Sub
 
     ' <summary>
@@ -434,7 +445,7 @@ Public Class frmSharePointColumns
     Private Sub cmdDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDown.Click
         ' Handle
         mbFillColumn = True
-        If lvw.SelectedIndices(0) <> (lvw.Items.Count() - 1) Then
+        If lvw.SelectedIndices.Count > 0 AndAlso lvw.SelectedIndices(0) <> (lvw.Items.Count() - 1) Then
             ' Get the selected Item.
             Dim lvi As ListViewItem = lvw.SelectedItems(0).Clone
             ' +2 is needed because the original still occupies its slot. For example, for an item
@@ -444,8 +455,8 @@ Public Class frmSharePointColumns
             lvw.SelectedItems(0).Remove()
             lvi.SubItems(2).Text = lvi.Index.ToString
             lvi.Selected = True
-            mbFillColumn = False
         End If
+        mbFillColumn = False
     End Sub
 
 End Class
