@@ -31,6 +31,8 @@ Public Class frmSharePointProperties
         Try
             If e.Error Is Nothing Then
                 m_FillColumns(e.fields)
+            Else
+                MessageBox.Show(Me, e.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
 
