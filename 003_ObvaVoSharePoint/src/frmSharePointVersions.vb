@@ -149,8 +149,8 @@ Public Class frmSharePointVersions
         listParams.Add(version.Created.ToString)
         listParams.Add(uName.GetUserName(version.CreatedBy.LoginName))
         listParams.Add(version.CheckInComment)
-        ' This fifth value has no column and is not shown.
-        listParams.Add(version.VersionLabel)
+        ' This fifth value has no column and is not shown; it holds the numeric version ID used for sorting.
+        listParams.Add(version.ID.ToString)
 
 
         Dim item As New ListViewItem(listParams.ToArray)
@@ -164,11 +164,11 @@ Public Class frmSharePointVersions
     Catch ex As System.Exception
     End Try
 
-    ' Numeric descending on the version number puts the newest first: 10.0 ranks above 9.0, where
-    ' a text comparison would rank it below.
+    ' Numeric descending on the version ID puts the newest first: 10.0 ranks above 9.0 and 1.10
+    ' above 1.9, where the label would rank them below.
     lvw.ListViewItemSorter = New ListViewColumnSorter()
     DirectCast(lvw.ListViewItemSorter, ListViewColumnSorter).SortType = ListViewColumnSorter.enumSortType.NumericSort
-    DirectCast(lvw.ListViewItemSorter, ListViewColumnSorter).SortColumn = 0
+    DirectCast(lvw.ListViewItemSorter, ListViewColumnSorter).SortColumn = 4
     DirectCast(lvw.ListViewItemSorter, ListViewColumnSorter).Order = SortOrder.Descending
     lvw.Sort()
 

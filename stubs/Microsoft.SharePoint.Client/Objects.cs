@@ -183,6 +183,7 @@ namespace Microsoft.SharePoint.Client
 
     public class FileVersion : ClientObject
     {
+        public int ID => int.Parse(Attr("vid"), CultureInfo.InvariantCulture);
         public string VersionLabel => Attr("label");
         public DateTime Created => DateTime.Parse(Attr("created"), CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind);
         public User CreatedBy { get { var u = Create<User>(Context, Path.Add("user")); u.Fill(Data); return u; } }

@@ -287,7 +287,7 @@ static class Program
     {
         var label = A(v, "Label").Split('.');
         var n = int.Parse(label[0]) * 512 + int.Parse(label[1]);
-        return new XElement("O", new XAttribute("label", A(v, "Label")), new XAttribute("created", A(v, "Created")), new XAttribute("login", A(v, "By")),
+        return new XElement("O", new XAttribute("vid", n), new XAttribute("label", A(v, "Label")), new XAttribute("created", A(v, "Created")), new XAttribute("login", A(v, "By")),
             new XAttribute("id", UserId(A(v, "By"))), new XAttribute("comment", A(v, "Comment")), new XAttribute("url", $"_vti_history/{n}{FileRef(list, item)}"));
     }));
 
