@@ -361,7 +361,6 @@ Partial Public Class Client
         Try
             Dim oEx As System.Exception = Nothing
 
-            Dim sLeafname As String = List & "/" & FolderName
             If FindFolder(ClientContext, List, FolderName, oEx) = False Then
                 Dim oTmpList As List = Nothing
                 ' If GetList throws, oTmpList stays Nothing and no item is added.
@@ -401,8 +400,6 @@ Partial Public Class Client
             Else
                 Return True
             End If
-
-            Return True
         Catch ex As System.Exception
             exception = ex
             Return False

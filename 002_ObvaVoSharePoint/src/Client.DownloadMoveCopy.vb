@@ -227,11 +227,7 @@ Partial Public Class Client
                             End If
                         End If
 
-                        Try
-                            packetContent = reader.ReadBytes(2048)
-                        Catch ex As Exception
-                            Throw
-                        End Try
+                        packetContent = reader.ReadBytes(2048)
 
                         pagenr += 1
                         System.Windows.Forms.Application.DoEvents()

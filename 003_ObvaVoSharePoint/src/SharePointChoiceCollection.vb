@@ -37,17 +37,13 @@ Public Class SharePointChoiceCollection
   ''' added without a key. A null field or choices that are not loaded throw to the caller.
   ''' </summary>
   Public Sub New(ByVal FieldChoice As FieldChoice)
-    Try
-      For Each choice As String In FieldChoice.Choices
-        If m_Collection.Contains(choice) Then
-          Add(choice)
-        Else
-          Add(choice, choice)
-        End If
-      Next
-    Catch ex As System.Exception
-      Throw
-    End Try
+    For Each choice As String In FieldChoice.Choices
+      If m_Collection.Contains(choice) Then
+        Add(choice)
+      Else
+        Add(choice, choice)
+      End If
+    Next
   End Sub
 
   Public Sub Add(ByRef Item As String, Optional ByRef Key As String = Nothing, Optional ByRef Before As Object = Nothing, Optional ByRef After As Object = Nothing)

@@ -48,15 +48,11 @@ ToolboxBitmap(GetType(SharePointFieldCollection))> Public Class SharePointFieldC
     ''' Creates a SharePoitFieldCollection-Object out of an other one
     ''' </summary>
     Sub New(ByVal Fields As SharePointFieldCollection)
-        ' Every field is keyed again by its InternalName. If two share a name, Add throws and
-        ' the catch passes that error on to the caller. A Nothing source also throws.
-        Try
-            For Each fld As SharePointField In Fields
-                Add(fld, fld.InternalName)
-            Next
-        Catch ex As Exception
-            Throw
-        End Try
+        ' Every field is keyed again by its InternalName. If two share a name, Add throws to
+        ' the caller. A Nothing source also throws.
+        For Each fld As SharePointField In Fields
+            Add(fld, fld.InternalName)
+        Next
     End Sub
 
     ''' <summary>
