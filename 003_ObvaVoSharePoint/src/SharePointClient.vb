@@ -966,14 +966,7 @@ Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Public Class SharePo
         Try
             Dim ms As New MemoryStream()
             Using resp As WebResponse = HttpWebRequest.Create(URL).GetResponse()
-                Using s As System.IO.Stream = resp.GetResponseStream()
-                    Dim buf(8191) As Byte
-                    Dim n As Integer = s.Read(buf, 0, buf.Length)
-                    Do While n > 0
-                        ms.Write(buf, 0, n)
-                        n = s.Read(buf, 0, buf.Length)
-                    Loop
-                End Using
+                resp.GetResponseStream().CopyTo(ms)
             End Using
             ms.Position = 0
             Return Image.FromStream(ms)
