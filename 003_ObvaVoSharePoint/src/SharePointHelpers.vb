@@ -163,7 +163,7 @@ Public Module SharePointHelpers
                             If oImgIcon IsNot oImgFile Then oImgFile.Dispose()
                             ImgLst.Images.Add(ofiFile.Name, oImgIcon)
                             If SetOverlayIcons Then
-                                If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & ofiFile.Name, OverlayImage(New Bitmap(oImgIcon), oCheckOutOverlay))
+                                If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & ofiFile.Name, OverlayImage(oImgIcon, oCheckOutOverlay))
                             End If
                         Catch ex1 As Exception
 
@@ -180,7 +180,7 @@ Public Module SharePointHelpers
                     oImgIcon = CType(ResizedImage(oImgIcon, SmallItemHeight), Bitmap)
                     ImgLst.Images.Add("ICGEN.GIF", oImgIcon)
                     If SetOverlayIcons Then
-                        If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & "ICGEN.GIF", OverlayImage(New Bitmap(oImgIcon), oCheckOutOverlay))
+                        If Not oCheckOutOverlay Is Nothing Then ImgLst.Images.Add("checkedout" & "ICGEN.GIF", OverlayImage(oImgIcon, oCheckOutOverlay))
                     End If
                 End If
             Catch ex As Exception
@@ -218,12 +218,14 @@ Public Module SharePointHelpers
     End Function
 
     ''' <summary>
-    ''' Draws directly onto BaseImg, so the bitmap passed in is changed and also returned.
+    ''' Draws onto a copy of BaseImg, so the plain icon passed in stays as it is. Returns BaseImg if
+    ''' anything fails.
     ''' </summary>
     Private Function OverlayImage(ByRef BaseImg As Bitmap, ByRef OverlayImg As Bitmap) As Image
         OverlayImage = BaseImg
         Try
-            Using TargetCanvas As Graphics = Graphics.FromImage(BaseImg)
+            Dim NewImage As New Bitmap(BaseImg)
+            Using TargetCanvas As Graphics = Graphics.FromImage(NewImage)
 
                 'calculate a new position for the image
                 Dim PosX As Integer = (BaseImg.Width - 12) / 2 + 7
@@ -231,7 +233,7 @@ Public Module SharePointHelpers
 
                 TargetCanvas.DrawImageUnscaled(OverlayImg, PosX, PosY)
             End Using
-            OverlayImage = BaseImg
+            OverlayImage = NewImage
         Catch ex As Exception
         End Try
     End Function
