@@ -54,10 +54,11 @@ Public Class SharePointTaxonomyValueCollection
                     ' Collection.Add throw, so that term, like one with no Tag, is added without a key.
                     Dim stKey As String = Nothing
                     If (Not (node.Tag Is Nothing)) Then stKey = node.Tag.ToString
+                    Dim term As New SharePointTaxonomyValue(node)
                     Try
-                        Me.Add(New SharePointTaxonomyValue(node), stKey, Nothing, Nothing)
+                        Me.Add(term, stKey, Nothing, Nothing)
                     Catch ex As ArgumentException
-                        Me.Add(New SharePointTaxonomyValue(node), Nothing, Nothing, Nothing)
+                        Me.Add(term, Nothing, Nothing, Nothing)
                     End Try
                     AddTaxonomyNodes(node)
                 Next
