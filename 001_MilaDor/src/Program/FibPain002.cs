@@ -205,46 +205,50 @@ namespace MilaDor.Program
                         sqlManager.WriteBlob(newKopfId, datei, "TbGmxPain2Kopf", "Dokument");
 
                         // jetzt Einträge in TbGmxPain2InfAndSts
-                        if (newKopfId != 0 && pain002.OrgnGrpInfAnsSts.ListOfPmtInfs != null && pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].ListOffibFibPain002Txs!=null)
+                        if (newKopfId != 0 && pain002.OrgnGrpInfAnsSts.ListOfPmtInfs != null)
                         {
-                            foreach (var tx in pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].ListOffibFibPain002Txs)
+                            foreach (var pmtInf in pain002.OrgnGrpInfAnsSts.ListOfPmtInfs)
                             {
-                                sqlString = "INSERT INTO dbo.TbGmxPain2InfAndSts (TbGmxPain2Kopf_ID, StatusId, OrgnTableId, OrgnBelegNr, TxStatus, StatusReasonCd, StatusReasonTxt, OrgnReferenz, " + System.Environment.NewLine;
-                                sqlString += "                                            ZusatzInfo, ErfDatum, Visum )" + System.Environment.NewLine;
-                                sqlString += " SELECT " + newKopfId.ToString() + " TbGmxPain2Kopf_ID " + System.Environment.NewLine;
-                                wert = tx.TxStatusId != null ? tx.TxStatusId : string.Empty;
-                                sqlString += " , '" + SqlText(wert) + "' StatusId " + System.Environment.NewLine;
-                                wert = tx.OriginalTxInfId != null ? tx.OriginalTxInfId : string.Empty;
-                                sqlString += " , '" + SqlText(wert) + "' OrgnTableId " + System.Environment.NewLine;
-                                wert = tx.OriginalEnd2EndId != null ? tx.OriginalEnd2EndId : string.Empty;
-                                sqlString += " , '" + wert.Replace("'", "''") + "' OrgnBelegNr " + System.Environment.NewLine;
-                                wert = tx.TxStatus != null ? tx.TxStatus : string.Empty;
-                                sqlString += " , '" + SqlText(wert) + "' TxStatus" + System.Environment.NewLine;
-                                if (tx.TxStatusInformationReason != null)
+                                if (pmtInf.ListOffibFibPain002Txs == null) continue;
+                                foreach (var tx in pmtInf.ListOffibFibPain002Txs)
                                 {
-                                    wert = tx.TxStatusInformationReason.Replace("'", "''");
-                                }
-                                else
-                                {
-                                    if (!string.IsNullOrEmpty(pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason))
+                                    sqlString = "INSERT INTO dbo.TbGmxPain2InfAndSts (TbGmxPain2Kopf_ID, StatusId, OrgnTableId, OrgnBelegNr, TxStatus, StatusReasonCd, StatusReasonTxt, OrgnReferenz, " + System.Environment.NewLine;
+                                    sqlString += "                                            ZusatzInfo, ErfDatum, Visum )" + System.Environment.NewLine;
+                                    sqlString += " SELECT " + newKopfId.ToString() + " TbGmxPain2Kopf_ID " + System.Environment.NewLine;
+                                    wert = tx.TxStatusId != null ? tx.TxStatusId : string.Empty;
+                                    sqlString += " , '" + SqlText(wert) + "' StatusId " + System.Environment.NewLine;
+                                    wert = tx.OriginalTxInfId != null ? tx.OriginalTxInfId : string.Empty;
+                                    sqlString += " , '" + SqlText(wert) + "' OrgnTableId " + System.Environment.NewLine;
+                                    wert = tx.OriginalEnd2EndId != null ? tx.OriginalEnd2EndId : string.Empty;
+                                    sqlString += " , '" + wert.Replace("'", "''") + "' OrgnBelegNr " + System.Environment.NewLine;
+                                    wert = tx.TxStatus != null ? tx.TxStatus : string.Empty;
+                                    sqlString += " , '" + SqlText(wert) + "' TxStatus" + System.Environment.NewLine;
+                                    if (tx.TxStatusInformationReason != null)
                                     {
-                                        wert = pain002.OrgnGrpInfAnsSts.ListOfPmtInfs[0].PmtInfStatusInformationReason.Replace("'", "''");
+                                        wert = tx.TxStatusInformationReason.Replace("'", "''");
                                     }
                                     else
                                     {
-                                        wert = string.Empty;
+                                        if (!string.IsNullOrEmpty(pmtInf.PmtInfStatusInformationReason))
+                                        {
+                                            wert = pmtInf.PmtInfStatusInformationReason.Replace("'", "''");
+                                        }
+                                        else
+                                        {
+                                            wert = string.Empty;
+                                        }
                                     }
+                                    sqlString += " , '" + wert + "' StatusReasonCd" + System.Environment.NewLine;
+                                    wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
+                                    sqlString += " , '" + wert + "' StatusReasonTxt" + System.Environment.NewLine;
+                                    wert = tx.TxOriginalTxReference != null ? tx.TxOriginalTxReference.Replace("'", "''") : "";
+                                    sqlString += " , '" + wert + "' OrgnReferenz" + System.Environment.NewLine;
+                                    wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
+                                    sqlString += " , '" + wert + "' ZusatzInformationen " + System.Environment.NewLine;
+                                    sqlString += ", GETDATE() ErfDatum , '" + SqlText(Visum) + "' Visum" + System.Environment.NewLine;
+                                    sqlString += " WHERE NOT EXISTS(SELECT s.TbGmxPain2InfAndSts_ID FROM TbGmxPain2InfAndSts s WHERE s.TbGmxPain2Kopf_ID=" + newKopfId.ToString() + " AND OrgnTableId='" + SqlText(tx.OriginalTxInfId) + "' AND OrgnBelegNr='" + SqlText(tx.OriginalEnd2EndId) + "')" + System.Environment.NewLine;
+                                    sqlManager.ExecuteCommand(sqlString);
                                 }
-                                sqlString += " , '" + wert + "' StatusReasonCd" + System.Environment.NewLine;
-                                wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
-                                sqlString += " , '" + wert + "' StatusReasonTxt" + System.Environment.NewLine;
-                                wert = tx.TxOriginalTxReference != null ? tx.TxOriginalTxReference.Replace("'", "''") : "";
-                                sqlString += " , '" + wert + "' OrgnReferenz" + System.Environment.NewLine;
-                                wert = tx.TxZusatzInformation != null ? tx.TxZusatzInformation.Replace("'", "''") : "";
-                                sqlString += " , '" + wert + "' ZusatzInformationen " + System.Environment.NewLine;
-                                sqlString += ", GETDATE() ErfDatum , '" + SqlText(Visum) + "' Visum" + System.Environment.NewLine;
-                                sqlString += " WHERE NOT EXISTS(SELECT s.TbGmxPain2InfAndSts_ID FROM TbGmxPain2InfAndSts s WHERE OrgnTableId='" + SqlText(tx.OriginalTxInfId) + "')" + System.Environment.NewLine;
-                                sqlManager.ExecuteCommand(sqlString);
                             }
                         }
                         sqlManager.CloseConnection();
@@ -472,7 +476,7 @@ namespace MilaDor.Program
                     if (tx.OrgnlTxRef != null)
                     {
                         RemittanceInformation5 rmtInf = tx.OrgnlTxRef.RmtInf;
-                        if (rmtInf != null)
+                        if (rmtInf != null && rmtInf.Strd != null)
                         {
                             CreditorReferenceInformation2 crInfo = rmtInf.Strd[0].CdtrRefInf;
                             painTx.TxOriginalTxReference = crInfo.Ref;
