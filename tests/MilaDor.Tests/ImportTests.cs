@@ -78,6 +78,15 @@ namespace MilaDor.Tests
 <OrgnlTxRef><RmtInf><Strd><CdtrRefInf><Ref>210000000003139471430009017</Ref></CdtrRefInf></Strd></RmtInf></OrgnlTxRef></TxInfAndSts>
 <TxInfAndSts><StsId>2</StsId><OrgnlInstrId>KRE4712</OrgnlInstrId><OrgnlEndToEndId>F-2</OrgnlEndToEndId><TxSts>ACCP</TxSts></TxInfAndSts>
 <TxInfAndSts><StsId>3</StsId><OrgnlInstrId>KRE4713</OrgnlInstrId><OrgnlEndToEndId>F-3</OrgnlEndToEndId><TxSts>ACCP</TxSts><OrgnlTxRef><RmtInf><Ustrd>Rechnung 3</Ustrd></RmtInf></OrgnlTxRef></TxInfAndSts>
+</OrgnlPmtInfAndSts>
+<OrgnlPmtInfAndSts><OrgnlPmtInfId>KRE18</OrgnlPmtInfId><PmtInfSts>RJCT</PmtInfSts>
+<TxInfAndSts><StsId>4</StsId><OrgnlEndToEndId>F-4</OrgnlEndToEndId><TxSts>RJCT</TxSts><StsRsnInf><Rsn><Cd>AM04</Cd></Rsn></StsRsnInf><OrgnlTxRef><RmtInf><Ustrd>Rechnung 4</Ustrd></RmtInf></OrgnlTxRef></TxInfAndSts>
+<TxInfAndSts><StsId>5</StsId><OrgnlEndToEndId>F-5</OrgnlEndToEndId><TxSts>RJCT</TxSts></TxInfAndSts>
+</OrgnlPmtInfAndSts></CstmrPmtStsRpt></Document>");
+            // a later report on an instruction of the first one
+            File.WriteAllText(Path.Combine(dir, "later.xml"), string.Format(Pain002Head, "STS-3", "MSG-C", "RJCT") + @"
+<OrgnlPmtInfAndSts><OrgnlPmtInfId>KRE17</OrgnlPmtInfId><PmtInfSts>RJCT</PmtInfSts>
+<TxInfAndSts><StsId>6</StsId><OrgnlInstrId>KRE4712</OrgnlInstrId><OrgnlEndToEndId>F-2</OrgnlEndToEndId><TxSts>RJCT</TxSts></TxInfAndSts>
 </OrgnlPmtInfAndSts></CstmrPmtStsRpt></Document>");
             File.WriteAllText(Path.Combine(dir, "other.xml"), ModelTests.Camt04);
             var (job, errors) = Job();
@@ -89,19 +98,20 @@ namespace MilaDor.Tests
             Assert.Equal(new[] { "other.xml" }, Directory.GetFiles(dir, "*.xml").Select(Path.GetFileName).ToArray());
             Assert.True(File.Exists(Path.Combine(dir, "Gelesen", "partly.xml")) || File.Exists(dir + "\\Gelesen\\partly.xml"));
             var heads = Rows("SELECT * FROM TbGmxPain2Kopf ORDER BY OrgnMsgId");
-            Assert.Equal(new[] { "MSG-A|ACCP||TST|MUSTCHZZ80A", "MSG-B|PART|KRE17|TST|MUSTCHZZ80A" },
+            Assert.Equal(new[] { "MSG-A|ACCP||TST|MUSTCHZZ80A", "MSG-B|PART|KRE17|TST|MUSTCHZZ80A", "MSG-C|RJCT|KRE17|TST|MUSTCHZZ80A" },
                 heads.Select(r => string.Join("|", r["OrgnMsgId"], r["ValidationStatus"], r["OrgnPmtInfId"], r["Visum"], r["ValidationsId"])).ToArray());
             Assert.Equal(new DateTime(2024, 10, 21), heads[1]["Erfassungsdatum"]);
             Assert.Contains("<OrgnlMsgId>MSG-B</OrgnlMsgId>", System.Text.Encoding.UTF8.GetString((byte[])heads[1]["Dokument"]));
             var txs = Rows("SELECT * FROM TbGmxPain2InfAndSts ORDER BY StatusId");
-            Assert.Equal(new[] { "KRE4711|F-1|RJCT|AC01|IBAN ungueltig;|210000000003139471430009017", "KRE4712|F-2|ACCP|||", "KRE4713|F-3|ACCP|||" },
+            Assert.Equal(new[] { "KRE4711|F-1|RJCT|AC01|IBAN ungueltig;|210000000003139471430009017", "KRE4712|F-2|ACCP|||", "KRE4713|F-3|ACCP|||",
+                    "|F-4|RJCT|AM04||", "|F-5|RJCT|||", "KRE4712|F-2|RJCT|||" },
                 txs.Select(r => string.Join("|", r["OrgnTableId"], r["OrgnBelegNr"], r["TxStatus"], r["StatusReasonCd"], r["StatusReasonTxt"], r["OrgnReferenz"])).ToArray());
-            Assert.All(txs, r => Assert.Equal(heads[1]["TbGmxPain2Kopf_ID"], r["TbGmxPain2Kopf_ID"]));
+            Assert.Equal(new[] { 1, 1, 1, 1, 1, 2 }, txs.Select(r => Array.FindIndex(heads, h => h["TbGmxPain2Kopf_ID"].Equals(r["TbGmxPain2Kopf_ID"]))));
 
             // a file read again (same name and original message) adds no head and no transaction
             File.WriteAllText(Path.Combine(dir, "partly.xml"), File.ReadAllText(Path.Combine(dir, "Gelesen", "partly.xml")).Replace("KRE4713", "KRE4799"));
             job.GetPain002(dir, "TST");
-            Assert.Equal(2, Rows("SELECT * FROM TbGmxPain2Kopf").Length);
+            Assert.Equal(3, Rows("SELECT * FROM TbGmxPain2Kopf").Length);
             Assert.Empty(Rows("SELECT * FROM TbGmxPain2InfAndSts WHERE OrgnTableId = 'KRE4799'"));
         }
 
@@ -199,6 +209,20 @@ namespace MilaDor.Tests
             File.WriteAllText(file, ModelTests.Camt04.Replace("CAMT04-20240105-1", "CAMT04-OLD"));
             Assert.True(job.GetCamtDateiUnique(file, "TST"));
             Assert.Equal(2, job.GetCamtStatus());
+
+            // a PostFinance return without related dates, valuta from the due date: its due date is the booking date
+            File.WriteAllText(file, Camt08("CAMT08-PF", ("CH4409000000123456789", Entry("IDDT", "UPDD", "DBIT", 40m, "<AcctSvcrRef>LSV-9</AcctSvcrRef>", "<Nm>Hans Meier</Nm>", "<Ustrd>Rechnung 9</Ustrd>"))));
+            (job, errors) = Job();
+            job.SetSource("LAST");
+            Assert.False(job.GetCamtDateiUnique(file, "TST"));
+            job.SetLsvBuchung(2);
+            job.SetLsvValuta(2);
+            job.SetValutaHerkunft("F");
+            job.SetNameOfTempTable("##CamtLsvPf");
+            job.GetDebCamtKontoAuszug();
+            Assert.Empty(errors);
+            lsv = Rows("SELECT * FROM ##CamtLsvPf").Single();
+            Assert.Equal((new DateTime(2025, 2, 3), new DateTime(2025, 2, 3)), (lsv["ValutaDatum"], lsv["FaelligkeitsDatum"]));
         }
 
         [Fact]

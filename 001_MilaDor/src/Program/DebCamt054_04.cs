@@ -432,7 +432,7 @@ namespace MilaDor.Program {
                     transact.BuchDat = GetBuchDatumForLsv(reportEntry.BookgDt.Item,reportEntry,txdetail);
                 }
 
-                transact.FaelligkeitsDatum = txdetail.RltdDts == null ? transact.BuchDat : txdetail.RltdDts.AccptncDtTm;
+                transact.FaelligkeitsDatum = txdetail.RltdDts == null ? (IsPostFinance ? reportEntry.BookgDt.Item : transact.BuchDat) : txdetail.RltdDts.AccptncDtTm;
 
                 if (txdetail.RmtInf != null)
                 {
@@ -742,7 +742,7 @@ namespace MilaDor.Program {
                 case "T":
                     return DateTime.Now;
                 case "F":
-                    return txdetail.RltdDts.AccptncDtTm;
+                    return txdetail.RltdDts != null ? txdetail.RltdDts.AccptncDtTm : reportEntry.BookgDt.Item;
                 case "G":
                     return reportEntry.BookgDt.Item;
                 default:

@@ -385,7 +385,7 @@ namespace MilaDor.Program
                     transact.BuchDat = GetBuchDatumForLsv(reportEntry.BookgDt.Item, reportEntry, txdetail);
                 }
 
-                transact.FaelligkeitsDatum =  txdetail.RltdDts == null ? transact.BuchDat : txdetail.RltdDts.AccptncDtTm;
+                transact.FaelligkeitsDatum =  txdetail.RltdDts == null ? (IsPostFinance ? reportEntry.BookgDt.Item : transact.BuchDat) : txdetail.RltdDts.AccptncDtTm;
 
                 if (txdetail.RmtInf != null)
                 {
@@ -681,7 +681,7 @@ namespace MilaDor.Program
                 case "T":// Einreichedatum
                     return DateTime.Now;
                 case "F"://Fälligkeitsdatum
-                    return txdetail.RltdDts.AccptncDtTm;
+                    return txdetail.RltdDts != null ? txdetail.RltdDts.AccptncDtTm : reportEntry.BookgDt.Item;
                 case "G":// Gutschriftsdatum
                     return reportEntry.BookgDt.Item;
                 default:// Valutadatum gemäss Camt054 Standard
