@@ -174,6 +174,10 @@ namespace ObriTra.Tests
             Assert.Equal("Erfolgreich", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));
             var payment = Read(Path.Combine(xmlDir, BillerId + "_G-9101.xml")).Body.Bill.Header.PaymentInformation;
             Assert.Equal((BillHeaderTypePaymentInformationPaymentType.IBAN, "CH4431999123000889012", "210000000000000000000091013"), (payment.PaymentType, payment.IBAN.IBAN, payment.IBAN.CreditorReference));
+            // a reference shorter than a QR reference
+            Exec("UPDATE TbFakFakt SET VESRRefNr = @p0 WHERE TbFakFakt_ID = @p1", "RF18539007547034", 9101);
+            Assert.Equal("Erfolgreich", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));
+            Assert.Equal("RF18539007547034", Read(Path.Combine(xmlDir, BillerId + "_G-9101.xml")).Body.Bill.Header.PaymentInformation.IBAN.CreditorReference);
 
             Directory.Delete(xmlDir, true);
             Assert.Equal($"Directory [{xmlDir}] ist nicht vorhanden", programm.CreateXmlFileGeb("9101", pdf, BillerId, 9101));

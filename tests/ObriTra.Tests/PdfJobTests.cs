@@ -116,6 +116,23 @@ namespace ObriTra.Tests
             Assert.True(File.Exists(attachment));
         }
 
+        [Fact]
+        public void MergePdfWithBeilage_UnknownType_NamesTheFormatsAndLeavesTheInvoice()
+        {
+            string invoice = Pdf("invoice.pdf", 2);
+            string attachment = Attachment("notiz.txt");
+            bool isPdf;
+            string used;
+
+            var dialogs = new DbJobTests.Dialogs();
+            using (dialogs)
+                used = _programm.MergePdfWithBeilage(invoice, attachment, out isPdf);
+
+            Assert.Equal("", used);
+            Assert.Contains("doc, docx, xls, xlsx und jpg", Assert.Single(dialogs.Messages));
+            Assert.Equal(2, Pages(invoice));
+        }
+
         // An extension that the merge does not know ends in a modal message box: these merges run off the test thread.
         private Task<Tuple<string, bool>> MergeAsync(string invoice, string attachment)
         {

@@ -45,6 +45,8 @@ namespace Dialog.Business.ERechnung.Model
 			else
 			{
 				pdfpathbeilage = ConvertToPdf( pdfpathbeilage );
+				if (pdfpathbeilage == string.Empty)
+					return pdfpathbeilage;
 				inputDocumentBeilage = PdfReader.Open(pdfpathbeilage, PdfDocumentOpenMode.Import);
 			}
 
@@ -120,7 +122,7 @@ namespace Dialog.Business.ERechnung.Model
 				
 				default:
 					MessageBox.Show("Bitte ein gülties Format auswählen. Die unterstützen Formate sind: doc, docx, xls, xlsx und jpg.");
-					break;
+					return string.Empty;
 			}
 
 			return pdfpathbeilage.Replace(Path.GetExtension(pdfpathbeilage), ".pdf");

@@ -57,7 +57,8 @@ namespace Dialog.Business.ERechnung.Modules.Geb
         private static XmlBillHeader FillXmlBillHeaderRechnung(XmlBillHeader xmlBillHeader, DataRow row)
         {
             string strZvrReferenceNumber = SQLManager.Inst.GetFieldValue(row, "VESRRefNr");
-            strZvrReferenceNumber = strZvrReferenceNumber.Substring(strZvrReferenceNumber.IndexOf(">", StringComparison.Ordinal) + 1, 27);
+            int referenceStart = strZvrReferenceNumber.IndexOf(">", StringComparison.Ordinal) + 1;
+            strZvrReferenceNumber = strZvrReferenceNumber.Substring(referenceStart, Math.Min(27, strZvrReferenceNumber.Length - referenceStart));
             xmlBillHeader.Rechnungsdatum = Convert.ToDateTime(SQLManager.Inst.GetFieldValue(row, "FaktDatum"));
             xmlBillHeader.Faelligkeitsdatum = Convert.ToDateTime(SQLManager.Inst.GetFieldValue(row, "FaelligkeitsDatum"));
             xmlBillHeader.Rechnungsnummer = SQLManager.Inst.GetFieldValue(row, "FaktNr");
