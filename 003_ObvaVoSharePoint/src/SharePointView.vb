@@ -98,7 +98,8 @@ Partial Public Class SharePointView
     Private Sub m_OpenDocument(ByVal voListItem As ListItem)
         Try
             If voListItem Is Nothing = False Then
-                Dim msPath As String = voListItem.Context.Url & "/" & voListItem("FileRef").ToString
+                ' FileRef is server-relative, so it replaces the site's path.
+                Dim msPath As String = New Uri(New Uri(voListItem.Context.Url), voListItem("FileRef").ToString).ToString
 
                 SharePointHelpers.OpenDocumentForEdit(msPath)
 
@@ -318,7 +319,9 @@ Partial Public Class SharePointView
 
             Try
                 Dim offlFile As FileInfo = New FileInfo(System.IO.Path.GetTempFileName)
-                oSourceFile = SharePointHelpers.DownLoadFile(vsSourceFile, xoCredentials)
+                ' The server's credentials go only to the server itself. A link to another host is fetched
+                ' without them.
+                oSourceFile = SharePointHelpers.DownLoadFile(vsSourceFile, If(Uri.Compare(New Uri(vsSourceFile), New Uri(moSharePointClient.Url), UriComponents.SchemeAndServer, UriFormat.Unescaped, StringComparison.OrdinalIgnoreCase) = 0, xoCredentials, Nothing))
                 If oSourceFile Is Nothing Then
                     Throw New Exception("Die angegebene Datei kann nicht heruntergeladen werden.")
                 Else
@@ -388,7 +391,7 @@ Partial Public Class SharePointView
             Else
 
                 If msError <> "" And bCanceled = False Then
-
+                    m_DisplayError(New System.Exception(msError), True)
                 End If
 
                 If bCanceled Then

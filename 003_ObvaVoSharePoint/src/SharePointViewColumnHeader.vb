@@ -150,8 +150,8 @@ Public Class SharePointViewColumnHeaderConverter
     End Function
 
     Public Overloads Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-        ' ConvertTo ignores destinationType and converts in whichever direction the value's type
-        ' points: a wrapper gives a ColumnHeader, and a ColumnHeader gives a wrapper.
+        ' ConvertTo turns a wrapper into a ColumnHeader and a ColumnHeader into a wrapper, each only
+        ' when that type is asked for. A value that already has the asked type comes back as it is.
         If destinationType.Equals(GetType(SharePointViewColumnHeader)) Then
             Return True
         Else
@@ -189,7 +189,7 @@ Public Class SharePointViewColumnHeaderConverter
     Public Overloads Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As Globalization.CultureInfo, ByVal value As Object, _
                 ByVal destinationType As Type) As Object
         Try
-            If TypeOf value Is SharePointViewColumnHeader Then
+            If TypeOf value Is SharePointViewColumnHeader AndAlso destinationType Is GetType(ColumnHeader) Then
                 ' This builds a new, separate header with its own tag copied from Type and Format.
                 ' Later changes to the wrapper do not reach it.
                 Dim moColumnHeader As New ColumnHeader()
@@ -203,11 +203,13 @@ Public Class SharePointViewColumnHeaderConverter
                 moColumnHeader.DisplayIndex = SharePointViewColumnHeader.Index
                 SharePointViewColumnHeader = Nothing
                 Return moColumnHeader
-            ElseIf TypeOf value Is ColumnHeader Then
+            ElseIf TypeOf value Is ColumnHeader AndAlso destinationType Is GetType(SharePointViewColumnHeader) Then
 
                 ' The same header instance is wrapped, so edits made through the result change
                 ' that ListView column directly.
                 Return New SharePointViewColumnHeader(DirectCast(value, ColumnHeader))
+            ElseIf destinationType.IsInstanceOfType(value) Then
+                Return value
             Else
                 Return MyBase.ConvertTo(context, culture, value, destinationType)
             End If

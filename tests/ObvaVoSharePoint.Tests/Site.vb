@@ -62,8 +62,8 @@ Friend Module Site
         Dim limit = Date.Now.AddSeconds(20)
         Dim seen = False
         AddHandler timer.Tick, Sub()
-                                   Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                   If f Is Nothing OrElse Not f.Visible OrElse Not (ready(f) OrElse Date.Now > limit) Then Return
+                                   Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(o) o.Visible AndAlso (ready(o) OrElse Date.Now > limit))
+                                   If f Is Nothing Then Return
                                    timer.Stop()
                                    seen = True
                                    act(f)

@@ -79,6 +79,11 @@ Public Class ViewJobTests
         Assert.Equal(77, cols("Kategorie").Width)
         Assert.Equal(1, cols("Kategorie").DisplayIndex)
         Assert.Equal(layout, other.GetLayout())
+        ' the column wrapper's converter gives the type asked for
+        Dim header = v.ColumnHeaders.Item("Kategorie")
+        Dim converter = ComponentModel.TypeDescriptor.GetConverter(header)
+        Assert.Same(header, converter.ConvertTo(header, GetType(SharePointViewColumnHeader)))
+        Assert.IsType(Of String)(converter.ConvertTo(header, GetType(String)))
     End Sub
 
     <Fact>
@@ -126,6 +131,13 @@ Public Class ViewJobTests
         WaitFor(Function() result IsNot Nothing)
         Assert.StartsWith("False ", result)
         Assert.True(result.Length > 6)
+        ' a file dropped on it: the failed upload's error is shown
+        Dim lvw = Find(Of ListView)(v, "lvw"), shown As String = Nothing
+        Dim drop As New DragEventArgs(New DataObject(DataFormats.FileDrop, {IO.Path.GetTempFileName()}), 0, 0, 0, DragDropEffects.Link, DragDropEffects.Link)
+        WithDialog(Of Form)(Sub() GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lvw, {drop}),
+                            Function(f) f.GetType().Name = "MessageBoxForm",
+                            Sub(f) shown = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+        Assert.False(String.IsNullOrEmpty(shown))
     End Sub
 
     ''' <summary>Opens the picker with ShowTaxonomy, picks the node labelled label, returns SelectCompleted's values.</summary>
