@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
-using System.Threading.Tasks;
 using Microsoft.VisualBasic;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
@@ -133,29 +132,24 @@ namespace ObriTra.Tests
             Assert.Equal(2, Pages(invoice));
         }
 
-        // An extension that the merge does not know ends in a modal message box: these merges run off the test thread.
-        private Task<Tuple<string, bool>> MergeAsync(string invoice, string attachment)
+        [Fact]
+        public void MergePdfWithBeilage_UppercaseExtensions_AreTakenLikeLowercase()
         {
-            return Task.Run(() =>
-            {
-                bool isPdf;
-                string used = _programm.MergePdfWithBeilage(invoice, attachment, out isPdf);
-                return Tuple.Create(used, isPdf);
-            });
-        }
-
-        [Fact(Timeout = 60000)]
-        public async Task MergePdfWithBeilage_UppercaseExtensions_AreTakenLikeLowercase()
-        {
-            var jpg = await MergeAsync(Pdf("first.pdf", 1), Attachment("SCAN.JPG"));
+            bool jpgIsPdf, pdfIsPdf;
             string attachment = Pdf("BEILAGE.PDF", 1);
+            string used;
 
-            var pdf = await MergeAsync(Pdf("second.pdf", 1), attachment);
+            // an extension that the merge did not know would end in a message box: it is closed, not waited for
+            using (new DbJobTests.Dialogs())
+            {
+                _programm.MergePdfWithBeilage(Pdf("first.pdf", 1), Attachment("SCAN.JPG"), out jpgIsPdf);
+                used = _programm.MergePdfWithBeilage(Pdf("second.pdf", 1), attachment, out pdfIsPdf);
+            }
 
-            Assert.False(jpg.Item2);
+            Assert.False(jpgIsPdf);
             Assert.Equal(2, Pages(Path.Combine(_dir, "first.pdf")));
-            Assert.True(pdf.Item2);
-            Assert.False(_programm.DeletePdf(pdf.Item1));
+            Assert.True(pdfIsPdf);
+            Assert.False(_programm.DeletePdf(used));
             Assert.True(File.Exists(attachment));
         }
     }
